@@ -1,0 +1,9 @@
+Imports System.Web
+
+
+
+''' <summary>
+''' Declares no members, so instances carry only what Object provides.
+''' </summary>
+Public Class ESObjects
+End Class

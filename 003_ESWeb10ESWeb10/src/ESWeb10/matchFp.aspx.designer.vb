@@ -1,0 +1,17 @@
+Option Strict Off
+Option Explicit On
+
+Imports ESWeb10.ESWeb10
+Namespace Global.ESWeb10
+Partial Public Class matchFp
+
+    '''<summary>
+    '''form1 控件。
+    '''</summary>
+    '''<remarks>
+    '''自动生成的字段。
+    '''若要进行修改，请将字段声明从设计器文件移到代码隐藏文件。
+    '''</remarks>
+    Protected WithEvents form1 As Global.System.Web.UI.HtmlControls.HtmlForm
+End Class
+End Namespace

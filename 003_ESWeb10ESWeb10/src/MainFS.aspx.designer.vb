@@ -1,0 +1,2 @@
+Partial Public Class Main_FrameSet
+End Class
