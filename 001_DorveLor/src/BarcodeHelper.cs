@@ -448,8 +448,8 @@ namespace DorveLor
             this.m_oBarcodeReader.Options.TryHarder = true;
             // These handlers are the only place the lists get filled; Decode relies on them firing
             // during the reader call.
-            this.m_oBarcodeReader.ResultPointFound += new ZXing.Action<ResultPoint>(this.OnResultPointFound);
-            this.m_oBarcodeReader.ResultFound += new ZXing.Action<ZXing.Result>(this.OnResultFound);
+            this.m_oBarcodeReader.ResultPointFound += new System.Action<ResultPoint>(this.OnResultPointFound);
+            this.m_oBarcodeReader.ResultFound += new System.Action<ZXing.Result>(this.OnResultFound);
             this.m_oResultPoints = new List<ResultPoint>();
             this.m_oLastResults = new List<ZXing.Result>();
         }
@@ -598,9 +598,8 @@ namespace DorveLor
             arSource = Encoding.Convert(Encoding.Unicode, destEnc, arSource);
 
             // ISO-8859-1 maps each byte to exactly one char, so the char count equals the byte
-            // count. The buffer is one char longer, and that last slot stays '\0' in the returned
-            // string.
-            arlen = sourceEnc.GetCharCount(arSource, 0, arSource.Length) + 1;
+            // count.
+            arlen = sourceEnc.GetCharCount(arSource, 0, arSource.Length);
             ArChar = new char[arlen];
             sourceEnc.GetChars(arSource, 0, arSource.Length, ArChar, 0);
             return new string(ArChar);

@@ -100,7 +100,7 @@ namespace ESCBase
                             // fields are cleared; the next add of any kind runs Init again.
                             if (count == 1)
                             {
-                                Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                                if (Marshal.IsComObject(this.m_ConnectionPoint)) Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -155,7 +155,7 @@ namespace ESCBase
                             this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                             if (count == 1)
                             {
-                                Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                                if (Marshal.IsComObject(this.m_ConnectionPoint)) Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -207,7 +207,7 @@ namespace ESCBase
                             this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                             if (count == 1)
                             {
-                                Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                                if (Marshal.IsComObject(this.m_ConnectionPoint)) Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -260,7 +260,7 @@ namespace ESCBase
                             this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                             if (count == 1)
                             {
-                                Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                                if (Marshal.IsComObject(this.m_ConnectionPoint)) Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -313,7 +313,7 @@ namespace ESCBase
                             this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                             if (count == 1)
                             {
-                                Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                                if (Marshal.IsComObject(this.m_ConnectionPoint)) Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -365,7 +365,7 @@ namespace ESCBase
                             this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                             if (count == 1)
                             {
-                                Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                                if (Marshal.IsComObject(this.m_ConnectionPoint)) Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -417,7 +417,7 @@ namespace ESCBase
                             this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                             if (count == 1)
                             {
-                                Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                                if (Marshal.IsComObject(this.m_ConnectionPoint)) Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -468,7 +468,7 @@ namespace ESCBase
                             this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                             if (count == 1)
                             {
-                                Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                                if (Marshal.IsComObject(this.m_ConnectionPoint)) Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -519,7 +519,7 @@ namespace ESCBase
                             this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                             if (count == 1)
                             {
-                                Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                                if (Marshal.IsComObject(this.m_ConnectionPoint)) Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -571,7 +571,7 @@ namespace ESCBase
                             this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                             if (count == 1)
                             {
-                                Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                                if (Marshal.IsComObject(this.m_ConnectionPoint)) Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -623,7 +623,7 @@ namespace ESCBase
                             this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                             if (count == 1)
                             {
-                                Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                                if (Marshal.IsComObject(this.m_ConnectionPoint)) Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -675,7 +675,7 @@ namespace ESCBase
                             this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                             if (count == 1)
                             {
-                                Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                                if (Marshal.IsComObject(this.m_ConnectionPoint)) Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -726,7 +726,7 @@ namespace ESCBase
                             this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                             if (count == 1)
                             {
-                                Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                                if (Marshal.IsComObject(this.m_ConnectionPoint)) Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -778,7 +778,7 @@ namespace ESCBase
                             this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                             if (count == 1)
                             {
-                                Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                                if (Marshal.IsComObject(this.m_ConnectionPoint)) Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -830,7 +830,7 @@ namespace ESCBase
                             this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                             if (count == 1)
                             {
-                                Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                                if (Marshal.IsComObject(this.m_ConnectionPoint)) Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -881,7 +881,7 @@ namespace ESCBase
                             this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                             if (count == 1)
                             {
-                                Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                                if (Marshal.IsComObject(this.m_ConnectionPoint)) Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -933,7 +933,7 @@ namespace ESCBase
                             this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
                             if (count == 1)
                             {
-                                Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                                if (Marshal.IsComObject(this.m_ConnectionPoint)) Marshal.ReleaseComObject(this.m_ConnectionPoint);
                                 this.m_ConnectionPoint = null;
                                 this.m_aEventSinkHelpers = null;
                             }
@@ -957,12 +957,11 @@ namespace ESCBase
 
 
         /// <summary>
-        /// Runs the finalization cleanup now, then suppresses the finalizer so the GC does not run
-        /// it a second time.
+        /// Suppresses the finalizer. The finalizer half of this partial class is not in the tree,
+        /// so no cleanup runs here.
         /// </summary>
         public void Dispose()
         {
-            this.Finalize();
             GC.SuppressFinalize(this);
         }
     }
