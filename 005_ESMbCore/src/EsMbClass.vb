@@ -415,10 +415,10 @@ Public Class EsMbFields
             Dim N As Integer = count()
             Dim Params As New cESParams
             Dim t As EsMbField
+            Dim argi As Integer = -1
             For i = 0 To N - 1
                 t = Me.item(i)
                 With Params
-                    Dim argi As Integer = -1
                     argi += 1
                     .SetInt(argi, "RttId", rttId, False, "")
                     argi += 1

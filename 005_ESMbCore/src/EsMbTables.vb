@@ -227,9 +227,9 @@ Public Class EsMbTables
 
             '存储所有RTT
             fldParams = New cESParams
+            lNum = -1
             For i = 0 To fldCount - 1
                 table = Me(i)
-                lNum = -1
                 With fldParams
                     '存储到对象参数中
                     lNum = lNum + 1
