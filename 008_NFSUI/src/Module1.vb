@@ -62,6 +62,15 @@ Module Module1
 
 
     Public Function OpenFileWithDefaultApp(ByVal lpFile As String) As Boolean
+        ' Off Windows there is no shell32 (nor Excel): the desktop's xdg-open opens the file.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Try
+                Process.Start(New ProcessStartInfo("xdg-open", """" & lpFile & """") With {.UseShellExecute = False})
+                Return True
+            Catch ex As ComponentModel.Win32Exception
+                Return False
+            End Try
+        End If
         If OpenExcelFile(lpFile) = True Then
             Return True
         End If
