@@ -316,7 +316,7 @@ Friend Class frmGatherFpTmpl
             Dim template11(templateSize + 1) As Byte
             Dim template12(templateSize + 1) As Byte
             Dim template13(templateSize + 1) As Byte
-            Dim template1((templateSize + 1) * 3) As Byte
+            Dim template1((templateSize + 2) * 3 - 1) As Byte
             Dim template(templateSize + 1) As Byte
 
             Dim ret As Integer = getFpImage(imageData)
@@ -377,10 +377,9 @@ Friend Class frmGatherFpTmpl
                                     If ret > 0 Then
                                         changeLabel1(ResourceControl.loadResString("R45513", "采集指纹成功"))
                                         changeLabel2(ResourceControl.loadResString("R45513", "采集指纹成功"))
-                                        ' The template is kept as a string decoded with
-                                        ' Encoding.Default. testTemplates encodes it back with the
-                                        ' same encoding, so both conversions must change together.
-                                        m_sMainFpTemplate1 = System.Text.Encoding.Default.GetString(template)
+                                        ' The template is kept as a Base64 string. testTemplates
+                                        ' decodes it back, so both conversions must change together.
+                                        m_sMainFpTemplate1 = Convert.ToBase64String(template)
                                     Else
                                         changeLabel2(ResourceControl.loadResString("R45509", "采集指纹失败"))
                                         changeLabel1(ResourceControl.loadResString("R45510", "请重新采集..."))
@@ -436,7 +435,7 @@ Friend Class frmGatherFpTmpl
             Dim template21(templateSize + 1) As Byte
             Dim template22(templateSize + 1) As Byte
             Dim template23(templateSize + 1) As Byte
-            Dim template2((templateSize + 1) * 3) As Byte
+            Dim template2((templateSize + 2) * 3 - 1) As Byte
             Dim template(templateSize + 1) As Byte
 
             Dim ret As Integer = getFpImage(imageData)
@@ -489,7 +488,7 @@ Friend Class frmGatherFpTmpl
                                     If ret > 0 Then
                                         changeLabel1(ResourceControl.loadResString("R45513", "采集指纹成功"))
                                         changeLabel2(ResourceControl.loadResString("R45513", "采集指纹成功"))
-                                        m_sSndFpTemplate1 = System.Text.Encoding.Default.GetString(template)
+                                        m_sSndFpTemplate1 = Convert.ToBase64String(template)
                                     Else
                                         changeLabel2(ResourceControl.loadResString("R45509", "采集指纹失败"))
                                         changeLabel1(ResourceControl.loadResString("R45510", "请重新采集..."))
@@ -595,8 +594,8 @@ Friend Class frmGatherFpTmpl
             Dim template() As Byte
             Dim ret As Integer = 0
 
-            template1 = System.Text.Encoding.Default.GetBytes(m_sMainFpTemplate1)
-            template00 = System.Text.Encoding.Default.GetBytes(m_sSndFpTemplate1)
+            template1 = Convert.FromBase64String(m_sMainFpTemplate1)
+            template00 = Convert.FromBase64String(m_sSndFpTemplate1)
 
             ret = getFpImage(imageData)
             If ret <> 0 Then

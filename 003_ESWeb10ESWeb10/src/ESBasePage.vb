@@ -2,7 +2,7 @@ Imports System.Threading
 Public MustInherit Class ESBasePage
     Inherits System.Web.UI.Page
 
-    Public mRm As Resources.ResourceManager = Resources.res.ResourceManager
+    Public mRm As System.Resources.ResourceManager = Resources.res.ResourceManager
 
     Public mName As String = ""
     Public thisConn As connInfo

@@ -115,7 +115,7 @@ Public Class RequestUrl_customLogin
             Return
         End If
         Dim oESAgent As New ESSa10.ESAgent
-        Dim sClientVersion As String = GetReg("version")
+        Dim sClientVersion As String = EsWebCore.GetReg("version")
         Dim bAdmin As Boolean = False
 
         Try

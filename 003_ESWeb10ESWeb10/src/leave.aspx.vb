@@ -15,10 +15,10 @@ Public Class leave
         Select Case useby.ToLower()
             Case "leavemain"
                 'CheckIn里有Response,保证可以关闭页面
-                checkInAtLeave(Me, Request.QueryString("k"), True, False)
+                EsWebCore.checkInAtLeave(Me, Request.QueryString("k"), True, False)
             Case "leavesavebyxl"
                 '保存是查是否改动过
-                checkInAtLeave(Me, Request.QueryString("k"), True, False)
+                EsWebCore.checkInAtLeave(Me, Request.QueryString("k"), True, False)
             Case "checkout", "checkout_notlog"
                 If thisConn.m_state.sesId IsNot Nothing Then
                     If thisConn.connCount > 1 Then

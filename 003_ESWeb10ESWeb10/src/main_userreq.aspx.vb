@@ -141,6 +141,28 @@ Partial Public Class main_userreq
         txtattribute.Text = ""
     End Sub
 
+    ''' <summary>
+    ''' Requests the account with the connection that Page_Load opened for the server, as
+    ''' main_userreqN does, then shows the company's answer.
+    ''' </summary>
+    Private Sub btnSubmit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSubmit.Click
+        If txtName.Text = "" Then doError(mRm.GetString("S00335")) : Exit Sub
+        If txtLogin.Text = "" Then doError(mRm.GetString("S00336")) : Exit Sub
+        Dim user As ESSa10.ESUser = New ESSa10.ESUserClass
+        user.conn(thisConn.m_state)
+        user.Name = txtName.Text
+        user.login = txtLogin.Text
+        If txtPwd.Text <> "" Then user.pwd = txtPwd.Text
+        If txtMobile.Text <> "" Then user.MobilePhone = txtMobile.Text
+        If txtEmail.Text <> "" Then user.Email = txtEmail.Text
+        Dim uniWs As String = ""
+        If Not user.checkUnique(uniWs) Then doError(PubWeb.rmFunc(mRm.GetString("S24582"), uniWs)) : Exit Sub
+        If Not user.Reg(hidDeptId.Value, txtattribute.Text) Then doError(user.errDescription) : Exit Sub
+        Dim myHome As New ESSa10.ESHome
+        myHome.conn(thisConn.m_state)
+        doError(mRm.GetString("S00346") + myHome.EmailContent)
+    End Sub
+
     Private Sub btnBack_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBack.Click
         Response.Redirect(CType(Me.ViewState("AepUrl"), String))
     End Sub

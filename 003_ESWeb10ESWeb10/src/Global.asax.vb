@@ -1,0 +1,12 @@
+''' <summary>
+''' Application start-up: the values that the pages read from Application.
+''' </summary>
+Public Class Global_asax
+    Inherits HttpApplication
+
+    Protected Sub Application_Start(ByVal sender As Object, ByVal e As EventArgs)
+        Application("RM") = Global.ESWeb10.Resources.res.ResourceManager
+        Application("pageSize") = CInt(GetSettings("pageSize", 20))
+        Application("thBgColor") = GetSettings("thBgColor", "#D6E3F7")
+    End Sub
+End Class

@@ -1,0 +1,5 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="ESWeb10.ESWeb10.main_left_begin" %>
+<%@ Register TagPrefix="ie" Namespace="Microsoft.Web.UI.WebControls" Assembly="Microsoft.Web.UI.WebControls" %>
+<!DOCTYPE html>
+<html><head><meta charset="utf-8" /><title>left</title><link rel="stylesheet" href="../css/es.css" /></head>
+<body class="left"><form id="Form1" runat="server"><ie:TreeView ID="tvTreeView" runat="server" /></form></body></html>

@@ -1,0 +1,77 @@
+-- Store of the engine stand-in: made from this file when the store is first opened.
+-- Company settings, registration and the licence as the application server reports it.
+-- edition 1 is the free edition; nothing here sets another one (a test does, in its own set-up).
+CREATE TABLE es_home (
+  id INTEGER PRIMARY KEY,
+  companyName TEXT NOT NULL DEFAULT '', address TEXT NOT NULL DEFAULT '', zip TEXT NOT NULL DEFAULT '',
+  tel TEXT NOT NULL DEFAULT '', fax TEXT NOT NULL DEFAULT '', email TEXT NOT NULL DEFAULT '',
+  webUrl TEXT NOT NULL DEFAULT '', bankName TEXT NOT NULL DEFAULT '', bankAccount TEXT NOT NULL DEFAULT '',
+  taxNo TEXT NOT NULL DEFAULT '', jPerson TEXT NOT NULL DEFAULT '',
+  acctDay INTEGER NOT NULL DEFAULT 1, acctTime INTEGER NOT NULL DEFAULT 0,
+  allowOuter INTEGER NOT NULL DEFAULT 0,
+  regUserEnabled INTEGER NOT NULL DEFAULT 1,   -- the sign-in page offers "request an account"
+  autoRegUser INTEGER NOT NULL DEFAULT 1,      -- a requested account may sign in at once (else it stays locked)
+  regPrompt TEXT NOT NULL DEFAULT '', emailContent TEXT NOT NULL DEFAULT '',
+  useOtpAuth INTEGER NOT NULL DEFAULT 0,
+  pwdDays INTEGER NOT NULL DEFAULT 0,          -- days a password lasts; 0: it never expires
+  maxErrPwdTimes INTEGER NOT NULL DEFAULT 0,   -- wrong passwords (counted by the page) that lock the account; 0: no limit
+  edition INTEGER NOT NULL DEFAULT 1,
+  licUsers INTEGER NOT NULL DEFAULT 0
+);
+INSERT INTO es_home (id) VALUES (1);
+
+CREATE TABLE es_dept (id INTEGER PRIMARY KEY, name TEXT NOT NULL, no TEXT NOT NULL DEFAULT '', superId INTEGER NOT NULL DEFAULT 0);
+
+-- pwd: '' (no password) or salt:hash, both hex, PBKDF2-HMAC-SHA1 with 10000 rounds and 32 bytes.
+-- uType 1: a domain account, whose password the domain keeps.
+CREATE TABLE es_user (
+  id INTEGER PRIMARY KEY, login TEXT NOT NULL UNIQUE COLLATE NOCASE, name TEXT NOT NULL,
+  firstName TEXT NOT NULL DEFAULT '', lastName TEXT NOT NULL DEFAULT '',
+  email TEXT NOT NULL DEFAULT '', mobilePhone TEXT NOT NULL DEFAULT '',
+  pwd TEXT NOT NULL DEFAULT '', pwdChanged TEXT, pwdNoChange INTEGER NOT NULL DEFAULT 0,
+  uType INTEGER NOT NULL DEFAULT 0, deptId INTEGER NOT NULL DEFAULT 0, mgrId INTEGER NOT NULL DEFAULT 0,
+  locked INTEGER NOT NULL DEFAULT 0, useOtp INTEGER NOT NULL DEFAULT 0, noAgent INTEGER NOT NULL DEFAULT 0,
+  builtIn INTEGER NOT NULL DEFAULT 0, isAdmin INTEGER NOT NULL DEFAULT 0, isDeptAdmin INTEGER NOT NULL DEFAULT 0,
+  isDesigner INTEGER NOT NULL DEFAULT 0, isNoticeAdmin INTEGER NOT NULL DEFAULT 0, isProcAdmin INTEGER NOT NULL DEFAULT 0,
+  dftWin INTEGER NOT NULL DEFAULT 0, dftRtId TEXT NOT NULL DEFAULT '', showDoneWi INTEGER NOT NULL DEFAULT 0,
+  showField TEXT NOT NULL DEFAULT ''
+);
+-- The first account: admin, password admin.
+INSERT INTO es_user (id, login, name, pwd, builtIn, isAdmin, isDesigner, isNoticeAdmin, isProcAdmin)
+VALUES (1, 'admin', 'Administrator', '8D59DACEB20C7545FA568979882BC46E:B813CCD057B98010CDE39452702D5EE7AD58EF8E3DEEC7064565B0DA024607A0', 1, 1, 1, 1, 1);
+
+CREATE TABLE es_role (id INTEGER PRIMARY KEY, name TEXT NOT NULL, builtIn INTEGER NOT NULL DEFAULT 0);
+CREATE TABLE es_userrole (userId INTEGER NOT NULL, roleId INTEGER NOT NULL, PRIMARY KEY (userId, roleId));
+
+-- A server session; endTime is set when it ends. agentId: the signed-in user while acting on behalf of userId.
+CREATE TABLE es_session (
+  sesId TEXT PRIMARY KEY, userId INTEGER NOT NULL, agentId INTEGER NOT NULL DEFAULT 0, db TEXT NOT NULL DEFAULT '',
+  appNo INTEGER NOT NULL DEFAULT 0, ip TEXT NOT NULL DEFAULT '', host TEXT NOT NULL DEFAULT '',
+  loginTime TEXT NOT NULL, endTime TEXT
+);
+CREATE TABLE es_log (
+  id INTEGER PRIMARY KEY, logTime TEXT NOT NULL, sesId TEXT NOT NULL DEFAULT '', userId INTEGER NOT NULL DEFAULT 0,
+  appNo INTEGER NOT NULL DEFAULT 0, logType INTEGER NOT NULL DEFAULT 0, funcName TEXT NOT NULL DEFAULT '', descr TEXT NOT NULL DEFAULT ''
+);
+
+-- Who works for whom: agentUserId may act for clientId from the day beginTime on, through the day dueTime when style is 1 (yyyy-MM-dd).
+CREATE TABLE es_agent (
+  clientId INTEGER NOT NULL, agentUserId INTEGER NOT NULL, sphere TEXT NOT NULL DEFAULT '', tmpIds TEXT NOT NULL DEFAULT '',
+  style INTEGER NOT NULL DEFAULT 0, beginTime TEXT NOT NULL, dueTime TEXT, createTime TEXT NOT NULL, state INTEGER NOT NULL DEFAULT 0,
+  PRIMARY KEY (clientId, agentUserId)
+);
+
+CREATE TABLE es_notice (id INTEGER PRIMARY KEY, rcId TEXT NOT NULL DEFAULT '', title TEXT NOT NULL, creTime TEXT NOT NULL, state INTEGER NOT NULL DEFAULT 1);
+
+-- Templates, their folders (fullName: comma path), who may use them (itmType TRW, TW, TR, TRWC, Q or V),
+-- and work items (state 1: to do, 2: done).
+CREATE TABLE es_rtclass (id INTEGER PRIMARY KEY, name TEXT NOT NULL, fullName TEXT NOT NULL);
+CREATE TABLE es_rt (id TEXT PRIMARY KEY, name TEXT NOT NULL, menuPath TEXT NOT NULL DEFAULT '', hasGrp INTEGER NOT NULL DEFAULT 0);
+CREATE TABLE es_rtacl (rtId TEXT NOT NULL, userId INTEGER NOT NULL, itmType TEXT NOT NULL, PRIMARY KEY (rtId, userId));
+CREATE TABLE es_wi (id INTEGER PRIMARY KEY, rtId TEXT NOT NULL, wftId INTEGER NOT NULL, wftName TEXT NOT NULL, userId INTEGER NOT NULL, state INTEGER NOT NULL);
+
+CREATE TABLE es_outerlink (
+  id INTEGER PRIMARY KEY, name TEXT NOT NULL, url TEXT NOT NULL, paras TEXT NOT NULL DEFAULT '',
+  classFullName TEXT NOT NULL DEFAULT '', ifShow INTEGER NOT NULL DEFAULT 1, ifOpen INTEGER NOT NULL DEFAULT 0
+);
+CREATE TABLE es_outerlinkacl (linkId INTEGER NOT NULL, roleId INTEGER NOT NULL);

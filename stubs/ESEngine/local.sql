@@ -1,0 +1,6 @@
+-- The per-session local database (ESM.CreateLocalTabs): what an open workbook keeps, by its key kk.
+CREATE TABLE IF NOT EXISTS case_dd (kk TEXT NOT NULL, cboName TEXT);
+CREATE TABLE IF NOT EXISTS case_dd_rf (kk TEXT NOT NULL, cboName TEXT);
+CREATE TABLE IF NOT EXISTS case_dd_v (kk TEXT NOT NULL, cboName TEXT, v TEXT);
+CREATE TABLE IF NOT EXISTS case_pic (kk TEXT NOT NULL, no TEXT, state INTEGER, name TEXT, type TEXT, path TEXT, rtfId TEXT, sh TEXT, r TEXT, c TEXT);
+CREATE TABLE IF NOT EXISTS case_link (kk TEXT NOT NULL, no TEXT, state INTEGER, name TEXT, type TEXT, path TEXT, rtfId TEXT, sh TEXT, r TEXT, c TEXT, display TEXT, fileName TEXT);
