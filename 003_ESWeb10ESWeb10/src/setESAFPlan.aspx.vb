@@ -18,7 +18,7 @@ Public Class SetESAFPlan
     ''' <summary>
     ''' Expects at least eight "|" fields:
     ''' cycle|cycleNum|wks|monthDay|timesOneDay|HH:MM|interval|valUnit. Cycle codes 0, 1 and 2 map
-    ''' to week, month and year, while other values stay as assigned. Missing fields or a time
+    ''' to day, week and month (as frmAutoFill sends them), while other values stay as assigned. Missing fields or a time
     ''' without ":" throw, and the caller reports this as -34.
     ''' </summary>
     Private Sub SetSchedule(ByVal vOfSche As String, ByRef sche As ESSchedule)
@@ -26,11 +26,11 @@ Public Class SetESAFPlan
         With sche
             .cycle = vSch(0)
             If vSch(0) = 0 Then
-                .cycle = CESEnum_TimeUnit.Wk
+                .cycle = CESEnum_TimeUnit.Esp_Day
             ElseIf vSch(0) = 1 Then
-                .cycle = CESEnum_TimeUnit.Month
+                .cycle = CESEnum_TimeUnit.Esp_Week
             ElseIf vSch(0) = 2 Then
-                .cycle = CESEnum_TimeUnit.CYear
+                .cycle = CESEnum_TimeUnit.Esp_Month
             End If
             .cycleNum = vSch(1)
             .wks = vSch(2)

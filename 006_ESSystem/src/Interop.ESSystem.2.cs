@@ -3,7 +3,6 @@ using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 using Scripting;
 using ESCommon;
-using MSXML2;
 
 namespace ESSystem
 {
@@ -565,5 +564,9 @@ namespace ESSystem
         /// </summary>
         [DispId(1610809350), MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
         public virtual extern bool BackupApps([In] short backupType, [In, MarshalAs(UnmanagedType.BStr)] string Ids, [In, MarshalAs(UnmanagedType.BStr)] string dbPath, [In, MarshalAs(UnmanagedType.BStr)] string filePath = "");
+        [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
+        public virtual extern void add_sendDBname(__ESBackUp_sendDBnameEventHandler handler);
+        [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
+        public virtual extern void remove_sendDBname(__ESBackUp_sendDBnameEventHandler handler);
     }
 }

@@ -110,7 +110,6 @@ namespace ESSystem
 
 		public void Dispose()
 		{
-			Finalize();
 			GC.SuppressFinalize(this);
 		}
 	}

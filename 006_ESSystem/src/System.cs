@@ -384,6 +384,15 @@ namespace ESSystem
 		[MethodImpl(MethodImplOptions.InternalCall)]
 		[DispId(1610809366)]
 		public virtual extern bool checkUnique([MarshalAs(UnmanagedType.BStr)][In] string Name);
+		public virtual extern int Id { get; set; }
+		public virtual extern string Name { get; set; }
+		public virtual extern int AppId { get; set; }
+		public virtual extern int userId { get; set; }
+		public virtual extern string RtIds { get; set; }
+		public virtual extern string RtNames { get; }
+		public virtual extern ESSchedule Schedule { get; }
+		public virtual extern int errNumber { get; }
+		public virtual extern string errDescription { get; }
 	}
 	[ComImport]
 	[Guid("2ECFF801-2817-4159-B556-EA22DB964FE8")]
@@ -430,5 +439,7 @@ namespace ESSystem
 		[MethodImpl(MethodImplOptions.InternalCall)]
 		[DispId(1610809354)]
 		public virtual extern bool GetAll([In] int AppId = 0, [In] int userId = 0);
+		public virtual extern int errNumber { get; }
+		public virtual extern string errDescription { get; }
 	}
 }

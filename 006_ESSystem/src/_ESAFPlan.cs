@@ -51,4 +51,15 @@ public interface _ESAFPlan
 	[MethodImpl(MethodImplOptions.InternalCall)]
 	[DispId(1610809366)]
 	bool checkUnique([MarshalAs(UnmanagedType.BStr)][In] string Name);
+
+	int Id { get; set; }
+	string Name { get; set; }
+	int AppId { get; set; }
+	int userId { get; set; }
+	/// <summary>The plan's templates, "id1,id2"; RtNames are their names in the same order.</summary>
+	string RtIds { get; set; }
+	string RtNames { get; }
+	ESSchedule Schedule { get; }
+	int errNumber { get; }
+	string errDescription { get; }
 }

@@ -58,4 +58,7 @@ public interface _ESAFPlans
 	[MethodImpl(MethodImplOptions.InternalCall)]
 	[DispId(1610809354)]
 	bool GetAll([In] int AppId = 0, [In] int userId = 0);
+
+	int errNumber { get; }
+	string errDescription { get; }
 }

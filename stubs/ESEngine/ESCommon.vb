@@ -163,9 +163,10 @@ Namespace ESCommon
         Inherits DBPub
     End Class
 
-    ''' <summary>The engine's messenger to the application server; no messenger runs here, so a message goes nowhere.</summary>
-    Public Class IMA
+    ''' <summary>The engine's messenger to the application server: the message waits in the store's IM queue.</summary>
+    Partial Public Class IMA
         Public Sub SendMsg(ByVal server As String, ByVal port As String, ByVal msg As MsgInfo)
+            Queue(msg)
         End Sub
     End Class
 
