@@ -192,10 +192,11 @@ namespace ESSystem.StandIn
             return true;
         }
 
-        /// <summary>Running a plan fills workbooks, which the engine stand-in does not hold.</summary>
-        public bool Exec() => Fail(24690, "The engine stand-in holds no workbooks, cases or work item data yet.");
+        /// <summary>Running a plan, and its next run times, need workbooks, which the engine stand-in does not hold.</summary>
+        public bool Exec() => NotHeld();
+        public bool refreshSche() => NotHeld();
 
-        public bool refreshSche() => Exec();
+        bool NotHeld() => Fail(24690, "The engine stand-in holds no workbooks, cases or work item data yet.");
     }
 
     /// <summary>The auto-fill plans of an application and user; item is 1-based.</summary>

@@ -42,6 +42,9 @@ Public Class AutoFillTests
         Dim list = b.Get("Sa/frmAutoTasks.aspx")
         Assert.Contains(a & "</td><td>每天 08:30</td><td>Travel claim,Purchase order</td>", list)
         Assert.Contains(c & "</td><td>每月最后一天 从08:00起每2小时</td><td>Purchase order</td>", list)
+        Dim other As New Browser(m_app)
+        other.SignIn(other.NewAccount(), "p1")
+        Assert.DoesNotContain(c, other.Get("Sa/frmAutoTasks.aspx"))
 
         list = b.PostBack("Sa/frmAutoTasks.aspx", New Dictionary(Of String, String) From {{"hidSelIds", PlanId(a)}, {"btnDelete", "删除"}})
         Assert.DoesNotContain(a, list)

@@ -13,7 +13,7 @@ function setRow(n, sel, out) {
 }
 function editPlan(isNew) {
   var id = isNew ? '' : document.getElementById('hidSelIds').value;
-  if (window.open('frmAutoFill.aspx?id=' + id, 'autoFill', 'width=520,height=360')) return;
+  window.open('frmAutoFill.aspx?id=' + id, 'autoFill', 'width=520,height=360');
 }
 </script></head>
 <body><form id="Form1" runat="server">
