@@ -32,8 +32,8 @@ Partial Public Class DefinedUrlList
     Private miMultiUpd As Int32 = -1
     Private miFixCol As Int32 = 9
     Private mbCanDownLoad As Boolean = False
-    Private oXml As Xml.XmlDocument = New Xml.XmlDocument
-    Private oMenuRoot As Xml.XmlElement
+    Private oXml As System.Xml.XmlDocument = New System.Xml.XmlDocument
+    Private oMenuRoot As System.Xml.XmlElement
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Put user code to initialize the page here
@@ -149,7 +149,7 @@ Partial Public Class DefinedUrlList
     End Sub
     Sub ShowDGrid(ByVal dbGrid As DataGrid, ByVal sCurPage As String, ByVal sSorExp As String)
         Dim iLF As Int32, iCount As Int32
-        Dim oNewRoot As Xml.XmlElement
+        Dim oNewRoot As System.Xml.XmlElement
         Dim dbData As Data.DataSet
         Dim dbTable As Data.DataTable
         Dim dvCheckDate As DataView
@@ -242,7 +242,7 @@ Partial Public Class DefinedUrlList
             If dbGrid.SelectedIndex > dbGrid.Items.Count - 1 Then
                 dbGrid.SelectedIndex = 0
             End If
-        Catch xmlEx As Xml.XmlException
+        Catch xmlEx As System.Xml.XmlException
             errWindow.errDebug(Me, xmlEx.LineNumber, xmlEx.Message, True)
             lblRecordNum.Text = 0
             Me.ViewState("PageCount") = 1

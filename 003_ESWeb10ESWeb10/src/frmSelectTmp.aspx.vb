@@ -12,8 +12,8 @@ Public Class frmSelectTmp
     Private thisstyle As styleInfo
     Private keyStyle As esKeyNameForGet
 
-    Private m_oXml As New Xml.XmlDocument
-    Private m_oMenuRoot As Xml.XmlElement
+    Private m_oXml As New System.Xml.XmlDocument
+    Private m_oMenuRoot As System.Xml.XmlElement
     Private m_sFolderSelected As String = ""
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim sRow As String
@@ -210,13 +210,13 @@ Public Class frmSelectTmp
         End If
         Dim oMenus
         Dim i As Integer
-        Dim oElement As Xml.XmlElement
+        Dim oElement As System.Xml.XmlElement
         ' Here the node goes straight under the root without a lookup, so repeated names give
         ' separate nodes.
         If sFullDirectory = "" Then
             oElement = NewNode(m_oMenuRoot, sMenu)
         Else
-            Dim oParentElement As Xml.XmlElement
+            Dim oParentElement As System.Xml.XmlElement
             Dim sMenuItem As String
             ' FullName is a comma-separated path. Each segment reuses an existing child with the
             ' same text or creates one, so "A,B" puts B under A.
@@ -244,17 +244,17 @@ Public Class frmSelectTmp
         End If
 
     End Sub
-    Private Function NewNode(ByRef PNode As Xml.XmlElement, ByVal text As String) As Xml.XmlElement
-        Dim oElement As Xml.XmlElement
+    Private Function NewNode(ByRef PNode As System.Xml.XmlElement, ByVal text As String) As System.Xml.XmlElement
+        Dim oElement As System.Xml.XmlElement
         oElement = m_oXml.CreateElement("Templete")
         PNode.AppendChild(oElement)
         oElement.SetAttribute("text", text)
         Return oElement
     End Function
-    Public Sub showTree(ByVal nodes As TreeNodeCollection, ByVal oMenuRoot As Xml.XmlElement)
+    Public Sub showTree(ByVal nodes As TreeNodeCollection, ByVal oMenuRoot As System.Xml.XmlElement)
         If oMenuRoot.ChildNodes.Count = 0 Then Exit Sub
 
-        For Each oElement1 As Xml.XmlElement In oMenuRoot.ChildNodes
+        For Each oElement1 As System.Xml.XmlElement In oMenuRoot.ChildNodes
             Dim oTreeNode As New TreeNode
             oTreeNode.Text = oElement1.GetAttribute("text")
             nodes.Add(oTreeNode)

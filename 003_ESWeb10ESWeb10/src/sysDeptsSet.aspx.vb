@@ -20,8 +20,8 @@ Partial Class sysDeptsSet
         Dim children() As String
         Dim text As String
     End Structure
-    Private m_oXml As New Xml.XmlDocument
-    Private m_oMenuRoot As Xml.XmlElement
+    Private m_oXml As New System.Xml.XmlDocument
+    Private m_oMenuRoot As System.Xml.XmlElement
 
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load

@@ -336,7 +336,7 @@ Public Class sysShowGrd
 			If grd.SelectedIndex > grd.Items.Count - 1 Then
 				grd.SelectedIndex = 0
 			End If
-		Catch ex As Xml.XmlException
+		Catch ex As System.Xml.XmlException
 			errWindow.errDebug(Me, ex.LineNumber, ex.Message, True)
 			lblRecordNum.Text = 0
 			Me.ViewState("PageCount") = 1
@@ -529,7 +529,7 @@ Public Class sysShowGrd
 				End If
 			End If
 			ButtonState()
-		Catch ex As Xml.XmlException
+		Catch ex As System.Xml.XmlException
 			errWindow.errDebug(Me, ex.LineNumber, ex.Message, True)
 			lblRecordNum.Text = 0
 			Me.ViewState("PageCount") = 1

@@ -33,6 +33,7 @@ Namespace ESCommon
         ESBT_NONE = 0
         ESBT_NUMBER = 1
         ESBT_STRING = 2
+        BaseType_VCHAR = 2
         ESBT_EXPR = 3
         ESBT_LIST = 4
         ESBT_GROUP = 5

@@ -317,6 +317,7 @@ Namespace ESCore
                 c.Id = r("id")
                 c.Name = r("name")
                 c.FullName = r("fullName")
+                c.superId = r("superId")
                 m_items.Add(c)
             Next
             Return True

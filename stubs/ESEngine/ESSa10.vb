@@ -161,6 +161,7 @@ Namespace ESSa10
             noAgent = r("noAgent") <> 0 : pwdNoChange = r("pwdNoChange") <> 0 : isAdministrator = r("isAdmin") <> 0
             isDeptAdmin = r("isDeptAdmin") <> 0 : isDesigner = r("isDesigner") <> 0 : isNoticeAdmin = r("isNoticeAdmin") <> 0
             isProcAdmin = r("isProcAdmin") <> 0
+            deptId = r("deptId") : BuiltIn = r("builtIn") <> 0 : Locked = r("locked") <> 0
         End Sub
 
         ''' <summary>keyType 1: by id, 2: by name, 3: by login.</summary>
@@ -242,8 +243,8 @@ Namespace ESSa10
         Inherits ESUser
     End Class
 
-    ''' <summary>A list of users: setFilter, then GetAll.</summary>
-    Public Class ESUsers
+    ''' <summary>A list of users: setFilter, then GetAll (ESSa10.Admin.vb).</summary>
+    Partial Public Class ESUsers
         Inherits EngineList(Of ESUser)
 
         Private m_filter As CESType_FilterUser
@@ -252,19 +253,6 @@ Namespace ESSa10
             m_filter = filter
         End Sub
 
-        Public Function GetAll() As Boolean
-            m_items.Clear()
-            If Not InSession() Then Return False
-            Dim t As DataTable = Store.Query("select u.*, ifnull(d.name,'') as deptName from es_user u left join es_dept d on d.id=u.deptId where @p0 is null or u.mgrId=@p0 order by u.id",
-                                             If(String.IsNullOrEmpty(m_filter.mgrId), Nothing, CObj(Val(m_filter.mgrId))))
-            For Each r As DataRow In t.Rows
-                Dim u As New ESUser
-                u.conn(m_state)
-                u.Load(r)
-                m_items.Add(u)
-            Next
-            Return True
-        End Function
     End Class
 
     Public Class ESUsersClass

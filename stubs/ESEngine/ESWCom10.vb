@@ -41,21 +41,11 @@ Namespace ESWCom10
         Public Function GetAll() As Boolean
             m_items.Clear()
             If Not InSession() Then Return False
-            Dim acl As DataTable = Store.Query("select linkId, roleId from es_outerlinkacl order by roleId")
+            Dim acl As DataTable = Store.Query("select * from es_outerlinkacl order by roleId")
             For Each r As DataRow In Store.Query("select * from es_outerlink order by classFullName, id").Rows
                 Dim l As New ESOuterLink
-                l.Id = r("id")
-                l.Name = r("name")
-                l.Url = r("url")
-                l.Paras = r("paras")
-                l.ClassFullName = r("classFullName")
-                l.ifShow = r("ifShow") <> 0
-                l.ifOpen = r("ifOpen") <> 0
-                For Each a As DataRow In acl.Select("linkId=" & l.Id)
-                    Dim aci As New CESType_OuterLinkAci
-                    aci.roleId = a("roleId")
-                    l.Acl.Items.Add(aci)
-                Next
+                l.conn(m_state)
+                l.Load(r, acl)
                 m_items.Add(l)
             Next
             Return True
