@@ -9,4 +9,12 @@ Public Class Global_asax
         Application("pageSize") = CInt(GetSettings("pageSize", 20))
         Application("thBgColor") = GetSettings("thBgColor", "#D6E3F7")
     End Sub
+
+    ''' <summary>The grid style that the list pages read from the session: the application's page size and header colour.</summary>
+    Protected Sub Session_Start(ByVal sender As Object, ByVal e As EventArgs)
+        Dim style As New inc.styleInfo
+        style.pageSize = Application("pageSize")
+        style.thBgColor = Application("thBgColor")
+        Session("GridStyleStructure") = style
+    End Sub
 End Class

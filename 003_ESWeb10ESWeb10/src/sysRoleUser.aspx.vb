@@ -159,6 +159,32 @@ Public Class sysRoleUser
         End If
     End Sub
 
+    ''' <summary>
+    ''' Saves the ticked users (built-in ones stay ticked) as the role's users, then hands back to AfterRoleUser
+    ''' in the parent window, as Cancel does.
+    ''' </summary>
+    Private Sub btnOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOk.Click
+        Dim oRole As New ESSa10.ESRole
+        Dim sIds As String = ""
+        Try
+            ' Page_Load has bound the grid again, so a box's tick is read from the form that was posted.
+            For i As Integer = 0 To grd.Items.Count - 1
+                Dim oChk As System.Web.UI.HtmlControls.HtmlInputCheckBox = CType(grd.Items(i).Cells(0).Controls(1), System.Web.UI.HtmlControls.HtmlInputCheckBox)
+                If oChk.Checked OrElse Request.Form(oChk.UniqueID) IsNot Nothing Then sIds &= "," & grd.Items(i).Cells(1).Text
+            Next
+            oRole.conn(thisConn.m_state)
+            If Not oRole.SetUsers(CInt(Me.ViewState.Item("roleId")), Mid(sIds, 2)) Then
+                errWindow.errDebug(Me, oRole.errNumber, oRole.errDescription, True)
+                Exit Sub
+            End If
+            Response.Write("<script type='text/javascript' language='javascript'>window.parent.AfterRoleUser();</script>")
+        Catch ex As Exception
+            errWindow.errDebug(Me, -3001, ex.Message, True)
+        Finally
+            oRole = Nothing
+        End Try
+    End Sub
+
     '添加事件处理函数
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         ' Cancelling hands control back to AfterRoleUser in the parent window, so this page must

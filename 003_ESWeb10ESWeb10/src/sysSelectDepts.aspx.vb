@@ -114,16 +114,17 @@ Public Class sysSelectDepts
             Else
                 '处理数据放入hash表准备用于生成树
                 Dim oDept As ESSa10.ESDept
+                Dim sTopKey As String = "T0"
                 For i = 1 To oDepts.Count
                     oDept = oDepts.Item(i)
+                    ' With a root department, the tree starts under the root's parent.
+                    If CStr(oDept.Id) = CStr(Me.ViewState.Item("rootDeptId")) Then sTopKey = "T" & oDept.superId
                     ' Ids get a "T" prefix to form hash keys; a department whose parent has not
                     ' been seen yet gets a placeholder entry under the parent key.
                     BuildData(oNodes, "T" & oDept.Id, "T" & oDept.superId, oDept.Name)
                     oDept = Nothing
                 Next
-                ' Only the children of key "T0" become top-level nodes, so departments are
-                ' expected to hang under parent id 0.
-                Dim rootNode As nodeValue = oNodes.Item("T0")
+                Dim rootNode As nodeValue = oNodes.Item(sTopKey)
                 nodes = rootNode.children
                 Dim sNode As String
                 '生成树

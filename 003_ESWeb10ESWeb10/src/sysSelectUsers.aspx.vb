@@ -249,13 +249,16 @@ Public Class sysSelectUsers
             End If
 
             If oRoots.Count = 0 Then Exit Sub
+            Dim sTopKey As String = "T0"
             For i = 1 To oRoots.Count
                 oDept = oRoots.Item(i)
+                ' With a root department, the tree starts under the root's parent.
+                If CStr(oDept.Id) = CStr(Me.ViewState("rootDeptId")) Then sTopKey = "T" & oDept.superId
                 BuildData(oNodes, "T" & oDept.Id, "T" & oDept.superId, oDept.Name)
                 oDept = Nothing
             Next
 
-            oValue = oNodes.Item("T0")
+            oValue = oNodes.Item(sTopKey)
             For Each sChildKey In oValue.children
                 showTree(Me.tvTreeView.Nodes, oNodes, sChildKey)
             Next

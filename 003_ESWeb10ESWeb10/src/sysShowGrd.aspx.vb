@@ -234,10 +234,8 @@ Public Class sysShowGrd
 		count = 0
 		Try
 			'打开数据库连接
-			If Not mESHome.conn(thisConn.m_state) Then
-			End If
-			If Not mESDepts.conn(thisConn.m_state) Then
-			End If
+			mESHome.conn(thisConn.m_state)
+			mESDepts.conn(thisConn.m_state)
 			'91363是否允许Home用户管理外部单位： 允许时，显示界面时，查询所有单位的信息（包括外部），否则只查询内部单位
 			If mESHome.AllowOuter Then
 				'获取所有单位
@@ -431,8 +429,7 @@ Public Class sysShowGrd
 			End With
 
 			'打开数据库连接
-			If Not mESUsers.conn(thisConn.m_state) Then
-			End If
+			mESUsers.conn(thisConn.m_state)
 			'设置筛选条件
 			If Me.ViewState("rootDeptId") <> "" Then
 				filter.deptId = CInt(Me.ViewState("rootDeptId"))
@@ -683,9 +680,7 @@ Public Class sysShowGrd
 			Dim ESDept As ESSa10.ESDept
 			ESDept = New ESSa10.ESDept
 			Try
-				If Not ESDept.conn(thisConn.m_state) Then
-
-				End If
+				ESDept.conn(thisConn.m_state)
 
 
 				aryId = id.Split(",")
@@ -719,9 +714,7 @@ Public Class sysShowGrd
 			ESUser = New ESSa10.ESUser
 			Dim fail_ids As String
 			Try
-				If Not ESUser.conn(thisConn.m_state) Then
-
-				End If
+				ESUser.conn(thisConn.m_state)
 				If Not ESUser.Delete_n(id, fail_ids) Then
 					errWindow.errDebug(Me, ESUser.errNumber, ESUser.errDescription, True)
 					Exit Try
@@ -756,9 +749,7 @@ Public Class sysShowGrd
 		iId = CInt(grd.Items(CInt(siRow)).Cells(1).Text) 'id_col
 		If iId > 0 Then
 			Try
-				If Not mESUser.conn(thisConn.m_state) Then
-
-				End If
+				mESUser.conn(thisConn.m_state)
 				If Not mESUser.UnlockUser(iId) Then
 					errWindow.errDebug(Me, mESUser.errNumber, mESUser.errDescription, True)
 					Exit Try
@@ -800,9 +791,7 @@ Public Class sysShowGrd
 		iId = CInt(grd.Items(CInt(siRow)).Cells(1).Text) 'id_col
 		If iId > 0 Then
 			Try
-				If Not mESUser.conn(thisConn.m_state) Then
-
-				End If
+				mESUser.conn(thisConn.m_state)
 				If Not mESUser.ClearPwd(iId) Then
 					errWindow.errDebug(Me, mESUser.errNumber, mESUser.errDescription, True)
 					Exit Try

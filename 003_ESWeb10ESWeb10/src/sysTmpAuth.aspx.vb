@@ -505,6 +505,31 @@ Partial Public Class sysTmpAuth
     End Sub
 #End Region
 
+    ''' <summary>
+    ''' Saves the rights that the page's table holds: hidData has one line per row, each of the 26 "|" fields
+    ''' that AddRowToTable writes; then shows the table as saved.
+    ''' </summary>
+    Private Sub linkSave_Click(ByVal sender As Object, ByVal e As EventArgs) Handles linkSave.Click
+        Dim tmp As ESCore.ESTmp = New ESCore.ESTmpClass_2
+        Dim aclNew As New ESCore.ESTmpAcl
+        Try
+            For Each s As String In hidData.Value.Split(New Char() {vbCr, vbLf}, StringSplitOptions.RemoveEmptyEntries)
+                aclNew.Add(GetAciFromTable(s))
+            Next
+            tmp.conn(thisConn.m_state)
+            tmp.Acl = aclNew
+            If Not tmp.SetAcl(CStr(ViewState("rtId"))) Then
+                errDebug(Me, tmp.errNumber, tmp.errDescription, True)
+                Exit Sub
+            End If
+            BuiltGrid()
+        Catch ex As Exception
+            errDebug(Me, -3001, ex.Message, True)
+        Finally
+            tmp = Nothing
+        End Try
+    End Sub
+
 #Region "common"
     Private Function GetAciFromTable(ByVal s As String) As ESCore.ESTmpAci
         Dim ps() As String

@@ -80,6 +80,8 @@ CREATE TABLE es_outerlinkacl (linkId INTEGER NOT NULL, roleId INTEGER NOT NULL);
 -- template folders in a tree, the outer links' descriptions and the departments of their roles.
 ALTER TABLE es_dept ADD COLUMN isOuter INTEGER NOT NULL DEFAULT 0;
 ALTER TABLE es_dept ADD COLUMN isOrg INTEGER NOT NULL DEFAULT 0;
+-- The company itself: the department above the top ones (superId 0).
+INSERT INTO es_dept (id, name, no, superId, isOrg) VALUES (0, 'Company', '_root', -1, 1);
 CREATE TABLE es_deptadmin (deptId INTEGER NOT NULL, userId INTEGER NOT NULL, PRIMARY KEY (deptId, userId));
 ALTER TABLE es_rtclass ADD COLUMN superId INTEGER NOT NULL DEFAULT 0;
 -- authType 0: roleId's users (within deptIds when given), 1: userId.

@@ -1,0 +1,13 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="ESWeb10.ESWeb10.frmSelectTmp" %>
+<!DOCTYPE html>
+<html><head id="Head1" runat="server"><meta charset="utf-8" /><title>选择模板</title><link rel="stylesheet" href="../css/es.css" /></head>
+<body><form id="Form1" runat="server">
+  <asp:TreeView ID="tvTreeView" runat="server" />
+  <table><tr><td id="td_selUser" runat="server"></td></tr></table>
+  <asp:TextBox ID="txtNames" runat="server" />
+  <div id="divTmps" runat="server"></div>
+  <input type="hidden" id="hidRow" runat="server" />
+  <input type="hidden" id="hidIds" runat="server" />
+  <input type="hidden" id="hidNames" runat="server" />
+  <input type="hidden" id="hidTmpName" runat="server" />
+</form></body></html>

@@ -1,0 +1,7 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="ESWeb10.ESWeb10.sysTmpSet" %>
+<!DOCTYPE html>
+<html><head id="Head1" runat="server"><meta charset="utf-8" /><title>模板设置</title><link rel="stylesheet" href="../css/es.css" /></head>
+<body><form id="Form1" runat="server">
+  <asp:TreeView ID="tvTreeView" runat="server" />
+  <iframe id="frmGrd" runat="server"></iframe>
+</form></body></html>
