@@ -1,11 +1,12 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ESWeb10.ESWeb10.DefinedUrl" %>
+<%@ Register TagPrefix="es" Namespace="ESWeb10.ESWeb10" Assembly="ESWeb10" %>
 <!DOCTYPE html>
 <html><head><meta charset="utf-8" /><title>外部链接</title><link rel="stylesheet" href="../css/es.css" /></head>
 <body><form id="Form1" runat="server">
   <asp:TextBox ID="txtRtClass" runat="server" />
   <asp:TextBox ID="txtUrlName" runat="server" />
   <asp:TextBox ID="txtUrlPath" runat="server" />
-  <asp:DataGrid ID="grd" runat="server" ></asp:DataGrid>
+  <es:DataGridEx ID="grd" runat="server" ></es:DataGridEx>
   <asp:TextBox ID="txtUrlDes" runat="server" />
   <asp:DropDownList ID="cboIsView" runat="server" />
   <asp:DropDownList ID="cboIsOpen" runat="server" />

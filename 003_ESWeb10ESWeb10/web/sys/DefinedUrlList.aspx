@@ -1,11 +1,12 @@
-<%@ Page Language="C#" AutoEventWireup="false" Inherits="ESWeb10.ESWeb10.DefinedUrlList" %>
+<%@ Page Language="C#" AutoEventWireup="false" EnableEventValidation="false" Inherits="ESWeb10.ESWeb10.DefinedUrlList" %>
+<%@ Register TagPrefix="es" Namespace="ESWeb10.ESWeb10" Assembly="ESWeb10" %>
 <!DOCTYPE html>
 <html><head><meta charset="utf-8" /><title>外部链接</title><link rel="stylesheet" href="../css/es.css" /></head>
 <body><form id="Form1" runat="server">
   <input type="button" id="btnAdd" runat="server" value="新建" />
   <asp:Button ID="btnDel" runat="server" Text="删除" />
   <asp:Label ID="lbl1" runat="server" />
-  <asp:DataGrid ID="dbGridDefinedUrl" runat="server" AutoGenerateColumns="false" AllowSorting="true" AllowPaging="true" OnSortCommand="Sort_Grid"><Columns><asp:TemplateColumn><ItemTemplate> <input type="checkbox" id="chk" runat="server" /></ItemTemplate></asp:TemplateColumn><asp:ButtonColumn CommandName="Edit" Text="修改" /><asp:BoundColumn DataField="class" SortExpression="class" /><asp:BoundColumn DataField="name" SortExpression="name" /><asp:BoundColumn DataField="path" SortExpression="path" /><asp:BoundColumn DataField="LinkDesc" SortExpression="LinkDesc" /><asp:BoundColumn DataField="ifshow" SortExpression="ifshow" /><asp:BoundColumn DataField="ifOpen" SortExpression="ifOpen" /><asp:TemplateColumn><ItemTemplate> <asp:Label ID="lbLinkId" runat="server" Text='<%# Eval("id") %>' /></ItemTemplate></asp:TemplateColumn></Columns></asp:DataGrid>
+  <es:DataGridEx ID="dbGridDefinedUrl" runat="server" AutoGenerateColumns="false" AllowSorting="true" AllowPaging="true" OnSortCommand="Sort_Grid"><Columns><asp:TemplateColumn><ItemTemplate> <input type="checkbox" id="chk" runat="server" /></ItemTemplate></asp:TemplateColumn><asp:ButtonColumn CommandName="Edit" Text="修改" /><asp:BoundColumn DataField="class" SortExpression="class" /><asp:BoundColumn DataField="name" SortExpression="name" /><asp:BoundColumn DataField="path" SortExpression="path" /><asp:BoundColumn DataField="LinkDesc" SortExpression="LinkDesc" /><asp:BoundColumn DataField="ifshow" SortExpression="ifshow" /><asp:BoundColumn DataField="ifOpen" SortExpression="ifOpen" /><asp:TemplateColumn><ItemTemplate> <asp:Label ID="lbLinkId" runat="server" Text='<%# Eval("id") %>' /></ItemTemplate></asp:TemplateColumn></Columns></es:DataGridEx>
   <asp:Label ID="lblRecordNum" runat="server" />
   <asp:LinkButton ID="btnFirst" runat="server" Text="首页" CommandArgument="first" OnCommand="PageChange" />
   <asp:Label ID="lblFirst" runat="server" />

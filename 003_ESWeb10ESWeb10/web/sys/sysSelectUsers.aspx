@@ -1,11 +1,12 @@
-<%@ Page Language="C#" AutoEventWireup="false" Inherits="ESWeb10.ESWeb10.sysSelectUsers" %>
-<%@ Register TagPrefix="es" Namespace="ESWeb10" Assembly="ESWeb10" %>
+<%@ Page Language="C#" AutoEventWireup="false" EnableEventValidation="false" Inherits="ESWeb10.ESWeb10.sysSelectUsers" %>
+<%@ Register TagPrefix="et" Namespace="ESWeb10" Assembly="ESWeb10" %>
+<%@ Register TagPrefix="es" Namespace="ESWeb10.ESWeb10" Assembly="ESWeb10" %>
 <!DOCTYPE html>
 <html><head><meta charset="utf-8" /><title>选择用户</title><link rel="stylesheet" href="../css/es.css" /></head>
 <body><form id="Form1" runat="server">
-  <es:TreeViewEx ID="tvTreeView" runat="server" />
+  <et:TreeViewEx ID="tvTreeView" runat="server" />
   <div id="divUsers" runat="server"></div>
-  <asp:DataGrid ID="grd" runat="server" ><Columns><asp:TemplateColumn><ItemTemplate> <input type="checkbox" id="chk" runat="server" /></ItemTemplate></asp:TemplateColumn></Columns></asp:DataGrid>
+  <es:DataGridEx ID="grd" runat="server" ><Columns><asp:TemplateColumn><ItemTemplate> <input type="checkbox" id="chk" runat="server" /></ItemTemplate></asp:TemplateColumn></Columns></es:DataGridEx>
   <asp:TextBox ID="txtNames" runat="server" />
   <asp:LinkButton ID="refreshSelf" runat="server" Text="刷新" />
   <input type="hidden" id="hidIds" runat="server" />

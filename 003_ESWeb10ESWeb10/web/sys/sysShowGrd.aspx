@@ -1,4 +1,5 @@
-<%@ Page Language="C#" AutoEventWireup="false" Inherits="ESWeb10.ESWeb10.sysShowGrd" %>
+<%@ Page Language="C#" AutoEventWireup="false" EnableEventValidation="false" Inherits="ESWeb10.ESWeb10.sysShowGrd" %>
+<%@ Register TagPrefix="es" Namespace="ESWeb10.ESWeb10" Assembly="ESWeb10" %>
 <!DOCTYPE html>
 <html><head><meta charset="utf-8" /><title>部门和用户</title><link rel="stylesheet" href="../css/es.css" /></head>
 <body><form id="Form1" runat="server">
@@ -9,7 +10,7 @@
   <asp:Button ID="btnClearPwd" runat="server" Text="清空密码" />
   <input type="button" id="btnHandOverJob" runat="server" value="交接工作" />
   <input type="button" id="btnHandOverDesign" runat="server" value="交接设计" />
-  <asp:DataGrid ID="grd" runat="server" AllowSorting="true" AllowPaging="true" OnSortCommand="dataGridSort"><Columns><asp:TemplateColumn><ItemTemplate> <input type="checkbox" id="chk" runat="server" /></ItemTemplate></asp:TemplateColumn></Columns></asp:DataGrid>
+  <es:DataGridEx ID="grd" runat="server" AllowSorting="true" AllowPaging="true" OnSortCommand="dataGridSort"><Columns><asp:TemplateColumn><ItemTemplate> <input type="checkbox" id="chk" runat="server" /></ItemTemplate></asp:TemplateColumn></Columns></es:DataGridEx>
   <asp:Label ID="lblRecordNum" runat="server" />
   <asp:LinkButton ID="btnFirst" runat="server" Text="首页" CommandArgument="first" OnCommand="PageChange" />
   <asp:Label ID="lblFirst" runat="server" />

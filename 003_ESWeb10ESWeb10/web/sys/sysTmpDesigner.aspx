@@ -1,10 +1,11 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ESWeb10.ESWeb10.sysTmpDesigner" %>
+<%@ Register TagPrefix="es" Namespace="ESWeb10.ESWeb10" Assembly="ESWeb10" %>
 <!DOCTYPE html>
 <html><head><meta charset="utf-8" /><title>模板设计者</title><link rel="stylesheet" href="../css/es.css" /></head>
 <body><form id="Form1" runat="server">
   <select id="selTmpName" runat="server"></select>
   <div id="divList" runat="server"></div>
-  <asp:DataGrid ID="grd" runat="server" AutoGenerateColumns="false"><Columns><asp:TemplateColumn><ItemTemplate> <asp:Label ID="lblId" runat="server" Text='<%# Eval("userId") %>' /></ItemTemplate></asp:TemplateColumn><asp:TemplateColumn><ItemTemplate> <asp:Label ID="lblName" runat="server" Text='<%# Eval("dgn") %>' /></ItemTemplate></asp:TemplateColumn><asp:TemplateColumn><ItemTemplate> <asp:CheckBox ID="chkDgn" runat="server" /></ItemTemplate></asp:TemplateColumn><asp:TemplateColumn><ItemTemplate> <asp:CheckBox ID="chkR" runat="server" /></ItemTemplate></asp:TemplateColumn><asp:TemplateColumn><ItemTemplate> <asp:CheckBox ID="chkW" runat="server" /></ItemTemplate></asp:TemplateColumn><asp:TemplateColumn><ItemTemplate> <asp:CheckBox ID="chkMap" runat="server" /></ItemTemplate></asp:TemplateColumn></Columns></asp:DataGrid>
+  <es:DataGridEx ID="grd" runat="server" AutoGenerateColumns="false"><Columns><asp:TemplateColumn><ItemTemplate> <asp:Label ID="lblId" runat="server" Text='<%# Eval("userId") %>' /></ItemTemplate></asp:TemplateColumn><asp:TemplateColumn><ItemTemplate> <asp:Label ID="lblName" runat="server" Text='<%# Eval("dgn") %>' /></ItemTemplate></asp:TemplateColumn><asp:TemplateColumn><ItemTemplate> <asp:CheckBox ID="chkDgn" runat="server" /></ItemTemplate></asp:TemplateColumn><asp:TemplateColumn><ItemTemplate> <asp:CheckBox ID="chkR" runat="server" /></ItemTemplate></asp:TemplateColumn><asp:TemplateColumn><ItemTemplate> <asp:CheckBox ID="chkW" runat="server" /></ItemTemplate></asp:TemplateColumn><asp:TemplateColumn><ItemTemplate> <asp:CheckBox ID="chkMap" runat="server" /></ItemTemplate></asp:TemplateColumn></Columns></es:DataGridEx>
   <asp:Button ID="btnOk" runat="server" Text="确定" />
   <asp:Button ID="btnCancel" runat="server" Text="取消" />
 </form></body></html>

@@ -1,0 +1,28 @@
+Imports System.Web.UI.WebControls
+
+''' <summary>
+''' The DataGrid of the pages' markup. Mono's DataGrid.LoadViewState reads the grid's own style state (slot 9 of
+''' what SaveViewState gave) a second time as a list of columns, so a grid whose width or spacing the code set
+''' fails on postback. This grid keeps that style state apart and gives it back after the rest.
+''' </summary>
+Public Class DataGridEx
+    Inherits DataGrid
+
+    Protected Overrides Function SaveViewState() As Object
+        Dim s As Object() = TryCast(MyBase.SaveViewState(), Object())
+        If s Is Nothing OrElse s.Length < 10 OrElse s(9) Is Nothing Then Return s
+        Dim style As Object = s(9)
+        s(9) = Nothing
+        Return New Pair(s, style)
+    End Function
+
+    Protected Overrides Sub LoadViewState(ByVal savedState As Object)
+        Dim p As Pair = TryCast(savedState, Pair)
+        If p Is Nothing Then
+            MyBase.LoadViewState(savedState)
+        Else
+            MyBase.LoadViewState(p.First)
+            CType(ControlStyle, IStateManager).LoadViewState(p.Second)
+        End If
+    End Sub
+End Class
