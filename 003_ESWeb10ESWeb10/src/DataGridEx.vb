@@ -3,10 +3,17 @@ Imports System.Web.UI.WebControls
 ''' <summary>
 ''' The DataGrid of the pages' markup. Mono's DataGrid.LoadViewState reads the grid's own style state (slot 9 of
 ''' what SaveViewState gave) a second time as a list of columns, so a grid whose width or spacing the code set
-''' fails on postback. This grid keeps that style state apart and gives it back after the rest.
+''' fails on postback. This grid keeps that style state apart and gives it back after the rest. Mono's DataGrid
+''' also empties itself when bound with no data source (as Page.DataBind does on postback) but keeps its Items:
+''' this grid keeps the rows it shows then.
 ''' </summary>
 Public Class DataGridEx
     Inherits DataGrid
+
+    Public Overrides Sub DataBind()
+        If DataSource Is Nothing AndAlso String.IsNullOrEmpty(DataSourceID) AndAlso Items.Count > 0 Then Return
+        MyBase.DataBind()
+    End Sub
 
     Protected Overrides Function SaveViewState() As Object
         Dim s As Object() = TryCast(MyBase.SaveViewState(), Object())

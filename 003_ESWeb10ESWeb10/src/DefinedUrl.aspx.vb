@@ -157,6 +157,9 @@ Public Class DefinedUrl
     Private Sub showGrd()
         '如已显示,则返回
         If grd.Items.Count > 0 Then
+            ' On postback the grid comes back from view state without the controls added below: they are added
+            ' again, so that the values posted for them reach SetSave.
+            AddParaControls()
             Exit Sub
         End If
 
@@ -187,8 +190,14 @@ Public Class DefinedUrl
             .Items(0).Cells(2).Width = Unit.Parse("179")
         End With
 
-        ' The checkbox must be the first control in cell 0 and the textbox the first in cell 1;
-        ' Page_Load and SetSave read them as Controls(0).
+        AddParaControls()
+    End Sub
+
+    ''' <summary>
+    ''' The checkbox must be the first control in cell 0 and the textbox the first in cell 1;
+    ''' Page_Load and SetSave read them as Controls(0).
+    ''' </summary>
+    Private Sub AddParaControls()
         Dim ckbTemp As New CheckBox
         Me.grd.Items(0).Cells(0).Controls.Add(ckbTemp)
 
