@@ -1,0 +1,169 @@
+''' <summary>Administration pages: departments, users, roles, template rights and designers, outer links.</summary>
+<Collection("web")>
+Public Class AdminTests
+    Private ReadOnly m_app As WebApp
+    Private ReadOnly m_tag As String = Guid.NewGuid().ToString("N").Substring(0, 6)
+
+    Public Sub New(app As WebApp)
+        m_app = app
+    End Sub
+
+    Private Function Admin() As Browser
+        Dim b As New Browser(m_app)
+        b.SignIn("admin", "admin")
+        Return b
+    End Function
+
+    ''' <summary>Adds a row through SQL and gives back its id.</summary>
+    Private Function Add(sql As String, ParamArray args() As Object) As String
+        Return CStr(m_app.Store(sql & "; SELECT last_insert_rowid()", args))
+    End Function
+
+    Private Function Dept(name As String, superId As String) As String
+        Return Add("INSERT INTO es_dept (name, no, superId) VALUES (@p0, @p0, @p1)", name & m_tag, superId)
+    End Function
+
+    ''' <summary>A user of the run, signed in on b, in a department; gives back its id.</summary>
+    Private Function User(b As Browser, deptId As String) As String
+        Dim login = b.NewAccount()
+        b.SignIn(login, "p1")
+        m_app.Store("UPDATE es_user SET deptId = @p0 WHERE login = @p1", deptId, login)
+        Return CStr(m_app.Store("SELECT id FROM es_user WHERE login = @p0", login))
+    End Function
+
+    Private Function Role(name As String) As String
+        Return Add("INSERT INTO es_role (name) VALUES (@p0)", name & m_tag)
+    End Function
+
+    ''' <summary>Posts a page back from the page that the browser holds: its hidden fields plus the given ones.</summary>
+    Private Shared Function PostOn(b As Browser, url As String, page As String, fields As Dictionary(Of String, String)) As String
+        Dim f = Browser.HiddenFields(page)
+        For Each kv In fields
+            f(kv.Key) = kv.Value
+        Next
+        Return b.Post(url, f)
+    End Function
+
+    Private Shared Function Boxes(page As String) As List(Of String)
+        Return Regex.Matches(page, "name=""(grd\$\w+\$\w+)""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToList()
+    End Function
+
+    <Fact>
+    Public Sub Departments_AddedUnderAParent_PickedFromARoot_AndOnlyEmptyOnesDeleted()
+        Dim b = Admin()
+        Dim top = Dept("Top", "0")
+        Dim sub1 = Dept("Sub", top)
+        Assert.Contains("ReturnDeptsSet(true)", b.PostBack("sys/sysDept.aspx?superDeptId=" & top & "&superDeptName=Top", New Dictionary(Of String, String) From {
+            {"txtNo", "N" & m_tag}, {"txtName", "New" & m_tag}, {"hidSuperId", top}, {"btnOk", "确定"}}))
+        Assert.Equal(top, CStr(m_app.Store("SELECT superId FROM es_dept WHERE name = @p0", "New" & m_tag)))
+
+        Dim picker = b.Get("sys/sysSelectDepts.aspx?rootDeptId=" & top)
+        Assert.Contains("Top" & m_tag, picker)
+        Assert.Contains("New" & m_tag, picker)
+        Assert.Contains("Sub" & m_tag, b.Get("sys/sysSelectUsers.aspx?rootDeptId=" & top))
+
+        Dim msg = b.PostBack("sys/sysShowGrd.aspx?t=dept", New Dictionary(Of String, String) From {
+            {"hidSelIds", sub1 & "," & top}, {"hidIsDel", "1"}, {"btnDelete", "删除"}})
+        Assert.Contains("已删除部门：" & sub1 & "。", msg)
+        Assert.Equal(0L, m_app.Store("SELECT count(*) FROM es_dept WHERE id = @p0", sub1))
+        Assert.Equal(1L, m_app.Store("SELECT count(*) FROM es_dept WHERE id = @p0", top))
+    End Sub
+
+    <Fact>
+    Public Sub DeptAdmin_SavesTheTickedAdministrator()
+        Dim b = Admin()
+        Dim d = Dept("Adm", "0")
+        Dim uid = User(New Browser(m_app), d)
+        m_app.Store("INSERT INTO es_role (name) SELECT 'Dept Admin' WHERE NOT EXISTS (SELECT 1 FROM es_role WHERE name = 'Dept Admin')")
+        m_app.Store("UPDATE es_user SET isDeptAdmin = 1 WHERE id = @p0; INSERT INTO es_userrole (userId, roleId) SELECT @p0, id FROM es_role WHERE name = 'Dept Admin'", uid)
+        Dim url = "sys/sysDeptAdmin.aspx?deptId=" & d & "&deptName=Adm"
+        Dim page = b.Get(url)
+        Dim box = Boxes(page).Last()
+        Assert.Contains("AfterDeptAdmin", PostOn(b, url, page, New Dictionary(Of String, String) From {{box, "on"}, {"btnOk", "确定"}}))
+        Assert.Equal(CLng(uid), m_app.Store("SELECT userId FROM es_deptadmin WHERE deptId = @p0", d))
+    End Sub
+
+    <Fact>
+    Public Sub Users_ListedByDepartment_AndUnlocked()
+        Dim b = Admin()
+        Dim d = Dept("Usr", "0")
+        Dim uid = User(New Browser(m_app), d)
+        Dim login = CStr(m_app.Store("SELECT login FROM es_user WHERE id = @p0", uid))
+        m_app.Store("UPDATE es_user SET locked = 1 WHERE id = @p0", uid)
+        Assert.Contains("Usr" & m_tag, b.Get("sys/sysUsersSet.aspx"))
+        Assert.Contains(login, b.Get("sys/sysSelectUsers.aspx?rootDeptId=" & d))
+        Dim url = "sys/sysShowGrd.aspx?t=user&rootDeptId=" & d
+        Assert.Contains(login, b.Get(url))
+        Assert.Contains("用户已解锁。", b.PostBack(url, New Dictionary(Of String, String) From {{"hidCurruntRow", "0"}, {"btnUnLock", "解锁"}}))
+        Assert.Equal(0L, m_app.Store("SELECT locked FROM es_user WHERE id = @p0", uid))
+    End Sub
+
+    <Fact>
+    Public Sub RoleUsers_SavedWithOk()
+        Dim b = Admin()
+        Dim r = Role("Clerks")
+        Dim u1 = User(New Browser(m_app), "0"), u2 = User(New Browser(m_app), "0")
+        Assert.Contains("Clerks" & m_tag, b.Get("sys/ShowSelectRoles.aspx"))
+        Dim url = "sys/sysRoleUser.aspx?roleId=" & r & "&roleName=Clerks"
+        Dim page = PostOn(b, url, b.Get(url), New Dictionary(Of String, String) From {{"__EVENTTARGET", "refreshSelf"}, {"hidAclUsers", u1 & "," & u2}})
+        Assert.Equal(2, Boxes(page).Count)
+        Assert.Contains("AfterRoleUser", PostOn(b, url, page, New Dictionary(Of String, String) From {
+            {Boxes(page)(1), "on"}, {"hidAclUsers", u1 & "," & u2}, {"btnOk", "确定"}}))
+        Assert.Equal(u2, CStr(m_app.Store("SELECT group_concat(userId) FROM es_userrole WHERE roleId = @p0", r)))
+    End Sub
+
+    <Fact>
+    Public Sub TemplateRights_SavedWithLinkSave_AndDesignersWithOk()
+        Dim b = Admin()
+        Dim rt = "T" & m_tag
+        m_app.Store("INSERT INTO es_rtclass (name, fullName) VALUES (@p0, @p0); INSERT INTO es_rt (id, name, menuPath) VALUES (@p1, @p1, @p0)", "Cls" & m_tag, rt)
+        Dim r = Role("Readers")
+        Assert.Contains("Cls" & m_tag, b.Get("sys/sysTmpSet.aspx"))
+        Assert.Contains(rt, b.Get("sys/frmSelectTmp.aspx"))
+
+        Dim url = "sys/sysTmpAuth.aspx?rtId=" & rt & "&rtName=" & rt
+        Dim row = "角色|Readers" & m_tag & "|0|||True|True|True|False|True|False|False|False|0|False|False|False||||" & r & "|False||||0"
+        b.PostBack(url, New Dictionary(Of String, String) From {{"__EVENTTARGET", "linkSave"}, {"hidData", row}})
+        Assert.Equal("1,1,0,1", CStr(m_app.Store("SELECT c || ',' || u || ',' || d || ',' || r FROM es_tmpacl WHERE rtId = @p0 AND roleId = @p1", rt, r)))
+        Assert.Contains("Readers" & m_tag, b.Get(url))
+
+        url = "sys/sysTmpDesigner.aspx?rtId=" & rt & "&rtName=" & rt
+        Dim page = b.Get(url)
+        Dim f = Boxes(page).Take(4).ToDictionary(Function(n) n, Function(n) "on")
+        f("btnOk") = "确定"
+        Assert.Contains("closeAcl", PostOn(b, url, page, f))
+        Assert.Equal(1L, m_app.Store("SELECT count(*) FROM es_tmpdesigner WHERE rtId = @p0 AND userId = 1 AND dgn <> 0", rt))
+    End Sub
+
+    <Fact>
+    Public Sub OuterLinks_SavedWithTheirRoles_AndShownToThoseRolesOnly()
+        Dim b = Admin()
+        Dim r = Role("Linkers")
+        Dim inRole As New Browser(m_app), other As New Browser(m_app)
+        m_app.Store("INSERT INTO es_userrole (userId, roleId) VALUES (@p0, @p1)", User(inRole, "0"), r)
+        User(other, "0")
+        Dim name = "Link" & m_tag
+        Dim url = "sys/DefinedUrl.aspx?sType=AddRs"
+        Dim page = b.Get(url)
+        Dim f As New Dictionary(Of String, String) From {
+            {"txtUrlName", name}, {"txtUrlPath", "example.com/" & m_tag}, {"cboIsView", "是"}, {"cboIsOpen", "否"},
+            {"hidRoleIds", r}, {"hidRoles", r & "|Linkers"}, {"hidDepts", "|"}, {"grd$ctl01$ctl00", "on"}, {"grd$ctl01$ctl01", "q=1"}, {"btnSave", "保存"}}
+        Assert.Contains("保存成功。", PostOn(b, url, page, f))
+        Assert.Equal("q=1|1", CStr(m_app.Store("SELECT paras FROM es_outerlink WHERE name = @p0", name)))
+        Assert.Contains(name, b.Get("sys/DefinedUrlList.aspx"))
+
+        For Each u In {inRole, other}
+            u.Get("main/frameset.aspx")
+        Next
+        Assert.Contains("example.com/" & m_tag, inRole.Get("main/left_begin.aspx", m_app.BaseUrl & "main/frameset.aspx"))
+        Assert.DoesNotContain("example.com/" & m_tag, other.Get("main/left_begin.aspx", m_app.BaseUrl & "main/frameset.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub NonAdministrator_IsRefusedTheOuterLinks()
+        Dim u As New Browser(m_app)
+        u.SignIn(u.NewAccount(), "p1")
+        Assert.Equal("", u.Get("sys/DefinedUrlList.aspx"))
+        Assert.Equal("", u.Get("sys/DefinedUrl.aspx?sType=AddRs"))
+    End Sub
+End Class
