@@ -222,14 +222,19 @@ Namespace ESSa10
             Return True
         End Function
 
-        ''' <summary>The users that the filter (setFilter) keeps: by manager, role (id or name), department and number.</summary>
+        ''' <summary>
+        ''' The users that the filter (setFilter) keeps: by manager, role (id or name) and department (id, or number),
+        ''' with the departments below it when withSubDept is set. Department 0 is the company: all users.
+        ''' </summary>
         Public Function GetAll() As Boolean
             Dim f As CESType_FilterUser = m_filter
+            Dim dept As Object = f.deptId
+            If Not String.IsNullOrEmpty(f.deptNo) Then dept = If(Store.Scalar("select id from es_dept where no=@p0", f.deptNo), -1)
             Dim w As String = "(@p0 is null or u.mgrId=@p0) and (@p1=0 or u.id in (select userId from es_userrole where roleId=@p1))" &
                 " and (ifnull(@p2,'')='' or u.id in (select ur.userId from es_userrole ur join es_role r on r.id=ur.roleId where r.name=@p2))" &
-                " and (ifnull(@p4,'')='' or d.no=@p4) and (@p3=0 or u.deptId=@p3"
+                " and (@p3=0 or u.deptId=@p3"
             If f.withSubDept <> 0 Then w &= " or u.deptId in (with recursive t(id) as (select @p3 union select s.id from es_dept s join t on s.superId=t.id) select id from t)"
-            Return Fill(w & ")", If(String.IsNullOrEmpty(f.mgrId), Nothing, CObj(Val(f.mgrId))), f.roleId, f.roleName, f.deptId, f.deptNo)
+            Return Fill(w & ")", If(String.IsNullOrEmpty(f.mgrId), Nothing, CObj(Val(f.mgrId))), f.roleId, f.roleName, dept)
         End Function
 
         ''' <summary>The users whose ids ("1,2,...") are given.</summary>

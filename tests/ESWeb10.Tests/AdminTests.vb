@@ -52,20 +52,22 @@ Public Class AdminTests
     Public Sub Departments_AddedUnderAParent_PickedFromARoot_AndOnlyEmptyOnesDeleted()
         Dim b = Admin()
         Dim top = Dept("Top", "0")
-        Dim sub1 = Dept("Sub", top)
-        Assert.Contains("ReturnDeptsSet(true)", b.PostBack("sys/sysDept.aspx?superDeptId=" & top & "&superDeptName=Top", New Dictionary(Of String, String) From {
-            {"txtNo", "N" & m_tag}, {"txtName", "New" & m_tag}, {"hidSuperId", top}, {"btnOk", "确定"}}))
-        Assert.Equal(top, CStr(m_app.Store("SELECT superId FROM es_dept WHERE name = @p0", "New" & m_tag)))
+        Dim mid = Dept("Mid", top)
+        Assert.Contains("ReturnDeptsSet(true)", b.PostBack("sys/sysDept.aspx?superDeptId=" & mid & "&superDeptName=Mid", New Dictionary(Of String, String) From {
+            {"txtNo", "N" & m_tag}, {"txtName", "New" & m_tag}, {"hidSuperId", mid}, {"btnOk", "确定"}}))
+        Dim added = CStr(m_app.Store("SELECT id FROM es_dept WHERE name = @p0 AND superId = @p1", "New" & m_tag, mid))
 
-        Dim picker = b.Get("sys/sysSelectDepts.aspx?rootDeptId=" & top)
-        Assert.Contains("Top" & m_tag, picker)
+        ' A root below the top: the pickers start their trees under the root's parent.
+        Dim picker = b.Get("sys/sysSelectDepts.aspx?rootDeptId=" & mid)
+        Assert.Contains("Mid" & m_tag, picker)
         Assert.Contains("New" & m_tag, picker)
-        Assert.Contains("Sub" & m_tag, b.Get("sys/sysSelectUsers.aspx?rootDeptId=" & top))
+        Assert.DoesNotContain("Top" & m_tag, picker)
+        Assert.Contains("New" & m_tag, b.Get("sys/sysSelectUsers.aspx?rootDeptId=" & mid))
 
         Dim msg = b.PostBack("sys/sysShowGrd.aspx?t=dept", New Dictionary(Of String, String) From {
-            {"hidSelIds", sub1 & "," & top}, {"hidIsDel", "1"}, {"btnDelete", "删除"}})
-        Assert.Contains("已删除部门：" & sub1 & "。", msg)
-        Assert.Equal(0L, m_app.Store("SELECT count(*) FROM es_dept WHERE id = @p0", sub1))
+            {"hidSelIds", added & "," & top}, {"hidIsDel", "1"}, {"btnDelete", "删除"}})
+        Assert.Contains("已删除部门：" & added & "。", msg)
+        Assert.Equal(0L, m_app.Store("SELECT count(*) FROM es_dept WHERE id = @p0", added))
         Assert.Equal(1L, m_app.Store("SELECT count(*) FROM es_dept WHERE id = @p0", top))
     End Sub
 
@@ -92,6 +94,10 @@ Public Class AdminTests
         m_app.Store("UPDATE es_user SET locked = 1 WHERE id = @p0", uid)
         Assert.Contains("Usr" & m_tag, b.Get("sys/sysUsersSet.aspx"))
         Assert.Contains(login, b.Get("sys/sysSelectUsers.aspx?rootDeptId=" & d))
+        Assert.Contains(login, b.Get("sys/frmSelectUserS.aspx?rootDeptId=" & d))
+        Assert.Contains(login, b.Get("sys/frmSelectUserS.aspx"))
+        Assert.Contains("Usr" & m_tag, b.Get("sys/selUser.aspx?Depts=" & d))
+        Assert.Contains("Usr" & m_tag, b.Get("sys/ShowSelectDepts.aspx"))
         Dim url = "sys/sysShowGrd.aspx?t=user&rootDeptId=" & d
         Assert.Contains(login, b.Get(url))
         Assert.Contains("用户已解锁。", b.PostBack(url, New Dictionary(Of String, String) From {{"hidCurruntRow", "0"}, {"btnUnLock", "解锁"}}))
