@@ -1,6 +1,22 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ESWeb10.ESWeb10.sysTmpAuth" %>
 <!DOCTYPE html>
-<html><head><meta charset="utf-8" /><title>模板权限</title><link rel="stylesheet" href="../css/es.css" /></head>
+<html><head><meta charset="utf-8" /><title>模板权限</title><link rel="stylesheet" href="../css/es.css" />
+<script type="text/javascript">
+// Puts the rights table into hidData, a line for each row of its 26 fields, and saves it through linkSave.
+function saveAcl() {
+  var t = document.getElementById('tbAcl'), rows = [];
+  for (var i = 1; t && i < t.rows.length; i++) {
+    var c = t.rows[i].cells, f = [];
+    for (var j = 0; j < c.length; j++) {
+      var k = c[j].getElementsByTagName('input')[0], n = c[j].firstChild;
+      f.push(k && k.type == 'checkbox' ? (k.checked ? 'True' : 'False') : (n && n.nodeType == 3 ? n.nodeValue : ''));
+    }
+    rows.push(f.join('|'));
+  }
+  document.getElementById('hidData').value = rows.join('\n');
+  __doPostBack('linkSave', '');
+}
+</script></head>
 <body><form id="Form1" runat="server">
   <asp:CheckBox ID="chkAll" runat="server" />
   <select id="selFld" runat="server"></select>
@@ -35,7 +51,7 @@
   <input type="button" id="btnAddUser" runat="server" value="加用户" />
   <input type="button" id="btnDelItem" runat="server" value="删除" />
   <input type="button" id="btnAcl" runat="server" value="字段权限" />
-  <input type="button" id="btnSave" runat="server" value="保存" />
+  <input type="button" id="btnSave" runat="server" value="保存" onclick="saveAcl()" />
   <input type="button" id="btnCancel" runat="server" value="取消" />
   <asp:LinkButton ID="linkSave" runat="server" Text="保存" />
   <input type="hidden" id="hidRoleIds" runat="server" />
