@@ -1,29 +1,48 @@
-Imports System.Drawing
 Imports System.Web.UI.WebControls
 
-''' <summary>The grid helpers of the list pages: the user's grid style and the row colours.</summary>
+''' <summary>Grid and tree helpers of the list and administration pages.</summary>
 Partial Public Class publicCls
-    ''' <summary>Applies the grid style: the header's colours, font and height, and the rows' font.</summary>
-    Public Shared Sub DataStyleSet(ByVal g As DataGrid, ByVal s As inc.styleInfo)
-        With g.HeaderStyle
-            If Not String.IsNullOrEmpty(s.thBgColor) Then .BackColor = Color.FromName(s.thBgColor)
-            If Not String.IsNullOrEmpty(s.thbgFontColor) Then .ForeColor = Color.FromName(s.thbgFontColor)
-            If Not String.IsNullOrEmpty(s.thbgFontName) Then .Font.Name = s.thbgFontName
-            If s.thbgFontSize > 0 Then .Font.Size = FontUnit.Point(s.thbgFontSize)
-            If s.theight > 0 Then .Height = Unit.Pixel(s.theight)
-            .Font.Bold = s.setBold = 1
-        End With
-        With g.ItemStyle
-            If Not String.IsNullOrEmpty(s.HbgFontColor) Then .ForeColor = Color.FromName(s.HbgFontColor)
-            If Not String.IsNullOrEmpty(s.HbgFontName) Then .Font.Name = s.HbgFontName
-            If s.HbgFontSize > 0 Then .Font.Size = FontUnit.Point(s.HbgFontSize)
-            If s.Htheight > 0 Then .Height = Unit.Pixel(s.Htheight)
-        End With
+    ''' <summary>Gives the grid's header the colours and font of the user's grid style; unset values leave the grid's own.</summary>
+    Public Shared Sub DataStyleSet(ByVal grid As DataGrid, ByVal style As styleInfo)
+        If Not String.IsNullOrEmpty(style.thBgColor) Then grid.HeaderStyle.BackColor = Drawing.ColorTranslator.FromHtml(style.thBgColor)
+        If Not String.IsNullOrEmpty(style.thbgFontColor) Then grid.HeaderStyle.ForeColor = Drawing.ColorTranslator.FromHtml(style.thbgFontColor)
+        If Not String.IsNullOrEmpty(style.thbgFontName) Then grid.HeaderStyle.Font.Name = style.thbgFontName
+        If style.thbgFontSize > 0 Then grid.HeaderStyle.Font.Size = FontUnit.Point(style.thbgFontSize)
+        grid.HeaderStyle.Font.Bold = style.setBold <> 0
+        If Not String.IsNullOrEmpty(style.HbgColor) Then grid.ItemStyle.BackColor = Drawing.ColorTranslator.FromHtml(style.HbgColor)
+        If Not String.IsNullOrEmpty(style.HbgFontColor) Then grid.ItemStyle.ForeColor = Drawing.ColorTranslator.FromHtml(style.HbgFontColor)
+    End Sub
+
+    ''' <summary>Marks the header of the column that sortExp ("col" or "col DESC") sorts by with an arrow.</summary>
+    Public Shared Sub setGridHeaderText(ByVal grid As DataGrid, ByVal sortExp As String)
+        If String.IsNullOrEmpty(sortExp) Then Return
+        Dim parts As String() = sortExp.Trim.Split(" "c)
+        Dim mark As String = If(parts.Length > 1 AndAlso parts(1).ToUpper = "DESC", " ▼", " ▲")
+        If grid.Controls.Count = 0 Then Return
+        For Each row As Control In grid.Controls(0).Controls
+            Dim item As DataGridItem = TryCast(row, DataGridItem)
+            If item Is Nothing OrElse item.ItemType <> ListItemType.Header Then Continue For
+            For Each cell As TableCell In item.Cells
+                For Each c As Control In cell.Controls
+                    Dim lb As LinkButton = TryCast(c, LinkButton)
+                    If lb IsNot Nothing AndAlso lb.CommandArgument = parts(0) Then lb.Text &= mark
+                Next
+            Next
+        Next
     End Sub
 
     ''' <summary>A row takes overColor under the mouse and outColor after, unless it is the selected row (selColor).</summary>
     Public Shared Sub SetGridBgColorOnMouseover(ByVal item As DataGridItem, ByVal selColor As String, ByVal overColor As String, ByVal outColor As String)
         item.Attributes("onmouseover") = "if(this.style.backgroundColor!='" & selColor & "')this.style.backgroundColor='" & overColor & "'"
         item.Attributes("onmouseout") = "if(this.style.backgroundColor!='" & selColor & "')this.style.backgroundColor='" & outColor & "'"
+    End Sub
+
+    ''' <summary>Expands every node above node, so that it shows.</summary>
+    Public Shared Sub ExpandNodeParantAll(ByVal node As TreeNode)
+        Dim p As TreeNode = node.Parent
+        While p IsNot Nothing
+            p.Expanded = True
+            p = p.Parent
+        End While
     End Sub
 End Class

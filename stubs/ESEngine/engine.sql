@@ -86,3 +86,32 @@ CREATE TABLE es_imq (
   id INTEGER PRIMARY KEY, fromId TEXT NOT NULL DEFAULT '', taskId INTEGER NOT NULL DEFAULT 0, esop INTEGER NOT NULL DEFAULT 0,
   body TEXT NOT NULL DEFAULT '', appId INTEGER NOT NULL DEFAULT 0, userId INTEGER NOT NULL DEFAULT 0, creTime TEXT NOT NULL
 );
+-- Administration: outer departments, organisations, department administrators, template rights and designers,
+-- template folders in a tree, the outer links' descriptions and the departments of their roles.
+ALTER TABLE es_dept ADD COLUMN isOuter INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE es_dept ADD COLUMN isOrg INTEGER NOT NULL DEFAULT 0;
+-- The company itself: the department above the top ones (superId 0).
+INSERT INTO es_dept (id, name, no, superId, isOrg) VALUES (0, 'Company', '_root', -1, 1);
+CREATE TABLE es_deptadmin (deptId INTEGER NOT NULL, userId INTEGER NOT NULL, PRIMARY KEY (deptId, userId));
+ALTER TABLE es_rtclass ADD COLUMN superId INTEGER NOT NULL DEFAULT 0;
+-- authType 0: roleId's users (within deptIds when given), 1: userId.
+CREATE TABLE es_tmpacl (
+  id INTEGER PRIMARY KEY, rtId TEXT NOT NULL, authType INTEGER NOT NULL DEFAULT 0, roleId INTEGER NOT NULL DEFAULT 0,
+  userId INTEGER NOT NULL DEFAULT 0, deptScope INTEGER NOT NULL DEFAULT 0, deptIds TEXT NOT NULL DEFAULT '',
+  deptNames TEXT NOT NULL DEFAULT '', c INTEGER NOT NULL DEFAULT 0, u INTEGER NOT NULL DEFAULT 0, d INTEGER NOT NULL DEFAULT 0,
+  r INTEGER NOT NULL DEFAULT 0, prt INTEGER NOT NULL DEFAULT 0, saveLocal INTEGER NOT NULL DEFAULT 0, export INTEGER NOT NULL DEFAULT 0,
+  readScope TEXT NOT NULL DEFAULT '', partInProc INTEGER NOT NULL DEFAULT 0, fillBySub INTEGER NOT NULL DEFAULT 0,
+  fillBySuper INTEGER NOT NULL DEFAULT 0, fldsEditable TEXT NOT NULL DEFAULT '', fldsHidden TEXT NOT NULL DEFAULT '',
+  selfUpd INTEGER NOT NULL DEFAULT 0, byFlds TEXT NOT NULL DEFAULT '', expSpec TEXT NOT NULL DEFAULT '', expDesc TEXT NOT NULL DEFAULT ''
+);
+CREATE TABLE es_tmpdesigner (rtId TEXT NOT NULL, userId INTEGER NOT NULL, r INTEGER NOT NULL, w INTEGER NOT NULL,
+  map INTEGER NOT NULL, dgn INTEGER NOT NULL, PRIMARY KEY (rtId, userId));
+ALTER TABLE es_outerlink ADD COLUMN descr TEXT NOT NULL DEFAULT '';
+ALTER TABLE es_outerlink ADD COLUMN classId INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE es_outerlink ADD COLUMN className TEXT NOT NULL DEFAULT '';
+ALTER TABLE es_outerlink ADD COLUMN creUid INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE es_outerlink ADD COLUMN creUName TEXT NOT NULL DEFAULT '';
+ALTER TABLE es_outerlink ADD COLUMN creTime TEXT NOT NULL DEFAULT '';
+ALTER TABLE es_outerlinkacl ADD COLUMN roleName TEXT NOT NULL DEFAULT '';
+ALTER TABLE es_outerlinkacl ADD COLUMN deptIds TEXT NOT NULL DEFAULT '';
+ALTER TABLE es_outerlinkacl ADD COLUMN deptNames TEXT NOT NULL DEFAULT '';
