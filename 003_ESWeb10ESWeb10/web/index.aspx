@@ -1,7 +1,12 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ESWeb10.ESWeb10.index" %>
 <!DOCTYPE html>
 <html>
-<head><meta charset="utf-8" /><title><%= HttpUtility.HtmlEncode(m_sTitle) %></title><link rel="stylesheet" href="css/es.css" /></head>
+<head><meta charset="utf-8" /><title><%= HttpUtility.HtmlEncode(m_sTitle) %></title><link rel="stylesheet" href="css/es.css" />
+<script type="text/javascript">
+// Sign-in with a fingerprint: the page sets sFpTemplates and sFpUserIds, and the window matches a press against them.
+function OpenFpWindow() { window.open('ESWeb10/matchFp.aspx', 'matchFp', 'toolbar=0,location=0,status=0,menubar=0,scrollbars=0,resizable=0,width=360,height=240'); }
+</script>
+</head>
 <body class="login">
 <form id="form1" runat="server">
 <asp:Panel ID="Panel1" runat="server" CssClass="box">

@@ -34,7 +34,7 @@ Namespace ESSa10
         Public roleId As Integer
     End Structure
 
-    Public Class ESAgent
+    Partial Public Class ESAgent
         Inherits EngineObject
 
         ''' <summary>A connection state before sign-in: server, port and account set, no session.</summary>
@@ -47,6 +47,8 @@ Namespace ESSa10
         ''' account is refused; an expired password is refused with pwdLost set and the states filled (without a
         ''' session) so that the password can be changed. Once errPwdTimes (the wrong tries the page counted) reaches
         ''' es_home.maxErrPwdTimes (when set), the account is locked. The edition reported is the store's.
+        ''' Fingerprints (ESSa10.Fp.vb): an empty password for an account with templates is answered with
+        ''' esIsNoFingerTemplate and the templates; uidMatchedByFp then signs in the user whose template matched.
         ''' </summary>
         Public Function login(ByVal server As String, ByVal port As Object, ByVal db As String, ByVal uid As String, ByVal pwd As String,
                               ByRef connState As CESType_ConnState, ByRef loginState As CESType_LoginState, ByRef pwdLost As Boolean,
@@ -59,13 +61,14 @@ Namespace ESSa10
                               Optional ByVal uidMatchedByFp As Long = 0, Optional ByVal p24 As String = "") As Boolean
             ClearErr()
             pwdLost = False
-            Dim u As DataRow = Store.Row("select * from es_user where login=@p0", uid)
+            Dim u As DataRow = If(uidMatchedByFp <> 0, FpMatchedUser(uidMatchedByFp, uid), Store.Row("select * from es_user where login=@p0", uid))
             Dim home As DataRow = Store.Row("select * from es_home")
             If u IsNot Nothing AndAlso home("maxErrPwdTimes") > 0 AndAlso errPwdTimes >= home("maxErrPwdTimes") Then
                 Store.Exec("update es_user set locked=1 where id=@p0", u("id"))
                 Return Fail(24607, "Too many wrong passwords: this account is locked.")
             End If
-            If u Is Nothing OrElse Not Store.CheckPwd(pwd, u("pwd")) Then Return Fail(24601, "Wrong user name or password.")
+            If uidMatchedByFp = 0 AndAlso (u Is Nothing OrElse Not Store.CheckPwd(pwd, u("pwd"))) Then Return FpOrFail(uid, pwd, errCode, fpTemplates, fpUserIds)
+            If u Is Nothing Then Return Fail(24601, "Wrong user name or password.")
             If u("locked") <> 0 Then Return Fail(24607, "This account is locked and has no right to use the system.")
 
             connState = Store.NewState(server, CStr(port), db)

@@ -75,3 +75,7 @@ CREATE TABLE es_outerlink (
   classFullName TEXT NOT NULL DEFAULT '', ifShow INTEGER NOT NULL DEFAULT 1, ifOpen INTEGER NOT NULL DEFAULT 0
 );
 CREATE TABLE es_outerlinkacl (linkId INTEGER NOT NULL, roleId INTEGER NOT NULL);
+
+-- Users' fingerprint templates, as the enrolment dialog (002) hands them back: Base64 of the reader library's
+-- template; sndTmp is the backup finger's ('' when none).
+CREATE TABLE es_fptmp (userId INTEGER PRIMARY KEY, mainTmp TEXT NOT NULL, sndTmp TEXT NOT NULL DEFAULT '');
