@@ -55,7 +55,7 @@ Namespace ESCore
     End Structure
 
     ''' <summary>The session manager: connect, the log, the local tables and the end of a session.</summary>
-    Public Class ESM
+    Partial Public Class ESM
         Inherits EngineObject
 
         Private m_localKey As String = ""
@@ -380,7 +380,7 @@ Namespace ESCore
         End Function
     End Class
 
-    Public Class ESxlField
+    Partial Public Class ESxlField
         Public Id As Long
         Public HeadMark As Integer
         Public BaseType As CESEnum_BaseType

@@ -139,5 +139,11 @@ Namespace Global.ESWeb10.Resources
                 Return ResourceManager.GetString("S00643")
             End Get
         End Property
+
+        Public Shared ReadOnly Property S01020 As String
+            Get
+                Return ResourceManager.GetString("S01020")
+            End Get
+        End Property
     End Class
 End Namespace
