@@ -115,3 +115,6 @@ ALTER TABLE es_outerlink ADD COLUMN creTime TEXT NOT NULL DEFAULT '';
 ALTER TABLE es_outerlinkacl ADD COLUMN roleName TEXT NOT NULL DEFAULT '';
 ALTER TABLE es_outerlinkacl ADD COLUMN deptIds TEXT NOT NULL DEFAULT '';
 ALTER TABLE es_outerlinkacl ADD COLUMN deptNames TEXT NOT NULL DEFAULT '';
+-- Users' fingerprint templates, as the enrolment dialog (002) hands them back: Base64 of the reader library's
+-- template; sndTmp is the backup finger's ('' when none).
+CREATE TABLE es_fptmp (userId INTEGER PRIMARY KEY, mainTmp TEXT NOT NULL, sndTmp TEXT NOT NULL DEFAULT '');
