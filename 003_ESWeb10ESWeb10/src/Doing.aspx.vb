@@ -166,7 +166,7 @@ Partial Public Class Appfunc_Doing
     '=======================================================
     Sub setDbGrid()
         Dim iRecordcount As Integer
-        publicCls.getOrderInfo(ViewState("sortdbGrid1"), msOrdByFld, miOrdBy)
+        publicCls.getOrderInfo(txtSortField.Value, msOrdByFld, miOrdBy)
 
         Dim iRecordPerPage As Integer
         iRecordPerPage = thisstyle.pageSize
@@ -286,7 +286,7 @@ Partial Public Class Appfunc_Doing
                 End If
 
                 If .AllowSorting Then
-                    publicCls.setGridHeaderText(g, ViewState("sortdbGrid1"))
+                    publicCls.setGridHeaderText(g, txtSortField.Value)
                 End If
                 .Attributes.Add("style", "border:1px;margin-top: 20px;margin-left: 20px;margin-bottom: 10px;border-top:1px #666 solid;border-right:1px #666 solid;border-left:1px #666 solid")
             End With
@@ -449,10 +449,8 @@ Partial Public Class Appfunc_Doing
             End Try
 
             selectCount = selectCount + 1
-            ' These fixed cells hold the ids here, while the single-row undo finds them through
-            ' thisColIndex.
-            id = dbGrid1.Items(i).Cells(2).Text
-            wi_id = dbGrid1.Items(i).Cells(3).Text
+            id = dbGrid1.Items(i).Cells(thisColIndex.rcId + dbGrid1.Columns.Count).Text
+            wi_id = dbGrid1.Items(i).Cells(thisColIndex.wiId + dbGrid1.Columns.Count).Text
             If em.CheckIn(id, wi_id, Nothing) Then
                 successedNumber = successedNumber + 1
             End If

@@ -21,7 +21,7 @@ Public Class getTreeGrp
             Exit Sub
         End If
 
-        If Request.QueryString("flag") Is Nothing OrElse Request.QueryString("flag") Is Nothing OrElse Request.QueryString("url") Is Nothing Then
+        If Request.QueryString("flag") Is Nothing OrElse Request.QueryString("rtId") Is Nothing OrElse Request.QueryString("url") Is Nothing Then
             Response.Write("<TREENODES/>")
             Exit Sub
         End If

@@ -23,8 +23,7 @@ Public Class Main_todoViews
     Dim miOrdBy As Long = 0
     ''' <summary>
     ''' Number of declared columns in front of the data columns; a field's cell index is its
-    ''' thisColIndex offset plus this value. It starts at 5 on every request and is replaced only
-    ''' when showGrid runs.
+    ''' thisColIndex offset plus this value. Page_Init1 takes it from the grid's declared columns.
     ''' </summary>
     Dim miFixCol As Integer = 5
     Dim miTid As Integer = 0
@@ -170,6 +169,7 @@ Public Class Main_todoViews
     End Sub
 
     Protected Sub Page_Init1(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
+        miFixCol = dbGrid1.Columns.Count
         If ViewState("thisColIndex") IsNot Nothing Then thisColIndex = ViewState("thisColIndex")
     End Sub
 
@@ -328,6 +328,7 @@ Public Class Main_todoViews
         ' record total that showGrid pages by.
         If nHasNext = 0 Then nHasNext = rs.TotalCount
         showGrid(dbGrid1, rs, sCurRepref, nHasNext)
+        adjustMenu()
 
         ' Detail grids in panelMain are dropped on every reload of the main grid, on success and
         ' in cleanGrid alike.
@@ -439,7 +440,7 @@ cleanGrid:
                     setGridHeaderText(g, ViewState("sortdbGrid1"))
                 End If
             End With
-        Catch ex As Xml.XmlException
+        Catch ex As XmlException
             errWindow.errDebug(Me, ex.LineNumber, ex.Message, True)
 
             lblRecordNum.Text = 0
@@ -499,7 +500,7 @@ cleanGrid:
                 ' A row offers an action only when isFirst is "2" or state1 is WFISACTIONED, and
                 ' isFirst "2" wins when both hold. Other rows lose the link in the undo cell, and
                 ' the column is hidden when no row has one.
-                If oTr.Cells(thisColIndex.state1 + miFixCol).Text = ESCommon.CESEnum_wiState1.WFISACTIONED Or oTr.Cells(thisColIndex.isFirst + miFixCol).Text = "2" Then
+                If oTr.Cells(thisColIndex.state1 + miFixCol).Text = CESEnum_wiState1.WFISACTIONED Or oTr.Cells(thisColIndex.isFirst + miFixCol).Text = "2" Then
                     bDo = True
                 End If
                 If Not bDo Then
@@ -509,7 +510,7 @@ cleanGrid:
                         tmpStr = res.S00087
                         DirectCast(oTr.Cells(colHeader.undo).Controls(0), LinkButton).Attributes.Add("onclick", "javascript:return confirm(""" & res.S01039 & """)")
                     Else
-                        If oTr.Cells(thisColIndex.state1 + miFixCol).Text = ESCommon.CESEnum_wiState1.WFISACTIONED Then
+                        If oTr.Cells(thisColIndex.state1 + miFixCol).Text = CESEnum_wiState1.WFISACTIONED Then
                             tmpStr = res.S01038
                             DirectCast(oTr.Cells(colHeader.undo).Controls(0), LinkButton).Attributes.Add("onclick", "javascript:return confirm(""" & res.S01040 & """)")
                         End If
@@ -676,7 +677,7 @@ cleanGrid:
         If ViewState("thisColIndex") IsNot Nothing Then thisColIndex = ViewState("thisColIndex")
         Dim tmpItem As DataGridItem
         tmpItem = e.Item
-        Dim oDes As Xml.XmlElement
+        Dim oDes As XmlElement
         oDes = Session("goOp")
         Dim wiId As String
         ' Cells are found by thisColIndex offset plus miFixCol; a row without a work item ID is
@@ -806,7 +807,7 @@ cleanGrid:
                     ' cell i shows field i - miFixCol. Only columns typed DateTime in showGrid or
                     ' newDetailTable get the date handling; text that merely looks like a date is
                     ' cut like any other string.
-                    If CType(e.Item.DataItem, Object)(i - miFixCol).GetType().ToString.ToLower = "system.datetime" Then
+                    If CType(e.Item.DataItem, Object)(CInt(i - miFixCol)).GetType().ToString.ToLower = "system.datetime" Then
                         ' An OLE Automation date of zero or less is treated as no date and
                         ' blanked. A value at exactly midnight is shown as the short date without
                         ' a time.

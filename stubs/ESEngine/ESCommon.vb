@@ -27,6 +27,8 @@ Namespace ESCommon
         ESDT_int = 2
         ESDT_Double = 3
         ESDT_sString = 4
+        DATA_TYPE_NUMERIC = 3
+        DATA_TYPE_DATETIME = 4
     End Enum
 
     Public Enum CESEnum_BaseType
@@ -41,6 +43,7 @@ Namespace ESCommon
 
     Public Enum CESEnum_OrdType
         OrdType_Asc = 0
+        OrdType_Desc = 1
     End Enum
 
     Public Enum CESEnum_IMesop
@@ -107,7 +110,7 @@ Namespace ESCommon
         Public stopSesIds As String
     End Structure
 
-    Public Interface IRecordset
+    Partial Public Interface IRecordset
         ReadOnly Property EOF As Boolean
         ReadOnly Property FieldCount As Integer
         ReadOnly Property RowCount As Integer
@@ -526,7 +529,7 @@ Namespace ESCommon
     End Class
 
     ''' <summary>IRecordset over the rows a query returned.</summary>
-    Friend Class Recordset
+    Partial Friend Class Recordset
         Implements IRecordset
 
         Private ReadOnly m_t As DataTable

@@ -10,6 +10,13 @@ Namespace ESCore
         CesWiBoth = 0
         wftodo = 1
         CesWiOnly = 1
+        wiState_ALL = 0
+        es_wiTodo = 1
+        es_wiPrepare = 1
+        wiState_done = 2
+        wiWorking = 3
+        WFISRUNNING = 1
+        WFISSUPEND = 1
     End Enum
 
     Public Enum CESEnum_TabStyle
@@ -55,7 +62,7 @@ Namespace ESCore
     End Structure
 
     ''' <summary>The session manager: connect, the log, the local tables and the end of a session.</summary>
-    Public Class ESM
+    Partial Public Class ESM
         Inherits EngineObject
 
         Private m_localKey As String = ""
@@ -80,10 +87,6 @@ Namespace ESCore
             Store.Exec("update es_session set endTime=@p0 where sesId=@p1 and endTime is null", Store.Now(), sesId)
         End Sub
 
-        Public Function CheckIn(ByVal rcId As String, ByVal wiId As String, ByVal p3 As Object, Optional ByVal p4 As Boolean = False) As Boolean
-            Return NotHeld()
-        End Function
-
         Public Function getBenchTmpTable(ByVal rtId As String, ByVal userId As String, ByVal tId As Integer, ByRef tabs As ESxlTables) As Boolean
             Return NotHeld()
         End Function
@@ -94,10 +97,6 @@ Namespace ESCore
         End Function
 
         Public Function CaseDelete(ByVal rcId As String, ByVal rtId As String, ByVal p3 As Object) As Boolean
-            Return NotHeld()
-        End Function
-
-        Public Function Undo(ByVal wiId As String, ByVal p2 As Object, ByVal p3 As Object, ByVal p4 As Boolean, ByVal p5 As String, ByVal p6 As Boolean, ByVal p7 As Object) As Boolean
             Return NotHeld()
         End Function
     End Class
@@ -139,12 +138,13 @@ Namespace ESCore
 
         ''' <summary>
         ''' The user's work items by template and task: Id "rtId/taskId-state", Name the task, path the template,
-        ''' menu the state (1 to do, 2 done), menuPath the template's folder. wiState wftodo gives the to-do ones only.
+        ''' menu the state (1 to do, 2 done), menuPath the template's folder. wiState wftodo gives the to-do ones only,
+        ''' a task id p5 (not 0) that task's only.
         ''' </summary>
         Public Function GetWiTree(ByVal userId As Object, ByVal wiState As CESEnum_wiState, ByVal p3 As Object, ByVal agentId As Object, ByVal p5 As Integer, ByVal filter As String, ByVal p7 As String) As Boolean
             m_items.Clear()
             If Not InSession() Then Return False
-            For Each r As DataRow In Store.Query("select w.rtId, w.wftId, w.wftName, w.state, t.name, t.menuPath, t.hasGrp from es_wi w join es_rt t on t.id=w.rtId where w.userId=@p0 and (@p1=0 or w.state=@p1) group by w.rtId, w.wftId, w.state order by w.state, t.name, w.wftId", Val(userId), CInt(wiState)).Rows
+            For Each r As DataRow In Store.Query("select w.rtId, w.wftId, w.wftName, w.state, t.name, t.menuPath, t.hasGrp from es_wi w join es_rt t on t.id=w.rtId where w.userId=@p0 and (@p1=0 or w.state=@p1) and (@p2=0 or w.wftId=@p2) group by w.rtId, w.wftId, w.state order by w.state, t.name, w.wftId", Val(userId), CInt(wiState), p5).Rows
                 Dim m As New CESType_ESMenuItem
                 m.Id = r("rtId") & "/" & r("wftId") & "-" & r("state")
                 m.Name = r("wftName")
@@ -281,7 +281,7 @@ Namespace ESCore
     End Class
 
     ''' <summary>One template, by id.</summary>
-    Public Class ESTmp
+    Partial Public Class ESTmp
         Inherits EngineObject
 
         Public rtName As String = ""
@@ -396,7 +396,7 @@ Namespace ESCore
         Public ListFill As String
     End Class
 
-    Public Class ESxlTable
+    Partial Public Class ESxlTable
         Inherits EngineObject
 
         Public Id As Integer
@@ -410,7 +410,7 @@ Namespace ESCore
     End Class
 
     ''' <summary>The tables of a template; Item takes a 1-based index or "T" and the table id.</summary>
-    Public Class ESxlTables
+    Partial Public Class ESxlTables
         Inherits EngineList(Of ESxlTable)
 
         Public Function GetAll(ByVal rtId As String, ByVal localDBKey As String, ByVal p3 As Boolean) As Boolean

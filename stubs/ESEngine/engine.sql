@@ -75,3 +75,24 @@ CREATE TABLE es_outerlink (
   classFullName TEXT NOT NULL DEFAULT '', ifShow INTEGER NOT NULL DEFAULT 1, ifOpen INTEGER NOT NULL DEFAULT 0
 );
 CREATE TABLE es_outerlinkacl (linkId INTEGER NOT NULL, roleId INTEGER NOT NULL);
+
+-- Work items, their processes and users' messages (the to-do, done and in-progress lists, the process views).
+-- A work item belongs to a case (rcId) and a process instance (procId); prevWiId is the step that sent it.
+-- state1: 0 normal, 1 taken by its user from a shared task (released back by ReleaseWorkItem), 2 sent back.
+-- isFirst 2: the first step of its process. held 1: its case is checked out (in progress until checked in).
+ALTER TABLE es_wi ADD COLUMN rcId TEXT NOT NULL DEFAULT '';
+ALTER TABLE es_wi ADD COLUMN procId INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE es_wi ADD COLUMN prevWiId INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE es_wi ADD COLUMN creBy INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE es_wi ADD COLUMN creDate TEXT;
+ALTER TABLE es_wi ADD COLUMN wiDesc TEXT NOT NULL DEFAULT '';
+ALTER TABLE es_wi ADD COLUMN dlDate TEXT;
+ALTER TABLE es_wi ADD COLUMN comDate TEXT;
+ALTER TABLE es_wi ADD COLUMN comBy INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE es_wi ADD COLUMN state1 INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE es_wi ADD COLUMN isFirst INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE es_wi ADD COLUMN held INTEGER NOT NULL DEFAULT 0;
+CREATE TABLE es_proc (id INTEGER PRIMARY KEY, rtId TEXT NOT NULL, rcId TEXT NOT NULL DEFAULT '', name TEXT NOT NULL DEFAULT '', creBy INTEGER NOT NULL DEFAULT 0, creDate TEXT NOT NULL);
+CREATE TABLE es_msg (id INTEGER PRIMARY KEY, userId INTEGER NOT NULL, fromName TEXT NOT NULL DEFAULT '', body TEXT NOT NULL, sendTime TEXT NOT NULL);
+-- Templates that the download tree (ShowRt) offers.
+ALTER TABLE es_rt ADD COLUMN canDownLoad INTEGER NOT NULL DEFAULT 1;

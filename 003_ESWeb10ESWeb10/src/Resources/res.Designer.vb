@@ -139,5 +139,161 @@ Namespace Global.ESWeb10.Resources
                 Return ResourceManager.GetString("S00643")
             End Get
         End Property
+
+        Public Shared ReadOnly Property S00003 As String
+            Get
+                Return ResourceManager.GetString("S00003")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00046 As String
+            Get
+                Return ResourceManager.GetString("S00046")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00047 As String
+            Get
+                Return ResourceManager.GetString("S00047")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00086 As String
+            Get
+                Return ResourceManager.GetString("S00086")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00087 As String
+            Get
+                Return ResourceManager.GetString("S00087")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00089 As String
+            Get
+                Return ResourceManager.GetString("S00089")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00147 As String
+            Get
+                Return ResourceManager.GetString("S00147")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00186 As String
+            Get
+                Return ResourceManager.GetString("S00186")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00187 As String
+            Get
+                Return ResourceManager.GetString("S00187")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00188 As String
+            Get
+                Return ResourceManager.GetString("S00188")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00213 As String
+            Get
+                Return ResourceManager.GetString("S00213")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00272 As String
+            Get
+                Return ResourceManager.GetString("S00272")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00274 As String
+            Get
+                Return ResourceManager.GetString("S00274")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00304 As String
+            Get
+                Return ResourceManager.GetString("S00304")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00305 As String
+            Get
+                Return ResourceManager.GetString("S00305")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00306 As String
+            Get
+                Return ResourceManager.GetString("S00306")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00307 As String
+            Get
+                Return ResourceManager.GetString("S00307")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00311 As String
+            Get
+                Return ResourceManager.GetString("S00311")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00348 As String
+            Get
+                Return ResourceManager.GetString("S00348")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00644 As String
+            Get
+                Return ResourceManager.GetString("S00644")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S01038 As String
+            Get
+                Return ResourceManager.GetString("S01038")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S01039 As String
+            Get
+                Return ResourceManager.GetString("S01039")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S01040 As String
+            Get
+                Return ResourceManager.GetString("S01040")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S01041 As String
+            Get
+                Return ResourceManager.GetString("S01041")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S24576 As String
+            Get
+                Return ResourceManager.GetString("S24576")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S24577 As String
+            Get
+                Return ResourceManager.GetString("S24577")
+            End Get
+        End Property
     End Class
 End Namespace

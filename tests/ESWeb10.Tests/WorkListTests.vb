@@ -1,0 +1,206 @@
+''' <summary>
+''' The work item pages: to do, done, in progress, the done list's condition, messages, notices and the process views.
+''' The set-up makes two users, a template both may use, a process and its work items in the store.
+''' </summary>
+<Collection("web")>
+Public Class WorkListTests
+    Private ReadOnly m_app As WebApp
+    Private ReadOnly m_a, m_b As Browser
+    Private ReadOnly m_aId, m_bId, m_proc As Long
+    Private ReadOnly m_rt As String = "rt" & Guid.NewGuid().ToString("N").Substring(0, 8)
+
+    Public Sub New(app As WebApp)
+        m_app = app
+        m_a = New Browser(app)
+        m_b = New Browser(app)
+        m_aId = SignIn(m_a)
+        m_bId = SignIn(m_b)
+        app.Store("INSERT INTO es_rt (id, name, menuPath) VALUES (@p0, 'Expense ' || @p0, 'Finance')", m_rt)
+        app.Store("INSERT INTO es_rtacl (rtId, userId, itmType) VALUES (@p0, @p1, 'TRW'), (@p0, @p2, 'TRW')", m_rt, m_aId, m_bId)
+        app.Store("INSERT INTO es_proc (rtId, rcId, name, creBy, creDate) VALUES (@p0, 'rc-' || @p0, 'Claim ' || @p0, @p1, datetime('now', 'localtime'))", m_rt, m_aId)
+        m_proc = app.Store("SELECT id FROM es_proc WHERE rtId = @p0", m_rt)
+    End Sub
+
+    Private Function SignIn(b As Browser) As Long
+        Dim login = b.NewAccount()
+        b.SignIn(login, "p1")
+        b.Get("main/frameset.aspx")
+        Return m_app.Store("SELECT id FROM es_user WHERE login = @p0", login)
+    End Function
+
+    ''' <summary>A work item of the set-up's process; state 1 to do, 2 done (today).</summary>
+    Private Function Wi(desc As String, userId As Long, state As Integer, Optional state1 As Integer = 0, Optional isFirst As Integer = 0,
+                        Optional held As Integer = 0, Optional prev As Long = 0, Optional task As Integer = 1) As Long
+        m_app.Store("INSERT INTO es_wi (rtId, wftId, wftName, userId, state, rcId, procId, prevWiId, creBy, creDate, wiDesc, comDate, state1, isFirst, held) " &
+                           "VALUES (@p0, @p1, 'Step ' || @p1, @p2, @p3, 'rc-' || @p0, @p4, @p5, @p6, datetime('now', 'localtime'), @p7, " &
+                           "CASE WHEN @p3 = 2 THEN datetime('now', 'localtime') END, @p8, @p9, @p10)",
+                           m_rt, task, userId, state, m_proc, prev, m_aId, desc, state1, isFirst, held)
+        Return m_app.Store("SELECT id FROM es_wi WHERE wiDesc = @p0", desc)
+    End Function
+
+    ''' <summary>The postback target of the link named text in the grid row that shows rowText.</summary>
+    Private Shared Function Target(html As String, rowText As String, text As String) As String
+        For Each row As Match In Regex.Matches(html, "<tr[^>]*>.*?</tr>", RegexOptions.Singleline)
+            If Not row.Value.Contains(rowText) Then Continue For
+            Dim m = Regex.Match(row.Value, "__doPostBack\((?:'|&#39;)([^'&]+)(?:'|&#39;)[^>]*>" & text & "<")
+            If m.Success Then Return m.Groups(1).Value
+        Next
+        Throw New Xunit.Sdk.XunitException("no link " & text & " in the row of " & rowText & ": " & html)
+    End Function
+
+    Private Shared Function Click(b As Browser, url As String, rowText As String, text As String) As String
+        Dim html = b.Get(url)
+        Dim f = Browser.HiddenFields(html)
+        f("__EVENTTARGET") = Target(html, rowText, text)
+        f("__EVENTARGUMENT") = ""
+        Return b.Post(url, f)
+    End Function
+
+    Private Function Field(sql As String, id As Long) As Object
+        Return m_app.Store(sql, id)
+    End Function
+
+    <Fact>
+    Public Sub TodoList_ShowsTheUsersOwnItems()
+        Wi("mine " & m_rt, m_aId, 1)
+        Wi("theirs " & m_rt, m_bId, 1)
+        Wi("done " & m_rt, m_aId, 2)
+        Dim page = m_a.Get("main/todolist.aspx")
+        Assert.Contains("mine " & m_rt, page)
+        Assert.DoesNotContain("theirs " & m_rt, page)
+        Assert.DoesNotContain("done " & m_rt, page)
+        Assert.Contains("theirs " & m_rt, m_b.Get("main/todolist.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub TodoList_ReleasesATakenItem_AndDeletesAFirstStep()
+        Dim taken = Wi("taken " & m_rt, m_aId, 1, state1:=1)
+        Dim first = Wi("first " & m_rt, m_aId, 1, isFirst:=2)
+        Dim plain = Wi("plain " & m_rt, m_aId, 1)
+        Assert.Contains("释放成功。", Click(m_a, "main/todolist.aspx", "taken " & m_rt, "释放"))
+        Assert.Equal(0L, Field("SELECT state1 FROM es_wi WHERE id = @p0", taken))
+        Click(m_a, "main/todolist.aspx", "first " & m_rt, "删除")
+        Assert.Null(Field("SELECT id FROM es_wi WHERE id = @p0", first))
+        Assert.NotNull(Field("SELECT id FROM es_wi WHERE id = @p0", plain))
+    End Sub
+
+    <Fact>
+    Public Sub TodoList_OpenCommandOpensTheCaseReadOnly()
+        Dim w = Wi("open " & m_rt, m_aId, 1)
+        Dim page = Click(m_a, "main/todolist.aspx", "open " & m_rt, "查看")
+        Assert.Contains("window.open('../Appfunc/main.aspx?repref=&rcId=rc-" & m_rt, page)
+    End Sub
+
+    <Fact>
+    Public Sub TodoList_SortsByAColumn()
+        Wi("b-" & m_rt, m_aId, 1)
+        Wi("a-" & m_rt, m_aId, 1)
+        Dim html = m_a.Get("main/todolist.aspx")
+        Dim f = Browser.HiddenFields(html)
+        f("__EVENTTARGET") = Regex.Match(html, "__doPostBack\((?:'|&#39;)([^'&]+)(?:'|&#39;)[^>]*>工作说明<").Groups(1).Value
+        f("__EVENTARGUMENT") = ""
+        Dim page = m_a.Post("main/todolist.aspx", f)
+        Assert.True(page.IndexOf("a-" & m_rt) < page.IndexOf("b-" & m_rt))
+    End Sub
+
+    <Fact>
+    Public Sub HaveDone_WithdrawsAnItemWhoseNextStepIsOpen_NotOneWhoseNextStepIsDone()
+        Dim done = Wi("sent " & m_rt, m_aId, 2)
+        Dim nextOpen = Wi("next " & m_rt, m_bId, 1, prev:=done)
+        Dim done2 = Wi("sent2 " & m_rt, m_aId, 2)
+        Wi("next2 " & m_rt, m_bId, 2, prev:=done2)
+        Dim page = m_a.Get("Appfunc/havedone.aspx")
+        Assert.Contains("sent " & m_rt, page)
+        Click(m_a, "Appfunc/havedone.aspx", "sent " & m_rt, "撤回")
+        Assert.Equal(1L, Field("SELECT state FROM es_wi WHERE id = @p0", done))
+        Assert.Null(Field("SELECT id FROM es_wi WHERE id = @p0", nextOpen))
+        Assert.Contains("本工作项目下一步已处理，不能撤回。", Click(m_a, "Appfunc/havedone.aspx", "sent2 " & m_rt, "撤回"))
+        Assert.Equal(2L, Field("SELECT state FROM es_wi WHERE id = @p0", done2))
+    End Sub
+
+    <Fact>
+    Public Sub DoWiCond_DateRangeFiltersTheDoneList()
+        Wi("today " & m_rt, m_aId, 2)
+        Dim past = Date.Today.AddDays(-10).ToString("yyyy-MM-dd"), yesterday = Date.Today.AddDays(-1).ToString("yyyy-MM-dd")
+        Dim page = m_a.PostBack("Appfunc/DoWiCond.aspx", New Dictionary(Of String, String) From {
+            {"cond", "rboCond"}, {"txtStartDate", past}, {"txtEndDate", yesterday}, {"btnQry", "查询"}})
+        Assert.DoesNotContain("today " & m_rt, page)
+        Assert.Contains("value=""" & past & """", m_a.Get("Appfunc/DoWiCond.aspx"))
+        page = m_a.PostBack("Appfunc/DoWiCond.aspx", New Dictionary(Of String, String) From {{"cond", "rboAll"}, {"btnQry", "查询"}})
+        Assert.Contains("today " & m_rt, page)
+    End Sub
+
+    <Fact>
+    Public Sub Doing_ListsHeldCases_AndChecksOneIn()
+        Dim held = Wi("held " & m_rt, m_aId, 1, held:=1)
+        Wi("free " & m_rt, m_aId, 1)
+        Dim page = m_a.Get("Appfunc/Doing.aspx")
+        Assert.Contains("held " & m_rt, page)
+        Assert.DoesNotContain("free " & m_rt, page)
+        Assert.Contains("已回退检出。", Click(m_a, "Appfunc/Doing.aspx", "held " & m_rt, "回退检出"))
+        Assert.Equal(0L, Field("SELECT held FROM es_wi WHERE id = @p0", held))
+    End Sub
+
+    <Fact>
+    Public Sub Doing_SortIsKeptInTheHiddenField()
+        Wi("b-" & m_rt, m_aId, 1, held:=1)
+        Wi("a-" & m_rt, m_aId, 1, held:=1)
+        Dim html = m_a.Get("Appfunc/Doing.aspx")
+        Dim f = Browser.HiddenFields(html)
+        f("__EVENTTARGET") = Regex.Match(html, "__doPostBack\((?:'|&#39;)([^'&]+)(?:'|&#39;)[^>]*>工作说明<").Groups(1).Value
+        f("__EVENTARGUMENT") = ""
+        Dim page = m_a.Post("Appfunc/Doing.aspx", f)
+        Assert.True(page.IndexOf("a-" & m_rt) < page.IndexOf("b-" & m_rt))
+        Assert.Contains("工作说明 asc", page)
+    End Sub
+
+    <Fact>
+    Public Sub CurrentMsg_PopsTheNewMessages()
+        m_a.Get("Appfunc/currentMsg.aspx")
+        Threading.Thread.Sleep(11000)
+        m_app.Store("INSERT INTO es_msg (userId, fromName, body, sendTime) VALUES (@p0, 'Boss', 'See me', datetime('now', 'localtime'))", m_aId)
+        Dim page = m_a.Get("Appfunc/currentMsg.aspx")
+        Assert.Contains("popmsg(""您有1条新消息"",""Boss:&nbsp;See&nbsp;me"")", page)
+    End Sub
+
+    <Fact>
+    Public Sub NoticeList_ShowsPublishedNotices()
+        m_app.Store("INSERT INTO es_notice (rcId, title, creTime, state) VALUES ('n1', @p0, datetime('now'), 1)", "Notice " & m_rt)
+        Assert.Contains("Notice " & m_rt, New Browser(m_app).Get("Appfunc/noticeList.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub ProcessViews_ScheduleTreesAndTemplates()
+        Dim first = Wi("s1 " & m_rt, m_aId, 2)
+        Wi("s2 " & m_rt, m_bId, 1, prev:=first, task:=2)
+        Dim json = m_a.Get("Appfunc/procStateTree1.aspx?wiId=" & first)
+        Assert.Contains("""name"":""Claim " & m_rt & """", json)
+        Assert.Contains("""wftName"":""Step 2""", json)
+        Assert.Equal("", m_a.Get("Appfunc/procStateTree1.aspx?wiId=999999"))
+        Assert.Equal("", m_a.Get("Appfunc/procStateTree1.aspx"))
+        Assert.Contains("procStateTree1.aspx?wiId=", m_a.Get("Appfunc/srcTree.aspx?wiId=" & first))
+
+        Assert.Contains("NavigateUrl=""../main/todolist.aspx?tid1=2&amp;repref=" & m_rt & """", m_b.Get("Appfunc/getTreeWi.aspx?t=notGrp"))
+        Dim prop = m_b.Post("Appfunc/getTreeProp.aspx", New Dictionary(Of String, String) From {{"tid", "2"}}, xhId:="7")
+        Assert.Contains("""url"":""../main/todolist.aspx?tid1=2&repref=" & m_rt & """", prop)
+        Assert.Equal("7", m_b.LastHeaders.GetValues("xh-id").First())
+        Assert.Contains("""text"":""empty""", m_b.Post("Appfunc/getTreeProp.aspx", New Dictionary(Of String, String) From {{"tid", "99"}}, xhId:="8"))
+
+        Assert.Equal("<TREENODES/>", m_a.Get("Appfunc/GetTreeGrp.aspx?flag=0&url=x"))
+        Assert.Equal("<TREENODES/>", m_a.Get("Appfunc/GetTreeGrp.aspx?flag=1&rtId=" & m_rt & "&url=x"))
+
+        Dim rt = m_a.Get("Appfunc/ShowRt.aspx?sTid=" & m_rt)
+        Assert.Contains("Expense " & m_rt, rt)
+        Assert.Contains("value=""Expense " & m_rt & """", rt)
+    End Sub
+
+    <Fact>
+    Public Sub Pages_WithoutASession_SayTheSessionHasEnded()
+        Dim b As New Browser(m_app)
+        For Each url In {"main/todolist.aspx", "Appfunc/havedone.aspx", "Appfunc/doing.aspx", "Appfunc/ShowRt.aspx"}
+            Assert.Contains("会话已结束，请重新登录。", b.Get(url))
+        Next
+        Assert.Equal("<TREENODES/>", b.Get("Appfunc/getTreeWi.aspx"))
+        Assert.Contains("isOk:false", b.Post("Appfunc/getTreeProp.aspx", New Dictionary(Of String, String) From {{"tid", "1"}}, xhId:="1").Replace("""", ""))
+    End Sub
+End Class
