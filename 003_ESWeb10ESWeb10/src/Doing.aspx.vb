@@ -437,6 +437,7 @@ Partial Public Class Appfunc_Doing
         ' One connection serves every selected row.
         Dim em As ESCore.ESM = New ESCore.ESMClass
         em.connect(thisConn.m_state, "", 1)
+        If Not ViewState("thisColIndex") Is Nothing Then thisColIndex = ViewState("thisColIndex")
         For i = 0 To dbGrid1.Items.Count - 1
             Try
                 '取得每行 回退

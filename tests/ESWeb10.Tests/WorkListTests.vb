@@ -104,6 +104,23 @@ Public Class WorkListTests
     End Sub
 
     <Fact>
+    Public Sub TodoList_PagesByTheGridStylesPageSize()
+        For i = 1 To 21
+            Wi(i.ToString("00") & "-" & m_rt, m_aId, 1)
+        Next
+        Dim html = m_a.Get("main/todolist.aspx")
+        Assert.Contains("20-" & m_rt, html)
+        Assert.DoesNotContain("21-" & m_rt, html)
+        Assert.Contains("<span id=""lblPageNum"">2</span>", html)
+        Dim f = Browser.HiddenFields(html)
+        f("__EVENTTARGET") = "btnNext"
+        f("__EVENTARGUMENT") = ""
+        html = m_a.Post("main/todolist.aspx", f)
+        Assert.Contains("21-" & m_rt, html)
+        Assert.DoesNotContain("20-" & m_rt, html)
+    End Sub
+
+    <Fact>
     Public Sub HaveDone_WithdrawsAnItemWhoseNextStepIsOpen_NotOneWhoseNextStepIsDone()
         Dim done = Wi("sent " & m_rt, m_aId, 2)
         Dim nextOpen = Wi("next " & m_rt, m_bId, 1, prev:=done)
@@ -116,6 +133,15 @@ Public Class WorkListTests
         Assert.Null(Field("SELECT id FROM es_wi WHERE id = @p0", nextOpen))
         Assert.Contains("本工作项目下一步已处理，不能撤回。", Click(m_a, "Appfunc/havedone.aspx", "sent2 " & m_rt, "撤回"))
         Assert.Equal(2L, Field("SELECT state FROM es_wi WHERE id = @p0", done2))
+    End Sub
+
+    <Fact>
+    Public Sub HaveDone_DeletesADoneFirstStepWithItsProcess()
+        Dim first = Wi("start " & m_rt, m_aId, 2, isFirst:=2)
+        Wi("then " & m_rt, m_bId, 1, prev:=first)
+        Assert.Contains("操作成功。", Click(m_a, "Appfunc/havedone.aspx", "start " & m_rt, "删除"))
+        Assert.Equal(0L, m_app.Store("SELECT count(*) FROM es_wi WHERE procId = @p0", m_proc))
+        Assert.Null(m_app.Store("SELECT id FROM es_proc WHERE id = @p0", m_proc))
     End Sub
 
     <Fact>
@@ -139,6 +165,35 @@ Public Class WorkListTests
         Assert.DoesNotContain("free " & m_rt, page)
         Assert.Contains("已回退检出。", Click(m_a, "Appfunc/Doing.aspx", "held " & m_rt, "回退检出"))
         Assert.Equal(0L, Field("SELECT held FROM es_wi WHERE id = @p0", held))
+    End Sub
+
+    <Fact>
+    Public Sub Doing_RollsBackTheCheckedRows()
+        Dim held1 = Wi("h1 " & m_rt, m_aId, 1, held:=1)
+        Dim held2 = Wi("h2 " & m_rt, m_aId, 1, held:=1)
+        Dim html = m_a.Get("Appfunc/Doing.aspx")
+        Dim f = Browser.HiddenFields(html)
+        f("__EVENTTARGET") = "btnRollBack"
+        f("__EVENTARGUMENT") = ""
+        f(Regex.Match(html, "name=""([^""]+\$chk)""").Groups(1).Value) = "on" ' the first row's check box
+        Assert.Contains("选中1项，成功回退检出1项。", m_a.Post("Appfunc/Doing.aspx", f))
+        Assert.Equal(0L, Field("SELECT held FROM es_wi WHERE id = @p0", held1))
+        Assert.Equal(1L, Field("SELECT held FROM es_wi WHERE id = @p0", held2))
+    End Sub
+
+    <Fact>
+    Public Sub Commands_OnAnItemThatIsGone_ShowTheEnginesMessage()
+        Dim held = Wi("gone-h " & m_rt, m_aId, 1, held:=1)
+        Dim done = Wi("gone-d " & m_rt, m_aId, 2)
+        For Each c In {New With {.url = "Appfunc/Doing.aspx", .row = "gone-h ", .link = "回退检出", .id = held, .msg = "The case is not checked out"},
+                       New With {.url = "Appfunc/havedone.aspx", .row = "gone-d ", .link = "撤回", .id = done, .msg = "No such work item"}}
+            Dim html = m_a.Get(c.url)
+            Dim f = Browser.HiddenFields(html)
+            f("__EVENTTARGET") = Target(html, c.row & m_rt, c.link)
+            f("__EVENTARGUMENT") = ""
+            m_app.Store("DELETE FROM es_wi WHERE id = @p0", c.id)
+            Assert.Contains(c.msg, m_a.Post(c.url, f))
+        Next
     End Sub
 
     <Fact>
