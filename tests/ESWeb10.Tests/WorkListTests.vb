@@ -77,7 +77,7 @@ Public Class WorkListTests
         Dim taken = Wi("taken " & m_rt, m_aId, 1, state1:=1)
         Dim first = Wi("first " & m_rt, m_aId, 1, isFirst:=2)
         Dim plain = Wi("plain " & m_rt, m_aId, 1)
-        Assert.Contains("释放成功。", Click(m_a, "main/todolist.aspx", "taken " & m_rt, "释放"))
+        Assert.Contains("MsgBox space(5) & ""释放工作项目""", Click(m_a, "main/todolist.aspx", "taken " & m_rt, "释放"))
         Assert.Equal(0L, Field("SELECT state1 FROM es_wi WHERE id = @p0", taken))
         Click(m_a, "main/todolist.aspx", "first " & m_rt, "删除")
         Assert.Null(Field("SELECT id FROM es_wi WHERE id = @p0", first))
