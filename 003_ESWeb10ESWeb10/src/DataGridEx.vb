@@ -5,7 +5,9 @@ Imports System.Web.UI.WebControls
 ''' what SaveViewState gave) a second time as a list of columns, so a grid whose width or spacing the code set
 ''' fails on postback. This grid keeps that style state apart and gives it back after the rest. Mono's DataGrid
 ''' also empties itself when bound with no data source (as Page.DataBind does on postback) but keeps its Items:
-''' this grid keeps the rows it shows then.
+''' this grid keeps the rows it shows then. Mono also numbers the cells' buttons in the order their ids are first
+''' asked for, which differs between a page and its postback, so a row's command would reach another column's
+''' button: here each cell's control is named after its column.
 ''' </summary>
 Public Class DataGridEx
     Inherits DataGrid
@@ -22,6 +24,15 @@ Public Class DataGridEx
         s(9) = Nothing
         Return New Pair(s, style)
     End Function
+
+    Protected Overrides Sub OnItemCreated(ByVal e As DataGridItemEventArgs)
+        For c As Integer = 0 To e.Item.Cells.Count - 1
+            For Each k As Control In e.Item.Cells(c).Controls
+                If k.ID Is Nothing AndAlso Not TypeOf k Is LiteralControl Then k.ID = "c" & c
+            Next
+        Next
+        MyBase.OnItemCreated(e)
+    End Sub
 
     Protected Overrides Sub LoadViewState(ByVal savedState As Object)
         Dim p As Pair = TryCast(savedState, Pair)

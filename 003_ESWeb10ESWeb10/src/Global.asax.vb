@@ -15,9 +15,15 @@ Public Class Global_asax
         Dim style As New inc.styleInfo
         style.pageSize = Application("pageSize")
         style.thBgColor = Application("thBgColor")
-        style.thselBgColor = GetSettings("thselBgColor", "#FFE6A0")
+        style.thbgFontColor = "Black"
+        style.thbgFontSize = 12
+        style.HbgColor = "White"
+        style.HbgFontColor = "Black"
+        style.HbgFontSize = 12
+        style.thselBgColor = GetSettings("thselBgColor", "#FFFFCC")
         style.thoverColor = GetSettings("thoverColor", "#EEF3FB")
-        style.thoutColor = GetSettings("thoutColor", "#FFFFFF")
+        style.thoutColor = GetSettings("thoutColor", "White")
+        style.setHWeight = 1
         Session("GridStyleStructure") = style
     End Sub
 End Class

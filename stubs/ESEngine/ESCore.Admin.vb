@@ -147,6 +147,7 @@ Namespace ESCore
                 t.conn(m_state)
                 t.rtId = x("id") : t.rtName = x("name") : t.ClassFullName = x("menuPath")
                 t.className = t.ClassFullName.Split(","c).Last()
+                t.Prop.canDownLoad = x("canDownLoad")
                 m_items.Add(t)
             Next
             Return True
