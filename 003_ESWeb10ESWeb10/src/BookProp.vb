@@ -9,4 +9,29 @@ Public Class BookProp
     Public Property WiId As String
     Public Property kk As String
     Public Property IsReadOnly As Boolean
+    ''' <summary>A case not saved yet (it has no RcId).</summary>
+    Public Property IsNew As Boolean
+    ''' <summary>Opened to be kept as a temporary work item.</summary>
+    Public Property isTemp As Boolean
+    ''' <summary>The work item's process instance and task (id and name), when the book is a work item's step.</summary>
+    Public Property piId As String = ""
+    Public Property wftId As String = ""
+    Public Property wftName As String = ""
+    Public Property bWiIsReadOnly As Boolean
+    Public Property bSaveRetData As Boolean
+    Public Property bLogoutAfterCommit As Boolean
+    Public Property canPrintCase As Boolean
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal isReadOnly As Boolean, ByVal rtId As String, ByVal rcId As String, ByVal wiId As String, ByVal isTemp As Boolean)
+        Me.IsReadOnly = isReadOnly
+        Me.RtId = rtId
+        Me.RcId = rcId
+        Me.WiId = wiId
+        Me.isTemp = isTemp
+        Me.IsNew = String.IsNullOrEmpty(rcId)
+        kk = Guid.NewGuid().ToString("N")
+    End Sub
 End Class

@@ -4,7 +4,7 @@ Imports System.Runtime.InteropServices
 ''' General helpers of the web pages: releasing engine objects, message texts with {0}
 ''' placeholders, delimited lists, cell properties and the chart folder.
 ''' </summary>
-Public Class PubWeb
+Partial Public Class PubWeb
     ''' <summary>Releases an engine object: a COM object is released, a disposable one disposed.</summary>
     Public Shared Sub ReleaseComObject(ByVal obj As Object)
         If obj Is Nothing Then Return

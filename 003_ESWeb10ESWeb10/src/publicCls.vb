@@ -3,7 +3,7 @@ Imports System.Web.UI.HtmlControls
 ''' <summary>
 ''' Page helpers of the sign-in and navigation pages.
 ''' </summary>
-Public Class publicCls
+Partial Public Class publicCls
     ''' <summary>After sign-in, sends the browser back to the page named by ReturnUrl, when the request names one.</summary>
     Public Shared Sub ReturnStr(ByRef thisConn As connInfo, ByVal page As Page)
         Dim sUrl As String = page.Request.QueryString("ReturnUrl")

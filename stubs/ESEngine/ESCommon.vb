@@ -310,7 +310,7 @@ Namespace ESCommon
             End Using
         End Sub
 
-        Private Shared Function Command(ByVal c As SqliteConnection, ByVal sql As String, ByVal args As Object()) As SqliteCommand
+        Friend Shared Function Command(ByVal c As SqliteConnection, ByVal sql As String, ByVal args As Object()) As SqliteCommand
             Dim cmd As SqliteCommand = c.CreateCommand()
             cmd.CommandText = sql
             For i As Integer = 0 To args.Length - 1

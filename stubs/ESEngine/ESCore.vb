@@ -14,6 +14,7 @@ Namespace ESCore
 
     Public Enum CESEnum_TabStyle
         ESTS_1 = 1
+        ESTS_N = 2
         ESTS_X = 3
         ES_RANK_GSN = 3
     End Enum
@@ -55,7 +56,7 @@ Namespace ESCore
     End Structure
 
     ''' <summary>The session manager: connect, the log, the local tables and the end of a session.</summary>
-    Public Class ESM
+    Partial Public Class ESM
         Inherits EngineObject
 
         Private m_localKey As String = ""
@@ -79,10 +80,6 @@ Namespace ESCore
         Public Sub TerminateSession(ByVal sesId As String)
             Store.Exec("update es_session set endTime=@p0 where sesId=@p1 and endTime is null", Store.Now(), sesId)
         End Sub
-
-        Public Function CheckIn(ByVal rcId As String, ByVal wiId As String, ByVal p3 As Object, Optional ByVal p4 As Boolean = False) As Boolean
-            Return NotHeld()
-        End Function
 
         Public Function getBenchTmpTable(ByVal rtId As String, ByVal userId As String, ByVal tId As Integer, ByRef tabs As ESxlTables) As Boolean
             Return NotHeld()
@@ -281,7 +278,7 @@ Namespace ESCore
     End Class
 
     ''' <summary>One template, by id.</summary>
-    Public Class ESTmp
+    Partial Public Class ESTmp
         Inherits EngineObject
 
         Public rtName As String = ""
@@ -290,11 +287,12 @@ Namespace ESCore
             MyBase.conn(state)
         End Sub
 
-        Public Function GetOne(ByVal rtId As String, ByVal p2 As Integer) As Boolean
+        Public Function GetOne(ByVal rtId As String, Optional ByVal p2 As Integer = 1) As Boolean
             ClearErr()
             Dim v As Object = Store.Scalar("select name from es_rt where id=@p0", rtId)
             If v Is Nothing Then Return Fail(24630, "No such template: " & rtId)
             rtName = v
+            LoadProp(rtId)
             Return True
         End Function
     End Class
@@ -333,7 +331,7 @@ Namespace ESCore
         End Sub
     End Class
 
-    Public Class ESRepCase
+    Partial Public Class ESRepCase
         Inherits EngineObject
 
         Public Sub connect(ByVal state As CESType_ConnState)
@@ -380,7 +378,7 @@ Namespace ESCore
         End Function
     End Class
 
-    Public Class ESxlField
+    Partial Public Class ESxlField
         Public Id As Long
         Public HeadMark As Integer
         Public BaseType As CESEnum_BaseType
@@ -396,7 +394,7 @@ Namespace ESCore
         Public ListFill As String
     End Class
 
-    Public Class ESxlTable
+    Partial Public Class ESxlTable
         Inherits EngineObject
 
         Public Id As Integer
@@ -410,12 +408,8 @@ Namespace ESCore
     End Class
 
     ''' <summary>The tables of a template; Item takes a 1-based index or "T" and the table id.</summary>
-    Public Class ESxlTables
+    Partial Public Class ESxlTables
         Inherits EngineList(Of ESxlTable)
-
-        Public Function GetAll(ByVal rtId As String, ByVal localDBKey As String, ByVal p3 As Boolean) As Boolean
-            Return NotHeld()
-        End Function
 
         Public Function setUserAuthData(ByVal rtId As String, ByVal userId As String, ByVal tId As Integer) As Boolean
             Return NotHeld()

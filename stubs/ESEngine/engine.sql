@@ -75,3 +75,30 @@ CREATE TABLE es_outerlink (
   classFullName TEXT NOT NULL DEFAULT '', ifShow INTEGER NOT NULL DEFAULT 1, ifOpen INTEGER NOT NULL DEFAULT 0
 );
 CREATE TABLE es_outerlinkacl (linkId INTEGER NOT NULL, roleId INTEGER NOT NULL);
+
+-- Template content (issue 6), put in by a template's SQL file (see the README): its sheets; its tables (style 1: one
+-- row, 2: repeating rows); their fields (baseType as CESEnum_BaseType; r, c: the cell on the tables's sheet, for a
+-- repeating table its first row; stdName: the standard list or tree that fills it); properties (webfillable ...);
+-- pre-save rules (cond: an SQL expression over the fields F<id> of table tabId that each of its rows must meet, msg:
+-- what a refusal says).
+CREATE TABLE es_rtsheet (rtId TEXT NOT NULL, no INTEGER NOT NULL, name TEXT NOT NULL, PRIMARY KEY (rtId, no));
+CREATE TABLE es_rttab (rtId TEXT NOT NULL, id INTEGER NOT NULL, name TEXT NOT NULL, sheet INTEGER NOT NULL, style INTEGER NOT NULL DEFAULT 1, PRIMARY KEY (rtId, id));
+CREATE TABLE es_rtfld (
+  rtId TEXT NOT NULL, id INTEGER NOT NULL, tabId INTEGER NOT NULL, name TEXT NOT NULL, baseType INTEGER NOT NULL DEFAULT 2,
+  r INTEGER NOT NULL, c INTEGER NOT NULL, stdName TEXT NOT NULL DEFAULT '', PRIMARY KEY (rtId, id)
+);
+CREATE TABLE es_rtprop (rtId TEXT PRIMARY KEY, webfillable INTEGER NOT NULL DEFAULT 1, canDownLoad INTEGER NOT NULL DEFAULT 0,
+  popWinOnSave INTEGER NOT NULL DEFAULT 0, promptNext INTEGER NOT NULL DEFAULT 0, promptPrint INTEGER NOT NULL DEFAULT 0, noPromptAfterSave INTEGER NOT NULL DEFAULT 0);
+CREATE TABLE es_rule (rtId TEXT NOT NULL, id INTEGER NOT NULL, tabId INTEGER NOT NULL, cond TEXT NOT NULL, msg TEXT NOT NULL, PRIMARY KEY (rtId, id));
+-- Standard data: lists (stdType 1) and trees (2) of key/value items; fk: the parent item's key in a tree.
+CREATE TABLE es_std (name TEXT PRIMARY KEY, stdType INTEGER NOT NULL DEFAULT 1);
+CREATE TABLE es_stdval (stdName TEXT NOT NULL, k TEXT NOT NULL, v TEXT NOT NULL, fk TEXT NOT NULL DEFAULT '', PRIMARY KEY (stdName, k));
+-- Cases: a filled template, and its values by table, row (1 in a one-row table) and field.
+CREATE TABLE es_case (rcId INTEGER PRIMARY KEY, rtId TEXT NOT NULL, userId INTEGER NOT NULL, creTime TEXT NOT NULL, updTime TEXT NOT NULL);
+CREATE TABLE es_casev (rcId INTEGER NOT NULL, tabId INTEGER NOT NULL, rn INTEGER NOT NULL, fldId INTEGER NOT NULL, v TEXT, PRIMARY KEY (rcId, tabId, rn, fldId));
+-- A template's process: its tasks (the first is the lowest id; nextIds: the tasks a step may go on to, comma-separated;
+-- roles, depts: whom the next step may be sent to, as the pre-save dialog offers them), and which case and step before
+-- it each work item (es_wi) belongs to.
+CREATE TABLE es_wft (rtId TEXT NOT NULL, id INTEGER NOT NULL, name TEXT NOT NULL, nextIds TEXT NOT NULL DEFAULT '',
+  roles TEXT NOT NULL DEFAULT '', depts TEXT NOT NULL DEFAULT '', PRIMARY KEY (rtId, id));
+CREATE TABLE es_wicase (wiId INTEGER PRIMARY KEY, rcId INTEGER NOT NULL, prevWiId INTEGER NOT NULL DEFAULT 0);

@@ -139,5 +139,29 @@ Namespace Global.ESWeb10.Resources
                 Return ResourceManager.GetString("S00643")
             End Get
         End Property
+
+        Public Shared ReadOnly Property S00149 As String
+            Get
+                Return ResourceManager.GetString("S00149")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00316 As String
+            Get
+                Return ResourceManager.GetString("S00316")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00317 As String
+            Get
+                Return ResourceManager.GetString("S00317")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S24575 As String
+            Get
+                Return ResourceManager.GetString("S24575")
+            End Get
+        End Property
     End Class
 End Namespace

@@ -1,0 +1,191 @@
+Imports ESCore
+Imports ESCommon
+Imports System.Xml
+
+''' <summary>
+''' Appfunc/main.aspx, the form: opens template repref as a new form, or case rcId to read (isReadOnly=1) or
+''' edit, keeps the workbook in the session (bookDatas, under its key kk) and in the local tables, shows each
+''' sheet's tables as fields (a repeating table as rows), and on save writes what was filled into the local
+''' tables and hands the save to preSave.aspx in a frame (?k=kk&amp;...).
+''' </summary>
+Public Class Appfunc_main
+    Inherits ESBasePage
+
+    Protected WithEvents form1 As System.Web.UI.HtmlControls.HtmlForm
+    Protected WithEvents litForm As System.Web.UI.WebControls.Literal
+    Protected WithEvents btnSave As System.Web.UI.WebControls.Button
+    ''' <summary>Blank rows that a repeating table offers below its filled ones.</summary>
+    Private Const BlankRows As Integer = 3
+    Public a_sRptName As String = ""
+    Private m_tables As New ESxlTables
+
+    Private Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        If Session("conn") Is Nothing Then
+            errDebug(Me, 3859, mRm.GetString("S00272"), True)
+            btnSave.Visible = False
+            Exit Sub
+        End If
+        If Not IsPostBack Then
+            Dim tmp As New ESTmpClass_2
+            tmp.conn(thisConn.m_state)
+            Dim book As New BookProp(Request.QueryString("isReadOnly") = "1", Request.QueryString("repref"), If(Request.QueryString("rcId"), ""), If(Request.QueryString("wiId"), ""), False)
+            Dim esm As New ESM
+            esm.connect(thisConn.m_state, thisConn.localDBKey, 1)
+            If Not tmp.GetOne(book.RtId) OrElse Not m_tables.GetAll(book.RtId, thisConn.localDBKey, True) Then
+                errDebug(Me, tmp.errNumber + m_tables.errNumber - vbObjectError, tmp.errDescription & m_tables.errDescription, True)
+                btnSave.Visible = False
+                Exit Sub
+            End If
+            If Not esm.OpenCase(book.kk, book.RtId, book.RcId, book.WiId, book.wftId, book.wftName) Then
+                errDebug(Me, esm.errNumber - vbObjectError, esm.errDescription, True)
+                btnSave.Visible = False
+                Exit Sub
+            End If
+            book.IsNew = book.RcId = ""
+            Dim data As New BookData With {.thisBook = book, .ArrV = New ArrayList, .TpXml = Text.Encoding.UTF8.GetBytes(TpXml(tmp).OuterXml)}
+            EsWebCore.SaveBookToSession(Me, New BaseBook(thisConn, data))
+            ViewState("k") = book.kk
+            ViewState("aepUrl") = If(Request.QueryString("aepUrl"), "")
+            btnSave.Visible = Not book.IsReadOnly
+            If book.WiId <> "" AndAlso Not book.IsReadOnly Then litSave = String.Format("<a id=""lnkBack"" href=""{0}&amp;submit=btnUntreadWi"">退回</a>", HttpUtility.HtmlAttributeEncode(PreSaveUrl(book)))
+        End If
+        Dim bd As BookData = CType(Session("bookDatas"), Hashtable)(ViewState("k"))
+        If IsPostBack Then m_tables.GetAll(bd.thisBook.RtId, thisConn.localDBKey, True)
+        a_sRptName = New BaseBook(thisConn, bd).moTpRoot.GetAttribute("name")
+        ViewState("book") = bd.thisBook
+    End Sub
+
+    ''' <summary>The template as the session keeps it: &lt;tp rtId name popNext&gt;&lt;t i style sheet&gt;&lt;f i name bt r c std/&gt;.</summary>
+    Private Function TpXml(ByVal tmp As ESTmp) As XmlElement
+        Dim d As New XmlDocument
+        Dim root As XmlElement = d.AppendChild(d.CreateElement("tp"))
+        root.SetAttribute("rtId", tmp.rtId)
+        root.SetAttribute("name", tmp.rtName)
+        root.SetAttribute("popNext", IIf(tmp.Prop.PromptNext, 1, 0))
+        For i As Integer = 1 To m_tables.Count
+            Dim t As ESxlTable = m_tables.Item(i)
+            Dim te As XmlElement = root.AppendChild(d.CreateElement("t"))
+            te.SetAttribute("i", t.Id)
+            te.SetAttribute("style", CInt(t.style))
+            te.SetAttribute("sheet", t.Sheet)
+            For Each f As ESxlField In t.Fields
+                Dim fe As XmlElement = te.AppendChild(d.CreateElement("f"))
+                fe.SetAttribute("i", f.Id)
+                fe.SetAttribute("name", f.Name)
+                fe.SetAttribute("bt", CInt(f.BaseType))
+                fe.SetAttribute("r", f.r)
+                fe.SetAttribute("c", f.c)
+                fe.SetAttribute("std", f.stdName)
+            Next
+        Next
+        Return root
+    End Function
+
+    ''' <summary>The rows of table t that the local tables hold for book kk, each a field id → value map.</summary>
+    Private Function LocalRows(ByVal t As ESxlTable, ByVal kk As String) As List(Of Hashtable)
+        Dim rows As New List(Of Hashtable)
+        Dim cols(0) As CESType_dbCol
+        Call New DBPubClass().SetDbCol(cols(0), kk, "kk", CESEnum_DataType.ESDT_String, False, "=", False, False)
+        Dim rs As IRecordset = thisConn.localDba.ExecQuery("select * from T" & t.Id & " where kk=@kk order by rn", cols)
+        While Not rs.EOF
+            Dim h As New Hashtable
+            For Each f As ESxlField In t.Fields
+                h(f.Id) = CStr(If(rs.Fields("F" & f.Id, ""), ""))
+            Next
+            rows.Add(h)
+            rs.moveNext()
+        End While
+        Return rows
+    End Function
+
+    ''' <summary>Each sheet as a fieldset of its tables: a one-row table as labelled fields, a repeating one as rows.</summary>
+    Private Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
+        If ViewState("book") Is Nothing Then Exit Sub
+        Dim book As BookProp = ViewState("book")
+        Dim dis As String = If(book.IsReadOnly, " disabled=""disabled""", "")
+        Dim sb As New Text.StringBuilder
+        Dim sheets As New SortedSet(Of Integer)(m_tables.SheetNames.Keys)
+        For i As Integer = 1 To m_tables.Count
+            sheets.Add(m_tables.Item(i).Sheet)
+        Next
+        For Each sh As Integer In sheets
+            sb.AppendFormat("<fieldset class=""sheet""><legend>{0}</legend>", HttpUtility.HtmlEncode(If(m_tables.SheetNames.ContainsKey(sh), m_tables.SheetNames(sh), "Sheet" & sh)))
+            For i As Integer = 1 To m_tables.Count
+                Dim t As ESxlTable = m_tables.Item(i)
+                If t.Sheet <> sh Then Continue For
+                Dim rows As List(Of Hashtable) = LocalRows(t, book.kk)
+                sb.AppendFormat("<table class=""tab"" id=""T{0}""><caption>{1}</caption>", t.Id, HttpUtility.HtmlEncode(t.Name))
+                If t.style = CESEnum_TabStyle.ESTS_1 Then
+                    For Each f As ESxlField In t.Fields
+                        sb.AppendFormat("<tr><th>{0}</th><td>{1}</td></tr>", HttpUtility.HtmlEncode(f.Name), Input(f, "f" & f.Id, If(rows.Count > 0, rows(0)(f.Id), ""), dis))
+                    Next
+                Else
+                    sb.Append("<tr><th>#</th>")
+                    For Each f As ESxlField In t.Fields
+                        sb.AppendFormat("<th>{0}</th>", HttpUtility.HtmlEncode(f.Name))
+                    Next
+                    sb.Append("</tr>")
+                    For n As Integer = 1 To rows.Count + If(book.IsReadOnly, 0, BlankRows)
+                        sb.AppendFormat("<tr><td>{0}</td>", n)
+                        For Each f As ESxlField In t.Fields
+                            sb.AppendFormat("<td>{0}</td>", Input(f, "f" & f.Id & "_" & n, If(n <= rows.Count, rows(n - 1)(f.Id), ""), dis))
+                        Next
+                        sb.Append("</tr>")
+                    Next
+                End If
+                sb.Append("</table>")
+            Next
+            sb.Append("</fieldset>")
+        Next
+        litForm.Text = sb.ToString
+    End Sub
+
+    ''' <summary>The input of field f.</summary>
+    Private Function Input(ByVal f As ESxlField, ByVal name As String, ByVal v As String, ByVal dis As String) As String
+        Return String.Format("<input type=""text"" name=""{0}"" value=""{1}""{2} />", name, HttpUtility.HtmlAttributeEncode(v), dis)
+    End Function
+
+    ''' <summary>
+    ''' Writes the filled fields into the local tables (as the workbook's data XML &lt;d&gt;&lt;t i&gt;&lt;r n&gt;&lt;f i bt v/&gt;,
+    ''' blank rows of a repeating table marked nu="1") and opens preSave.aspx in a frame to save the case.
+    ''' </summary>
+    Private Sub btnSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSave.Click
+        Dim book As BookProp = ViewState("book")
+        Dim d As New XmlDocument
+        Dim root As XmlElement = d.AppendChild(d.CreateElement("d"))
+        For i As Integer = 1 To m_tables.Count
+            Dim t As ESxlTable = m_tables.Item(i)
+            Dim te As XmlElement = root.AppendChild(d.CreateElement("t"))
+            te.SetAttribute("i", t.Id)
+            Dim n As Integer = 1
+            Do
+                Dim suffix As String = If(t.style = CESEnum_TabStyle.ESTS_1, "", "_" & n)
+                If Request.Form("f" & t.Fields(0).Id & suffix) Is Nothing Then Exit Do
+                Dim re As XmlElement = te.AppendChild(d.CreateElement("r"))
+                re.SetAttribute("n", n)
+                Dim blank As Boolean = True
+                For Each f As ESxlField In t.Fields
+                    Dim fe As XmlElement = re.AppendChild(d.CreateElement("f"))
+                    Dim v As String = Trim(Request.Form("f" & f.Id & suffix))
+                    fe.SetAttribute("i", f.Id)
+                    fe.SetAttribute("bt", CInt(f.BaseType))
+                    fe.SetAttribute("v", v)
+                    If v <> "" Then blank = False
+                Next
+                If blank AndAlso suffix <> "" Then re.SetAttribute("nu", "1")
+                n += 1
+            Loop While t.style <> CESEnum_TabStyle.ESTS_1
+        Next
+        localDB.RcXml2LocalDB(root, book.RtId, book.kk, thisConn.localDba, thisConn.localDBKey)
+        litSave = "<iframe name=""preSave"" id=""preSave"" src=""" & HttpUtility.HtmlAttributeEncode(PreSaveUrl(book)) & """></iframe>"
+    End Sub
+
+    ''' <summary>The save dialog of book.</summary>
+    Private Function PreSaveUrl(ByVal book As BookProp) As String
+        Return String.Format("preSave.aspx?k={0}&repref={1}&rcId={2}&wiId={3}&aepUrl={4}",
+            book.kk, HttpUtility.UrlEncode(book.RtId), HttpUtility.UrlEncode(book.RcId), HttpUtility.UrlEncode(book.WiId), HttpUtility.UrlEncode(ViewState("aepUrl")))
+    End Function
+
+    ''' <summary>The frame of the save dialog, once Save was pressed.</summary>
+    Public litSave As String = ""
+End Class

@@ -1,0 +1,123 @@
+Imports System.IO
+
+''' <summary>Forms: a template (templates/expense.sql) opened as a new form, saved as a case, edited, and sent on as a work item.</summary>
+<Collection("web")>
+Public Class FormsTests
+    Private ReadOnly m_app As WebApp
+
+    Public Sub New(app As WebApp)
+        m_app = app
+        m_app.Store(File.ReadAllText(Path.Combine(app.Root, "templates", "expense.sql")))
+    End Sub
+
+    Private Function Admin() As Browser
+        Dim b As New Browser(m_app)
+        b.SignIn("admin", "admin")
+        b.Get("main/frameset.aspx")
+        Return b
+    End Function
+
+    ''' <summary>Fills the form at url with the given fields, presses Save and returns what the save dialog answers.</summary>
+    Private Shared Function Save(b As Browser, url As String, fields As Dictionary(Of String, String)) As String
+        fields("btnSave") = "保存"
+        Dim page = b.PostBack(url, fields)
+        Dim dialog = Web.HttpUtility.HtmlDecode(Regex.Match(page, "<iframe name=""preSave"" id=""preSave"" src=""([^""]+)""").Groups(1).Value)
+        Assert.StartsWith("preSave.aspx?k=", dialog)
+        Return b.Get("Appfunc/" & dialog)
+    End Function
+
+    Private Function CaseOf(title As String) As String
+        Return CStr(m_app.Store("SELECT rcId FROM es_casev WHERE fldId = 1 AND v = @p0", title))
+    End Function
+
+    Private Shared Function NewTitle() As String
+        Return "Trip " & Guid.NewGuid().ToString("N").Substring(0, 8)
+    End Function
+
+    <Fact>
+    Public Sub NewForm_ShowsBothSheets_AndSavesTheCase()
+        Dim b = Admin()
+        b.Get("Appfunc/rcFrame.aspx?repref=EXP&flag=TRWC")
+        Dim head = b.Get("Appfunc/rcHead.aspx")
+        Assert.Contains("Expense claim", head)
+        Assert.Contains("clkMenu(4)", head)
+        Dim url = "Appfunc/main.aspx?repref=EXP&aepUrl=rcFrame.aspx&isReadOnly=0"
+        Dim form = b.Get(url)
+        Assert.Contains("<legend>Claim</legend>", form)
+        Assert.Contains("<legend>Items</legend>", form)
+        Assert.Contains("name=""f7_3""", form)
+
+        Dim title = NewTitle()
+        Dim answer = Save(b, url, New Dictionary(Of String, String) From {
+            {"f1", title}, {"f4", "2026-12-01"}, {"f5_1", "Taxi"}, {"f7_1", "12.5"}, {"f5_2", "Hotel"}, {"f7_2", "80"}})
+        Assert.Contains("parent.handleSaveResponse", answer)
+        Assert.Contains("保存成功。", answer)
+        Dim rcId = CaseOf(title)
+        Assert.Equal(2L, m_app.Store("SELECT count(*) FROM es_casev WHERE rcId = @p0 AND fldId = 7", rcId))
+        Assert.Equal("80", CStr(m_app.Store("SELECT v FROM es_casev WHERE rcId = @p0 AND fldId = 7 AND rn = 2", rcId)))
+    End Sub
+
+    <Fact>
+    Public Sub Save_RefusedByARule_SaysWhy()
+        Dim b = Admin()
+        Dim url = "Appfunc/main.aspx?repref=EXP&isReadOnly=0"
+        Dim title = NewTitle()
+        Dim answer = Save(b, url, New Dictionary(Of String, String) From {{"f1", title}, {"f5_1", "Taxi"}, {"f7_1", "0"}})
+        Assert.Contains("Each item needs an amount above 0.", answer)
+        Assert.DoesNotContain("保存成功。", answer)
+        Assert.Null(CaseOf(title))
+    End Sub
+
+    <Fact>
+    Public Sub ExistingCase_OpensToRead_AndToEdit()
+        Dim b = Admin()
+        Dim title = NewTitle()
+        Save(b, "Appfunc/main.aspx?repref=EXP&isReadOnly=0", New Dictionary(Of String, String) From {{"f1", title}, {"f5_1", "Taxi"}, {"f7_1", "5"}})
+        Dim rcId = CaseOf(title)
+
+        Dim read = b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=1&rcId=" & rcId)
+        Assert.Contains("value=""" & title & """ disabled=""disabled""", read)
+        Assert.DoesNotContain("btnSave", read)
+
+        Dim url = "Appfunc/main.aspx?repref=EXP&isReadOnly=0&rcId=" & rcId
+        Assert.Contains("name=""f7_1"" value=""5""", b.Get(url))
+        Dim answer = Save(b, url, New Dictionary(Of String, String) From {{"f1", title & " (2)"}, {"f5_1", "Taxi"}, {"f7_1", "7"}, {"f5_2", "Meals"}, {"f7_2", "3"}})
+        Assert.Contains("保存成功。", answer)
+        Assert.Equal(rcId, CaseOf(title & " (2)"))
+        Assert.Equal(2L, m_app.Store("SELECT count(*) FROM es_casev WHERE rcId = @p0 AND fldId = 7", rcId))
+    End Sub
+
+    <Fact>
+    Public Sub WorkItem_GoesToTheNextStep_AndBack()
+        Dim b = Admin()
+        Dim title = NewTitle()
+        Save(b, "Appfunc/main.aspx?repref=EXP&isReadOnly=0", New Dictionary(Of String, String) From {{"f1", title}})
+        Dim rcId = CaseOf(title)
+        Dim fill = CStr(m_app.Store("SELECT w.id FROM es_wi w JOIN es_wicase c ON c.wiId = w.id WHERE c.rcId = @p0 AND w.wftName = 'Fill' AND w.state = 1", rcId))
+        Assert.NotNull(fill)
+
+        ' The step's save dialog offers the next task; sent to admin, Fill is done and Approve is to do.
+        Dim b2 = Admin()
+        Dim url = "Appfunc/main.aspx?repref=EXP&isReadOnly=0&wiId=" & fill
+        Dim page = b2.PostBack(url, New Dictionary(Of String, String) From {{"f1", title}, {"btnSave", "保存"}})
+        Dim dialogUrl = "Appfunc/" & Web.HttpUtility.HtmlDecode(Regex.Match(page, "src=""(preSave[^""]+)""").Groups(1).Value)
+        Dim dialog = b2.Get(dialogUrl)
+        Assert.Contains("Approve", dialog)
+        Dim userField = Regex.Match(dialog, "name=""(GridUser\$\w+\$txtUser)""").Groups(1).Value
+        Dim f = Browser.HiddenFields(dialog)
+        f(userField) = "admin"
+        f("hidMbHasNextTask") = "1"
+        f("__EVENTTARGET") = "btnSave"
+        Assert.Contains("保存成功。", b2.Post(dialogUrl, f))
+        Assert.Equal(2L, m_app.Store("SELECT state FROM es_wi WHERE id = @p0", fill))
+        Dim approve = CStr(m_app.Store("SELECT w.id FROM es_wi w JOIN es_wicase c ON c.wiId = w.id WHERE c.rcId = @p0 AND w.wftName = 'Approve' AND w.state = 1", rcId))
+        Assert.NotNull(approve)
+
+        ' Sent back: Approve is done and Fill is on the to-do list again.
+        Dim b3 = Admin()
+        Dim back = Web.HttpUtility.HtmlDecode(Regex.Match(b3.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0&wiId=" & approve), "id=""lnkBack"" href=""([^""]+)""").Groups(1).Value)
+        Assert.Contains("已退回。", b3.Get("Appfunc/" & back))
+        Assert.Equal(2L, m_app.Store("SELECT state FROM es_wi WHERE id = @p0", approve))
+        Assert.Equal(1L, m_app.Store("SELECT count(*) FROM es_wi w JOIN es_wicase c ON c.wiId = w.id WHERE c.rcId = @p0 AND w.wftName = 'Fill' AND w.state = 1", rcId))
+    End Sub
+End Class
