@@ -107,8 +107,7 @@ Public Class SelGrid
                 users.Conn(thisConn.m_state)
                 '向导中选的角色，所以只取有效角色
                 users.GetAllInRole(CInt(sel(Iloop)), Me.ViewState("rtId"))
-                ' A role with no users ends the whole load, and roles after it are not listed.
-                If users.Count = 0 Then Exit Sub
+                If users.Count = 0 Then Continue For
                 For i = 1 To users.Count
                     user = users.Item(i)
                     If Not ((Me.ViewState!sExceptCom = "1") _

@@ -147,7 +147,7 @@ Namespace ESSa10
     End Class
 
     ''' <summary>One user: GetOne loads its fields; a request for an account fills them and calls Reg.</summary>
-    Public Class ESUser
+    Partial Public Class ESUser
         Inherits EngineObject
 
         Public Id, uType As Integer
@@ -243,7 +243,7 @@ Namespace ESSa10
     End Class
 
     ''' <summary>A list of users: setFilter, then GetAll.</summary>
-    Public Class ESUsers
+    Partial Public Class ESUsers
         Inherits EngineList(Of ESUser)
 
         Private m_filter As CESType_FilterUser

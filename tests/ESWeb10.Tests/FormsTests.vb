@@ -120,4 +120,15 @@ Public Class FormsTests
         Assert.Equal(2L, m_app.Store("SELECT state FROM es_wi WHERE id = @p0", approve))
         Assert.Equal(1L, m_app.Store("SELECT count(*) FROM es_wi w JOIN es_wicase c ON c.wiId = w.id WHERE c.rcId = @p0 AND w.wftName = 'Fill' AND w.state = 1", rcId))
     End Sub
+
+    <Fact>
+    Public Sub SelGrid_ListsTheUsersOfTheTasksRoles_PastARoleWithNone()
+        Dim b = Admin()
+        Dim login = b.NewAccount()
+        Dim userId = CStr(m_app.Store("SELECT id FROM es_user WHERE login = @p0", login))
+        m_app.Store("INSERT OR REPLACE INTO es_role (id, name) VALUES (951, 'Nobody'), (952, 'Approvers')")
+        m_app.Store("INSERT OR REPLACE INTO es_userrole (userId, roleId) VALUES (@p0, 952)", userId)
+        Dim list = b.Get("Appfunc/SelGrid.aspx?p=Role&u=951,952&r=EXP")
+        Assert.Contains("<option value=""" & userId & """>User " & login & "</option>", list)
+    End Sub
 End Class

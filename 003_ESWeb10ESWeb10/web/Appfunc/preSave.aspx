@@ -3,10 +3,10 @@
 <html><head><meta charset="utf-8" /><title>preSave</title><link rel="stylesheet" href="../css/es.css" />
 <script type="text/javascript">
   function doCancel() { parent.document.getElementById('preSave').style.display = 'none'; }
-  // Picks the users of a next task (appfunc_SelGrid lists those of its roles or departments); ids, comma-separated.
+  // Picks the users of a next task among those of its roles (or else its departments): appfunc_SelGrid.
   function popUp(idField, nameField, exceptCom, roles, depts, rtId) {
-    var v = prompt('处理人', document.getElementById(idField).value);
-    if (v != null) { document.getElementById(idField).value = v; document.getElementById(nameField).value = v; }
+    window.open('SelGrid.aspx?p=' + (roles ? 'Role' : 'Dept') + '&u=' + encodeURIComponent(roles || depts) + '&s=' + encodeURIComponent(exceptCom) +
+      '&r=' + encodeURIComponent(rtId) + '&f=' + idField + '&g=' + nameField, 'selGrid', 'width=300,height=320');
   }
 </script></head>
 <body>
