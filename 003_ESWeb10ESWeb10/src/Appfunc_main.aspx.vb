@@ -140,9 +140,27 @@ Public Class Appfunc_main
         litForm.Text = sb.ToString
     End Sub
 
-    ''' <summary>The input of field f.</summary>
+    ''' <summary>
+    ''' The input of field f: a list field picks among its standard list's items, a tree field opens popupTree.aspx
+    ''' beside its text box.
+    ''' </summary>
     Private Function Input(ByVal f As ESxlField, ByVal name As String, ByVal v As String, ByVal dis As String) As String
-        Return String.Format("<input type=""text"" name=""{0}"" value=""{1}""{2} />", name, HttpUtility.HtmlAttributeEncode(v), dis)
+        Dim box As String = String.Format("<input type=""text"" name=""{0}"" value=""{1}""{2} />", name, HttpUtility.HtmlAttributeEncode(v), dis)
+        If f.stdType = CESEnum_StdType.CES_List Then
+            Dim list As New ESStdList
+            list.conn(thisConn.m_state)
+            If Not list.GetOne(CESEnum_StdTbl_ID.CES_StdTreeID, f.stdName) Then Return box
+            Dim sb As New Text.StringBuilder(String.Format("<select name=""{0}""{1}><option></option>", name, dis))
+            For i As Integer = 1 To list.valSet.Count
+                Dim t As String = HttpUtility.HtmlAttributeEncode(list.valSet.Item(i).val)
+                sb.AppendFormat("<option{0}>{1}</option>", If(list.valSet.Item(i).val = v, " selected=""selected""", ""), t)
+            Next
+            Return sb.Append("</select>").ToString
+        ElseIf f.stdType = CESEnum_StdType.CES_Tree AndAlso dis = "" Then
+            Dim url As String = String.Format("popupTree.aspx?k={0}&treeName={1}&id={2}&r={3}&c={4}&f={5}&value=", ViewState("k"), HttpUtility.UrlEncode(f.stdName), f.Id, f.r, f.c, name)
+            Return box & String.Format("<input type=""button"" value=""..."" onclick=""window.open('{0}' + encodeURIComponent(this.previousSibling.value), 'popupTree', 'width=320,height=420')"" />", HttpUtility.JavaScriptStringEncode(url))
+        End If
+        Return box
     End Function
 
     ''' <summary>

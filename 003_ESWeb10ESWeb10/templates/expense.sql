@@ -14,7 +14,7 @@ INSERT OR REPLACE INTO es_rtfld (rtId, id, tabId, name, baseType, r, c, stdName)
 INSERT OR REPLACE INTO es_rule (rtId, id, tabId, cond, msg) VALUES
   ('EXP', 1, 1, 'F1 <> ''''', 'The claim needs a title.'),
   ('EXP', 2, 2, 'F7 > 0', 'Each item needs an amount above 0.');
-INSERT OR REPLACE INTO es_std (name, stdType) VALUES ('Depts', 1), ('Kinds', 1), ('Regions', 2);
+INSERT OR REPLACE INTO es_std (id, name, stdType) VALUES (1, 'Depts', 1), (2, 'Kinds', 1), (3, 'Regions', 2);
 INSERT OR REPLACE INTO es_stdval (stdName, k, v, fk) VALUES
   ('Depts', 'D1', 'Sales', ''), ('Depts', 'D2', 'Finance', ''),
   ('Kinds', 'K1', 'Travel', ''), ('Kinds', 'K2', 'Meals', ''), ('Kinds', 'K3', 'Hotel', ''),

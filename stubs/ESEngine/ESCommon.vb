@@ -113,6 +113,10 @@ Namespace ESCommon
         ReadOnly Property RowCount As Integer
         ReadOnly Property TotalCount As Integer
         Function FieldName(ByVal i As Integer) As String
+        ''' <summary>The rows from the current one on, as values(field, row).</summary>
+        Function GetRows() As Object(,)
+        ''' <summary>The value of field j in row i (0-based, whatever the current row).</summary>
+        Function RowFields(ByVal i As Integer, ByVal j As Integer) As Object
         ''' <summary>The current row's value of a column (index or name); a null gives defaultValue when one is passed.</summary>
         Function Fields(ByVal index As Object, Optional ByVal defaultValue As Object = Nothing) As Object
         Sub moveNext()
@@ -573,6 +577,21 @@ Namespace ESCommon
         Public Sub moveNext() Implements IRecordset.moveNext
             m_pos += 1
         End Sub
+
+        Public Function RowFields(ByVal i As Integer, ByVal j As Integer) As Object Implements IRecordset.RowFields
+            Return m_t.Rows(i)(j)
+        End Function
+
+        Public Function GetRows() As Object(,) Implements IRecordset.GetRows
+            Dim v(m_t.Columns.Count - 1, m_t.Rows.Count - m_pos - 1) As Object
+            For r As Integer = m_pos To m_t.Rows.Count - 1
+                For f As Integer = 0 To m_t.Columns.Count - 1
+                    v(f, r - m_pos) = m_t.Rows(r)(f)
+                Next
+            Next
+            m_pos = m_t.Rows.Count
+            Return v
+        End Function
     End Class
 
 End Namespace

@@ -17,10 +17,18 @@ Namespace ESCore
         ESTS_N = 2
         ESTS_X = 3
         ES_RANK_GSN = 3
+        ' The same styles as the workbook model names them: fixed (one row), rows downward, cross, columns across.
+        TABSTYLE_GD = 1
+        TABSTYLE_CB = 2
+        TABSTYLE_ZH = 3
+        TABSTYLE_BC = 4
     End Enum
 
     Public Enum CESEnum_StdType
         ES_STD_NONE = 0
+        CES_List = 1
+        CES_Tree = 2
+        CES_Dynamic = 4
     End Enum
 
     Public Enum CESEnum_GetRight
@@ -399,7 +407,7 @@ Namespace ESCore
 
         Public Id As Integer
         Public style As CESEnum_TabStyle
-        Public ReadOnly Fields As New List(Of ESxlField)
+        Public ReadOnly Fields As New ESxlFields
 
         Public Function GetGrpTree(ByVal userId As String, ByVal withFlow As Integer, ByVal taskId As Long, ByRef rest As String, Optional ByVal p5 As Object = Nothing) As IRecordset
             NotHeld()
@@ -415,7 +423,7 @@ Namespace ESCore
             Return NotHeld()
         End Function
 
-        Default Public Overloads ReadOnly Property Item(ByVal key As String) As ESxlTable
+        Default Public Overloads ReadOnly Property Item(ByVal key As String) As ESxlTable Implements _ESxlTables.Item
             Get
                 Return m_items.Find(Function(t) "T" & t.Id = key)
             End Get

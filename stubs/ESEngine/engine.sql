@@ -90,8 +90,10 @@ CREATE TABLE es_rtfld (
 CREATE TABLE es_rtprop (rtId TEXT PRIMARY KEY, webfillable INTEGER NOT NULL DEFAULT 1, canDownLoad INTEGER NOT NULL DEFAULT 0,
   popWinOnSave INTEGER NOT NULL DEFAULT 0, promptNext INTEGER NOT NULL DEFAULT 0, promptPrint INTEGER NOT NULL DEFAULT 0, noPromptAfterSave INTEGER NOT NULL DEFAULT 0);
 CREATE TABLE es_rule (rtId TEXT NOT NULL, id INTEGER NOT NULL, tabId INTEGER NOT NULL, cond TEXT NOT NULL, msg TEXT NOT NULL, PRIMARY KEY (rtId, id));
--- Standard data: lists (stdType 1) and trees (2) of key/value items; fk: the parent item's key in a tree.
-CREATE TABLE es_std (name TEXT PRIMARY KEY, stdType INTEGER NOT NULL DEFAULT 1);
+-- Standard data: lists (stdType 1) and trees (2) of key/value items; fk: the parent item's key in a tree. A tree's
+-- picker may take several items (multiSelect), only leaves (leafOnly), and typed text beside them (mia).
+CREATE TABLE es_std (id INTEGER PRIMARY KEY, name TEXT NOT NULL UNIQUE, stdType INTEGER NOT NULL DEFAULT 1,
+  multiSelect INTEGER NOT NULL DEFAULT 0, leafOnly INTEGER NOT NULL DEFAULT 1, mia INTEGER NOT NULL DEFAULT 0);
 CREATE TABLE es_stdval (stdName TEXT NOT NULL, k TEXT NOT NULL, v TEXT NOT NULL, fk TEXT NOT NULL DEFAULT '', PRIMARY KEY (stdName, k));
 -- Cases: a filled template, and its values by table, row (1 in a one-row table) and field.
 CREATE TABLE es_case (rcId INTEGER PRIMARY KEY, rtId TEXT NOT NULL, userId INTEGER NOT NULL, creTime TEXT NOT NULL, updTime TEXT NOT NULL);

@@ -46,15 +46,18 @@ Public Class FormsTests
         Assert.Contains("<legend>Claim</legend>", form)
         Assert.Contains("<legend>Items</legend>", form)
         Assert.Contains("name=""f7_3""", form)
+        Assert.Contains("<option>Sales</option>", form)
+        Assert.Contains("popupTree.aspx?k=", form)
 
         Dim title = NewTitle()
         Dim answer = Save(b, url, New Dictionary(Of String, String) From {
-            {"f1", title}, {"f4", "2026-12-01"}, {"f5_1", "Taxi"}, {"f7_1", "12.5"}, {"f5_2", "Hotel"}, {"f7_2", "80"}})
+            {"f1", title}, {"f2", "Sales"}, {"f4", "2026-12-01"}, {"f5_1", "Taxi"}, {"f7_1", "12.5"}, {"f5_2", "Hotel"}, {"f7_2", "80"}})
         Assert.Contains("parent.handleSaveResponse", answer)
         Assert.Contains("保存成功。", answer)
         Dim rcId = CaseOf(title)
         Assert.Equal(2L, m_app.Store("SELECT count(*) FROM es_casev WHERE rcId = @p0 AND fldId = 7", rcId))
         Assert.Equal("80", CStr(m_app.Store("SELECT v FROM es_casev WHERE rcId = @p0 AND fldId = 7 AND rn = 2", rcId)))
+        Assert.Contains("<option selected=""selected"">Sales</option>", b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=1&rcId=" & rcId))
     End Sub
 
     <Fact>
@@ -130,5 +133,15 @@ Public Class FormsTests
         m_app.Store("INSERT OR REPLACE INTO es_userrole (userId, roleId) VALUES (@p0, 952)", userId)
         Dim list = b.Get("Appfunc/SelGrid.aspx?p=Role&u=951,952&r=EXP")
         Assert.Contains("<option value=""" & userId & """>User " & login & "</option>", list)
+    End Sub
+
+    <Fact>
+    Public Sub PopupTree_ShowsTheTreeOfAFormsField()
+        Dim b = Admin()
+        Dim form = b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0")
+        Dim k = Regex.Match(form, "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim tree = b.Get("Appfunc/popupTree.aspx?k=" & k & "&treeName=Regions&id=3&value=Spain&r=4&c=2&f=f3")
+        Assert.Contains("initTree(true,false,0,0,0,'3')", tree)
+        Assert.Matches("(?s)>Europe<.*>France<.*>Spain<.*>Asia<", tree)
     End Sub
 End Class
