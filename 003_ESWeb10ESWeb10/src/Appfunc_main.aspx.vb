@@ -42,7 +42,8 @@ Public Class Appfunc_main
                 Exit Sub
             End If
             book.IsNew = book.RcId = ""
-            Dim data As New BookData With {.thisBook = book, .ArrV = New ArrayList, .TpXml = Text.Encoding.UTF8.GetBytes(TpXml(tmp).OuterXml)}
+            Dim data As New BookData With {.thisBook = book, .TpXml = Text.Encoding.UTF8.GetBytes(TpXml(tmp).OuterXml)}
+            FillCells(data)
             EsWebCore.SaveBookToSession(Me, New BaseBook(thisConn, data))
             ViewState("k") = book.kk
             ViewState("aepUrl") = If(Request.QueryString("aepUrl"), "")
@@ -98,17 +99,63 @@ Public Class Appfunc_main
         Return rows
     End Function
 
+    ''' <summary>The numbers of the template's sheets, in order.</summary>
+    Private Function SheetNos() As SortedSet(Of Integer)
+        Dim sheets As New SortedSet(Of Integer)(m_tables.SheetNames.Keys)
+        For i As Integer = 1 To m_tables.Count
+            sheets.Add(m_tables.Item(i).Sheet)
+        Next
+        Return sheets
+    End Function
+
+    ''' <summary>
+    ''' The workbook's cells as the form's script reads them (ESTable_getRowsV1): ArrV(sheet)(row)(column), row and
+    ''' column 0 the headers, each cell a Hashtable (fid, v, txt, s: its editStyle); a field's name stands left of a
+    ''' one-row table's field and above a repeating table's column. No hidden rows or columns; rows of height 18.
+    ''' </summary>
+    Private Sub FillCells(ByRef data As BookData)
+        Dim book As BookProp = data.thisBook
+        data.ArrV = New ArrayList : data.rowsHidden = New ArrayList : data.rowsNotStd = New ArrayList
+        data.rowsStd = New ArrayList : data.colsHidden = New ArrayList
+        For Each sh As Integer In SheetNos()
+            Dim cells As New Dictionary(Of Drawing.Point, Hashtable)
+            For i As Integer = 1 To m_tables.Count
+                Dim t As ESxlTable = m_tables.Item(i)
+                If t.Sheet <> sh Then Continue For
+                Dim rows As List(Of Hashtable) = LocalRows(t, book.kk)
+                Dim n As Integer = If(t.style = CESEnum_TabStyle.ESTS_1, 1, rows.Count + If(book.IsReadOnly, 0, BlankRows))
+                For Each f As ESxlField In t.Fields
+                    Dim label As New Drawing.Point(If(t.style = CESEnum_TabStyle.ESTS_1, f.c - 1, f.c), If(t.style = CESEnum_TabStyle.ESTS_1, f.r, f.r - 1))
+                    If label.X > 0 AndAlso label.Y > 0 Then cells(label) = New Hashtable From {{"txt", f.Name}, {"s", CInt(editStyle.cantEdit)}}
+                    Dim s As editStyle = If(book.IsReadOnly, editStyle.cantEdit, If(f.stdType = CESEnum_StdType.CES_List, editStyle.dropdown, If(f.stdType = CESEnum_StdType.CES_Tree, editStyle.tree, editStyle.textbox)))
+                    For rn As Integer = 1 To n
+                        Dim v As String = If(rn <= rows.Count, rows(rn - 1)(f.Id), "")
+                        cells(New Drawing.Point(f.c, f.r + rn - 1)) = New Hashtable From {{"fid", f.Id}, {"v", v}, {"txt", v}, {"s", CInt(s)}}
+                    Next
+                Next
+            Next
+            Dim maxR As Integer = If(cells.Count = 0, 0, cells.Keys.Max(Function(p) p.Y)), maxC As Integer = If(cells.Count = 0, 0, cells.Keys.Max(Function(p) p.X))
+            Dim sheet As New ArrayList
+            For r As Integer = 0 To maxR
+                Dim row As New ArrayList
+                For c As Integer = 0 To maxC
+                    Dim p As New Drawing.Point(c, r)
+                    row.Add(If(cells.ContainsKey(p), cells(p), New Hashtable))
+                Next
+                sheet.Add(row)
+            Next
+            data.ArrV.Add(sheet)
+            data.rowsHidden.Add(New Hashtable) : data.rowsNotStd.Add(New Hashtable) : data.rowsStd.Add(18) : data.colsHidden.Add(New Hashtable)
+        Next
+    End Sub
+
     ''' <summary>Each sheet as a fieldset of its tables: a one-row table as labelled fields, a repeating one as rows.</summary>
     Private Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
         If ViewState("book") Is Nothing Then Exit Sub
         Dim book As BookProp = ViewState("book")
         Dim dis As String = If(book.IsReadOnly, " disabled=""disabled""", "")
         Dim sb As New Text.StringBuilder
-        Dim sheets As New SortedSet(Of Integer)(m_tables.SheetNames.Keys)
-        For i As Integer = 1 To m_tables.Count
-            sheets.Add(m_tables.Item(i).Sheet)
-        Next
-        For Each sh As Integer In sheets
+        For Each sh As Integer In SheetNos()
             sb.AppendFormat("<fieldset class=""sheet""><legend>{0}</legend>", HttpUtility.HtmlEncode(If(m_tables.SheetNames.ContainsKey(sh), m_tables.SheetNames(sh), "Sheet" & sh)))
             For i As Integer = 1 To m_tables.Count
                 Dim t As ESxlTable = m_tables.Item(i)

@@ -175,7 +175,7 @@ Public Class RequestUrl_getRows1
                         sType = CType(js("s"), editStyle)
                     Else
                         ' A cell without an s entry is rendered as cantEdit.
-                        sType = CType(ESEnum.editStyle.cantEdit, editStyle)
+                        sType = editStyle.cantEdit
                     End If
 
                     If js.ContainsKey("auto") Then

@@ -144,4 +144,18 @@ Public Class FormsTests
         Assert.Contains("initTree(true,false,0,0,0,'3')", tree)
         Assert.Matches("(?s)>Europe<.*>France<.*>Spain<.*>Asia<", tree)
     End Sub
+
+    <Fact>
+    Public Sub GetRows_AnswersTheRowsOfASheetOfAnOpenCase()
+        Dim b = Admin()
+        Dim title = NewTitle()
+        Save(b, "Appfunc/main.aspx?repref=EXP&isReadOnly=0", New Dictionary(Of String, String) From {{"f1", title}, {"f5_1", "Taxi"}, {"f7_1", "9"}})
+        Dim form = b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0&rcId=" & CaseOf(title))
+        Dim k = Regex.Match(form, "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim claim = b.Get("RequestUrl/ESTable_getRowsV1.aspx?k=" & k & "&sheetNo=0&begin=1&n=3&header=1")
+        Assert.Contains("""isOk"":true", claim)
+        Assert.Contains("v='" & title & "' fid='1' s='0'", claim)
+        Assert.Contains("s='-1'>Title<", claim)
+        Assert.Contains("v='9' fid='7' s='0'", b.Get("RequestUrl/ESTable_getRowsV1.aspx?k=" & k & "&sheetNo=1&begin=1&n=2"))
+    End Sub
 End Class
