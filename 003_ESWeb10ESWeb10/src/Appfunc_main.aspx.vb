@@ -56,14 +56,23 @@ Public Class Appfunc_main
         ViewState("book") = bd.thisBook
     End Sub
 
-    ''' <summary>The template as the session keeps it: &lt;tp rtId name popNext&gt;&lt;t i style sheet&gt;&lt;f i name bt r c std/&gt;.</summary>
+    ''' <summary>The template as the session keeps it: &lt;tp rtId name popNext&gt;&lt;t i style sheet&gt;&lt;f i name bt r c std nn/&gt; (see BaseBook).</summary>
     Private Function TpXml(ByVal tmp As ESTmp) As XmlElement
         Dim d As New XmlDocument
         Dim root As XmlElement = d.AppendChild(d.CreateElement("tp"))
         root.SetAttribute("rtId", tmp.rtId)
         root.SetAttribute("name", tmp.rtName)
         root.SetAttribute("popNext", IIf(tmp.Prop.PromptNext, 1, 0))
-        For i As Integer = 1 To m_tables.Count
+        Dim bk As XmlElement = root.AppendChild(d.CreateElement("WebContent")).AppendChild(d.CreateElement("bk"))
+        Dim i As Integer = 0
+        For Each no As Integer In SheetNos()
+            i += 1
+            Dim sh As XmlElement = bk.AppendChild(d.CreateElement("sh"))
+            sh.SetAttribute("i", i)
+            sh.SetAttribute("no", no)
+            sh.SetAttribute("n", If(m_tables.SheetNames.ContainsKey(no), m_tables.SheetNames(no), "Sheet" & no))
+        Next
+        For i = 1 To m_tables.Count
             Dim t As ESxlTable = m_tables.Item(i)
             Dim te As XmlElement = root.AppendChild(d.CreateElement("t"))
             te.SetAttribute("i", t.Id)
@@ -77,6 +86,7 @@ Public Class Appfunc_main
                 fe.SetAttribute("r", f.r)
                 fe.SetAttribute("c", f.c)
                 fe.SetAttribute("std", f.stdName)
+                fe.SetAttribute("nn", IIf(f.NotNull, 1, 0))
             Next
         Next
         Return root
@@ -211,37 +221,25 @@ Public Class Appfunc_main
     End Function
 
     ''' <summary>
-    ''' Writes the filled fields into the local tables (as the workbook's data XML &lt;d&gt;&lt;t i&gt;&lt;r n&gt;&lt;f i bt v/&gt;,
-    ''' blank rows of a repeating table marked nu="1") and opens preSave.aspx in a frame to save the case.
+    ''' Puts the filled fields into the workbook's cells and the cells into the local tables (BaseBook.xl_2_localDb),
+    ''' then opens preSave.aspx in a frame to save the case.
     ''' </summary>
     Private Sub btnSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSave.Click
         Dim book As BookProp = ViewState("book")
-        Dim d As New XmlDocument
-        Dim root As XmlElement = d.AppendChild(d.CreateElement("d"))
-        For i As Integer = 1 To m_tables.Count
-            Dim t As ESxlTable = m_tables.Item(i)
-            Dim te As XmlElement = root.AppendChild(d.CreateElement("t"))
-            te.SetAttribute("i", t.Id)
-            Dim n As Integer = 1
-            Do
-                Dim suffix As String = If(t.style = CESEnum_TabStyle.ESTS_1, "", "_" & n)
-                If Request.Form("f" & t.Fields(0).Id & suffix) Is Nothing Then Exit Do
-                Dim re As XmlElement = te.AppendChild(d.CreateElement("r"))
-                re.SetAttribute("n", n)
-                Dim blank As Boolean = True
-                For Each f As ESxlField In t.Fields
-                    Dim fe As XmlElement = re.AppendChild(d.CreateElement("f"))
-                    Dim v As String = Trim(Request.Form("f" & f.Id & suffix))
-                    fe.SetAttribute("i", f.Id)
-                    fe.SetAttribute("bt", CInt(f.BaseType))
-                    fe.SetAttribute("v", v)
-                    If v <> "" Then blank = False
+        Dim bb As New BaseBook(thisConn, CType(Session("bookDatas"), Hashtable)(book.kk))
+        For Each t As XmlElement In bb.moTpRoot.SelectNodes("t")
+            For Each f As XmlElement In t.SelectNodes("f")
+                Dim cells As List(Of Hashtable) = bb.FieldCells(t, f)
+                For n As Integer = 1 To cells.Count
+                    cells(n - 1)("v") = If(Request.Form("f" & f.GetAttribute("i") & If(t.GetAttribute("style") = "1", "", "_" & n)), "")
                 Next
-                If blank AndAlso suffix <> "" Then re.SetAttribute("nu", "1")
-                n += 1
-            Loop While t.style <> CESEnum_TabStyle.ESTS_1
+            Next
         Next
-        localDB.RcXml2LocalDB(root, book.RtId, book.kk, thisConn.localDba, thisConn.localDBKey)
+        If Not bb.xl_2_localDb() Then
+            errDebug(Me, -2, bb.ErrDescription, True)
+            Exit Sub
+        End If
+        EsWebCore.SaveBookToSession(Me, bb)
         litSave = "<iframe name=""preSave"" id=""preSave"" src=""" & HttpUtility.HtmlAttributeEncode(PreSaveUrl(book)) & """></iframe>"
     End Sub
 

@@ -16,4 +16,19 @@ Partial Public Class PubWeb
         d.Load(path)
         Return d
     End Function
+
+    ''' <summary>The address of the cell in row r, column c (both 1-based), e.g. (3, 2) gives "B3"; the inverse of CellInterpreter.</summary>
+    Public Shared Function CellCombiner(ByVal r As Integer, ByVal c As Integer) As String
+        Dim col As String = ""
+        Do While c > 0
+            col = ChrW(AscW("A"c) + (c - 1) Mod 26) & col
+            c = (c - 1) \ 26
+        Loop
+        Return col & r
+    End Function
+
+    ''' <summary>rmFunc with one argument.</summary>
+    Public Shared Function rmFunc1(ByVal fmt As String, ByVal arg As Object) As String
+        Return rmFunc(fmt, arg)
+    End Function
 End Class

@@ -11,7 +11,7 @@ Imports System.Web.UI
 
 Partial Public Class RequestUrl_verify
     Inherits ESBasePage
-    Private moBaseBook As ESWeb10.ESWeb10.inc.BaseBook
+    Private moBaseBook As inc.BaseBook
     Private msReturn As String = ""
     Private thisBookData As BookData  '缓存中的账套数据，存储了本账套操作所需信息（会随时更新的）
     Private thisBookKey As String
@@ -50,7 +50,7 @@ Partial Public Class RequestUrl_verify
         Dim needVerify As Boolean = True
         Dim bFullVerify As Boolean = True
         Try
-            moBaseBook = New ESWeb10.ESWeb10.inc.BaseBook(thisConn,
+            moBaseBook = New inc.BaseBook(thisConn,
                                                   mhBookDatas.Item(thisBookKey))
             Dim sBookData As String = Request.Form("data")
             moBaseBook.moArrV = mainfunc.joinClnArrvToSession(sBookData, Me.Page, thisBookKey)

@@ -78,14 +78,14 @@ CREATE TABLE es_outerlinkacl (linkId INTEGER NOT NULL, roleId INTEGER NOT NULL);
 
 -- Template content (issue 6), put in by a template's SQL file (see the README): its sheets; its tables (style 1: one
 -- row, 2: repeating rows); their fields (baseType as CESEnum_BaseType; r, c: the cell on the tables's sheet, for a
--- repeating table its first row; stdName: the standard list or tree that fills it); properties (webfillable ...);
+-- repeating table its first row; stdName: the standard list or tree that fills it; required: it must be filled); properties (webfillable ...);
 -- pre-save rules (cond: an SQL expression over the fields F<id> of table tabId that each of its rows must meet, msg:
 -- what a refusal says).
 CREATE TABLE es_rtsheet (rtId TEXT NOT NULL, no INTEGER NOT NULL, name TEXT NOT NULL, PRIMARY KEY (rtId, no));
 CREATE TABLE es_rttab (rtId TEXT NOT NULL, id INTEGER NOT NULL, name TEXT NOT NULL, sheet INTEGER NOT NULL, style INTEGER NOT NULL DEFAULT 1, PRIMARY KEY (rtId, id));
 CREATE TABLE es_rtfld (
   rtId TEXT NOT NULL, id INTEGER NOT NULL, tabId INTEGER NOT NULL, name TEXT NOT NULL, baseType INTEGER NOT NULL DEFAULT 2,
-  r INTEGER NOT NULL, c INTEGER NOT NULL, stdName TEXT NOT NULL DEFAULT '', PRIMARY KEY (rtId, id)
+  r INTEGER NOT NULL, c INTEGER NOT NULL, stdName TEXT NOT NULL DEFAULT '', required INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (rtId, id)
 );
 CREATE TABLE es_rtprop (rtId TEXT PRIMARY KEY, webfillable INTEGER NOT NULL DEFAULT 1, canDownLoad INTEGER NOT NULL DEFAULT 0,
   popWinOnSave INTEGER NOT NULL DEFAULT 0, promptNext INTEGER NOT NULL DEFAULT 0, promptPrint INTEGER NOT NULL DEFAULT 0, noPromptAfterSave INTEGER NOT NULL DEFAULT 0);

@@ -158,4 +158,22 @@ Public Class FormsTests
         Assert.Contains("s='-1'>Title<", claim)
         Assert.Contains("v='9' fid='7' s='0'", b.Get("RequestUrl/ESTable_getRowsV1.aspx?k=" & k & "&sheetNo=1&begin=1&n=2"))
     End Sub
+
+    <Fact>
+    Public Sub Verify_NamesTheCellsThatAreWrong_ThenTheCheckedBookSaves()
+        Dim b = Admin()
+        Dim form = b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0")
+        Dim k = Regex.Match(form, "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim url = "RequestUrl/verify.aspx?k=" & k
+        Dim bad = b.Post(url, New Dictionary(Of String, String) From {{"data", "[{""t"":1,""r"":2,""c"":1,""v"":""Taxi""},{""t"":1,""r"":2,""c"":3,""v"":""ten""}]"}}, xhId:="5")
+        Assert.Contains("""isOk"":false", bad)
+        Assert.Contains("B2&nbsp;不能为空", bad)
+        Assert.Contains("C2&nbsp;格式不正确", bad)
+        Assert.Equal("5", b.LastHeaders.GetValues("xh-id").First())
+
+        Dim title = NewTitle()
+        Assert.Contains("""isOk"":true", b.Post(url, New Dictionary(Of String, String) From {{"data", "[{""t"":0,""r"":2,""c"":2,""v"":""" & title & """},{""t"":1,""r"":2,""c"":3,""v"":""10""}]"}}, xhId:="6"))
+        Assert.Contains("保存成功。", b.Get("Appfunc/preSave.aspx?k=" & k & "&repref=EXP&rcId=&wiId=&aepUrl=rcFrame.aspx"))
+        Assert.Equal("10", CStr(m_app.Store("SELECT v FROM es_casev WHERE rcId = @p0 AND fldId = 7", CaseOf(title))))
+    End Sub
 End Class
