@@ -50,7 +50,14 @@ Public Class Appfunc_main
             btnSave.Visible = Not book.IsReadOnly
             If book.WiId <> "" AndAlso Not book.IsReadOnly Then litSave = String.Format("<a id=""lnkBack"" href=""{0}&amp;submit=btnUntreadWi"">退回</a>", HttpUtility.HtmlAttributeEncode(PreSaveUrl(book)))
         End If
-        Dim bd As BookData = CType(Session("bookDatas"), Hashtable)(ViewState("k"))
+        Dim books As Hashtable = Session("bookDatas")
+        If books Is Nothing OrElse Not books.ContainsKey(ViewState("k")) Then
+            ' The book was saved and closed (preSave checks it in): it is no longer open.
+            errDebug(Me, -2, mRm.GetString("S00643"), True)
+            btnSave.Visible = False
+            Exit Sub
+        End If
+        Dim bd As BookData = books(ViewState("k"))
         If IsPostBack Then m_tables.GetAll(bd.thisBook.RtId, thisConn.localDBKey, True)
         a_sRptName = New BaseBook(thisConn, bd).moTpRoot.GetAttribute("name")
         ViewState("book") = bd.thisBook
@@ -225,6 +232,7 @@ Public Class Appfunc_main
     ''' then opens preSave.aspx in a frame to save the case.
     ''' </summary>
     Private Sub btnSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSave.Click
+        If Not btnSave.Visible Then Exit Sub
         Dim book As BookProp = ViewState("book")
         Dim bb As New BaseBook(thisConn, CType(Session("bookDatas"), Hashtable)(book.kk))
         For Each t As XmlElement In bb.moTpRoot.SelectNodes("t")
