@@ -142,7 +142,7 @@ Namespace ESCore
         Public Function GetAll() As Boolean
             m_items.Clear()
             If Not InSession() Then Return False
-            For Each x As DataRow In Store.Query("select * from es_rt where ifnull(@p0,'')='' or (select isAdmin from es_user where id=@p0)<>0 or id in (select rtId from es_rtacl where userId=@p0) order by menuPath, name", m_filter.userId).Rows
+            For Each x As DataRow In Store.Query("select t.*, ifnull(p.canDownLoad, 0) as canDownLoad from es_rt t left join es_rtprop p on p.rtId=t.id where ifnull(@p0,'')='' or (select isAdmin from es_user where id=@p0)<>0 or t.id in (select rtId from es_rtacl where userId=@p0) order by t.menuPath, t.name", m_filter.userId).Rows
                 Dim t As New ESTmp
                 t.conn(m_state)
                 t.rtId = x("id") : t.rtName = x("name") : t.ClassFullName = x("menuPath")
@@ -172,28 +172,8 @@ Namespace ESCore
         Inherits ESTmpClass
     End Class
 
-    ' The members that sysTmpAuth reads of a template's sheets (the sheets themselves are template content).
-
-    Partial Public Class ESxlTables
-        Public Sub connect(ByVal state As CESType_ConnState)
-            conn(state)
-        End Sub
-
-        Public Function GetAll(ByVal rtId As String) As Boolean
-            Return GetAll(rtId, "", False)
-        End Function
-    End Class
-
     Public Class ESxlTablesClass
         Inherits ESxlTables
-    End Class
-
-    Partial Public Class ESxlTable
-        Public Name As String = ""
-    End Class
-
-    Partial Public Class ESxlField
-        Public Name As String = ""
     End Class
 
 End Namespace

@@ -212,14 +212,6 @@ Namespace ESCore
         Inherits ESNoticeList
     End Class
 
-    Public Structure CESType_TmpProp
-        Public canDownLoad As Integer
-    End Structure
-
-    Partial Public Class ESTmp
-        Public Prop As CESType_TmpProp
-    End Class
-
     ' The tables of a template and their rows are kept by the forms' part of the stand-in; the lists of form rows
     ' (tid other than 0) read them through these members.
     Partial Public Class ESxlTable

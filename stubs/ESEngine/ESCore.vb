@@ -21,12 +21,21 @@ Namespace ESCore
 
     Public Enum CESEnum_TabStyle
         ESTS_1 = 1
+        ESTS_N = 2
         ESTS_X = 3
         ES_RANK_GSN = 3
+        ' The same styles as the workbook model names them: fixed (one row), rows downward, cross, columns across.
+        TABSTYLE_GD = 1
+        TABSTYLE_CB = 2
+        TABSTYLE_ZH = 3
+        TABSTYLE_BC = 4
     End Enum
 
     Public Enum CESEnum_StdType
         ES_STD_NONE = 0
+        CES_List = 1
+        CES_Tree = 2
+        CES_Dynamic = 4
     End Enum
 
     Public Enum CESEnum_GetRight
@@ -290,11 +299,12 @@ Namespace ESCore
             MyBase.conn(state)
         End Sub
 
-        Public Function GetOne(ByVal rtId As String, ByVal p2 As Integer) As Boolean
+        Public Function GetOne(ByVal rtId As String, Optional ByVal p2 As Integer = 1) As Boolean
             ClearErr()
             Dim v As Object = Store.Scalar("select name from es_rt where id=@p0", rtId)
             If v Is Nothing Then Return Fail(24630, "No such template: " & rtId)
             rtName = v
+            LoadProp(rtId)
             Return True
         End Function
     End Class
@@ -334,7 +344,7 @@ Namespace ESCore
         End Sub
     End Class
 
-    Public Class ESRepCase
+    Partial Public Class ESRepCase
         Inherits EngineObject
 
         Public Sub connect(ByVal state As CESType_ConnState)
@@ -402,7 +412,7 @@ Namespace ESCore
 
         Public Id As Integer
         Public style As CESEnum_TabStyle
-        Public ReadOnly Fields As New List(Of ESxlField)
+        Public ReadOnly Fields As New ESxlFields
 
         Public Function GetGrpTree(ByVal userId As String, ByVal withFlow As Integer, ByVal taskId As Long, ByRef rest As String, Optional ByVal p5 As Object = Nothing) As IRecordset
             NotHeld()
@@ -414,15 +424,11 @@ Namespace ESCore
     Partial Public Class ESxlTables
         Inherits EngineList(Of ESxlTable)
 
-        Public Function GetAll(ByVal rtId As String, ByVal localDBKey As String, ByVal p3 As Boolean) As Boolean
-            Return NotHeld()
-        End Function
-
         Public Function setUserAuthData(ByVal rtId As String, ByVal userId As String, ByVal tId As Integer) As Boolean
             Return NotHeld()
         End Function
 
-        Default Public Overloads ReadOnly Property Item(ByVal key As String) As ESxlTable
+        Default Public Overloads ReadOnly Property Item(ByVal key As String) As ESxlTable Implements _ESxlTables.Item
             Get
                 Return m_items.Find(Function(t) "T" & t.Id = key)
             End Get

@@ -238,7 +238,7 @@ Namespace ESSa10
         End Function
 
         ''' <summary>The users whose ids ("1,2,...") are given.</summary>
-        Public Function GetAllInUsers(ByVal ids As String, ByVal p2 As Object) As Boolean
+        Public Function GetAllInUsers(ByVal ids As String, Optional ByVal p2 As Object = Nothing) As Boolean
             Return Fill("instr(',' || @p0 || ',', ',' || u.id || ',') > 0", If(ids, ""))
         End Function
 

@@ -150,7 +150,7 @@ Namespace ESSa10
     End Class
 
     ''' <summary>One user: GetOne loads its fields; a request for an account fills them and calls Reg.</summary>
-    Public Class ESUser
+    Partial Public Class ESUser
         Inherits EngineObject
 
         Public Id, uType As Integer

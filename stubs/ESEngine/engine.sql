@@ -136,5 +136,30 @@ ALTER TABLE es_wi ADD COLUMN isFirst INTEGER NOT NULL DEFAULT 0;
 ALTER TABLE es_wi ADD COLUMN held INTEGER NOT NULL DEFAULT 0;
 CREATE TABLE es_proc (id INTEGER PRIMARY KEY, rtId TEXT NOT NULL, rcId TEXT NOT NULL DEFAULT '', name TEXT NOT NULL DEFAULT '', creBy INTEGER NOT NULL DEFAULT 0, creDate TEXT NOT NULL);
 CREATE TABLE es_msg (id INTEGER PRIMARY KEY, userId INTEGER NOT NULL, fromName TEXT NOT NULL DEFAULT '', body TEXT NOT NULL, sendTime TEXT NOT NULL);
--- Templates that the download tree (ShowRt) offers.
-ALTER TABLE es_rt ADD COLUMN canDownLoad INTEGER NOT NULL DEFAULT 1;
+-- Template content (issue 6), put in by a template's SQL file (see the README): its sheets; its tables (style 1: one
+-- row, 2: repeating rows); their fields (baseType as CESEnum_BaseType; r, c: the cell on the tables's sheet, for a
+-- repeating table its first row; stdName: the standard list or tree that fills it; required: it must be filled); properties (webfillable ...);
+-- pre-save rules (cond: an SQL expression over the fields F<id> of table tabId that each of its rows must meet, msg:
+-- what a refusal says).
+CREATE TABLE es_rtsheet (rtId TEXT NOT NULL, no INTEGER NOT NULL, name TEXT NOT NULL, PRIMARY KEY (rtId, no));
+CREATE TABLE es_rttab (rtId TEXT NOT NULL, id INTEGER NOT NULL, name TEXT NOT NULL, sheet INTEGER NOT NULL, style INTEGER NOT NULL DEFAULT 1, PRIMARY KEY (rtId, id));
+CREATE TABLE es_rtfld (
+  rtId TEXT NOT NULL, id INTEGER NOT NULL, tabId INTEGER NOT NULL, name TEXT NOT NULL, baseType INTEGER NOT NULL DEFAULT 2,
+  r INTEGER NOT NULL, c INTEGER NOT NULL, stdName TEXT NOT NULL DEFAULT '', required INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (rtId, id)
+);
+CREATE TABLE es_rtprop (rtId TEXT PRIMARY KEY, webfillable INTEGER NOT NULL DEFAULT 1, canDownLoad INTEGER NOT NULL DEFAULT 0,
+  popWinOnSave INTEGER NOT NULL DEFAULT 0, promptNext INTEGER NOT NULL DEFAULT 0, promptPrint INTEGER NOT NULL DEFAULT 0, noPromptAfterSave INTEGER NOT NULL DEFAULT 0);
+CREATE TABLE es_rule (rtId TEXT NOT NULL, id INTEGER NOT NULL, tabId INTEGER NOT NULL, cond TEXT NOT NULL, msg TEXT NOT NULL, PRIMARY KEY (rtId, id));
+-- Standard data: lists (stdType 1) and trees (2) of key/value items; fk: the parent item's key in a tree. A tree's
+-- picker may take several items (multiSelect), only leaves (leafOnly), and typed text beside them (mia).
+CREATE TABLE es_std (id INTEGER PRIMARY KEY, name TEXT NOT NULL UNIQUE, stdType INTEGER NOT NULL DEFAULT 1,
+  multiSelect INTEGER NOT NULL DEFAULT 0, leafOnly INTEGER NOT NULL DEFAULT 1, mia INTEGER NOT NULL DEFAULT 0);
+CREATE TABLE es_stdval (stdName TEXT NOT NULL, k TEXT NOT NULL, v TEXT NOT NULL, fk TEXT NOT NULL DEFAULT '', PRIMARY KEY (stdName, k));
+-- Cases: a filled template, and its values by table, row (1 in a one-row table) and field.
+CREATE TABLE es_case (rcId INTEGER PRIMARY KEY, rtId TEXT NOT NULL, userId INTEGER NOT NULL, creTime TEXT NOT NULL, updTime TEXT NOT NULL);
+CREATE TABLE es_casev (rcId INTEGER NOT NULL, tabId INTEGER NOT NULL, rn INTEGER NOT NULL, fldId INTEGER NOT NULL, v TEXT, PRIMARY KEY (rcId, tabId, rn, fldId));
+-- A template's process: its tasks (the first is the lowest id; nextIds: the tasks a step may go on to, comma-separated;
+-- roles, depts: whom the next step may be sent to, as the pre-save dialog offers them). A work item (es_wi) keeps its
+-- case (rcId) and the step before it (prevWiId).
+CREATE TABLE es_wft (rtId TEXT NOT NULL, id INTEGER NOT NULL, name TEXT NOT NULL, nextIds TEXT NOT NULL DEFAULT '',
+  roles TEXT NOT NULL DEFAULT '', depts TEXT NOT NULL DEFAULT '', PRIMARY KEY (rtId, id));

@@ -122,6 +122,12 @@ Namespace Global.ESWeb10.Resources
             End Get
         End Property
 
+        Public Shared ReadOnly Property S00149 As String
+            Get
+                Return ResourceManager.GetString("S00149")
+            End Get
+        End Property
+
         Public Shared ReadOnly Property S00186 As String
             Get
                 Return ResourceManager.GetString("S00186")
@@ -230,6 +236,18 @@ Namespace Global.ESWeb10.Resources
             End Get
         End Property
 
+        Public Shared ReadOnly Property S00316 As String
+            Get
+                Return ResourceManager.GetString("S00316")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00317 As String
+            Get
+                Return ResourceManager.GetString("S00317")
+            End Get
+        End Property
+
         Public Shared ReadOnly Property S00348 As String
             Get
                 Return ResourceManager.GetString("S00348")
@@ -287,6 +305,12 @@ Namespace Global.ESWeb10.Resources
         Public Shared ReadOnly Property S01041 As String
             Get
                 Return ResourceManager.GetString("S01041")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S24575 As String
+            Get
+                Return ResourceManager.GetString("S24575")
             End Get
         End Property
 
