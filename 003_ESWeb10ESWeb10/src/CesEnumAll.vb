@@ -18,15 +18,6 @@ Public Enum CESEnum_CompOp
     opNull = 10
 End Enum
 
-'主界面上定义默认先开哪个窗口
-Public Enum CESEnum_DefaultWin
-    none = 0
-    myWork = 1
-    repFill = 2
-    OpenTmp = 3
-    newRep = 4
-End Enum
-
 '待办和已办的显示方式
 Public Enum CesEnum_ShowDoneWiType
     CesShowDoneWiAll = 0
