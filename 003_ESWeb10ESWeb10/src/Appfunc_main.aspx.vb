@@ -42,6 +42,7 @@ Public Class Appfunc_main
                 Exit Sub
             End If
             book.IsNew = book.RcId = ""
+            If Request.QueryString("hasTransData") = "1" Then openLink.PassTransData(Session, book.kk, m_tables, thisConn.localDba)
             Dim data As New BookData With {.thisBook = book, .TpXml = Text.Encoding.UTF8.GetBytes(TpXml(tmp).OuterXml)}
             FillCells(data)
             EsWebCore.SaveBookToSession(Me, New BaseBook(thisConn, data))

@@ -103,9 +103,9 @@ Public Class FileUpload
         Dim s As String = "{isOk:false,errNum:-29,errMsg:'error'}"
         Dim filePath
         removePicFromXMl(sSheetNo, lR, lC, sFldId)
-        filePath = Server.MapPath("..") & "\chart\" & fileName
+        filePath = Path.Combine(Server.MapPath(".."), "chart", fileName)
         Try
-            If IsInsideFolder(Server.MapPath("..") & "\chart", filePath) Then
+            If IsInsideFolder(Path.Combine(Server.MapPath(".."), "chart"), filePath) Then
                 System.IO.File.Delete(filePath)
             End If
         Catch ex As Exception
@@ -137,8 +137,8 @@ Public Class FileUpload
                 sFileName = arrFullName(arrFullName.Length - 1)
                 sExt = Mid$(sFileName, InStrRev(sFileName, ".") + 1)
                 Dim sNewFileName As String = sRandomFileName & "_" & sFileName
-                sFilePath = Server.MapPath("..") & "\chart\" & sNewFileName
-                If Not IsInsideFolder(Server.MapPath("..") & "\chart", sFilePath) Then
+                sFilePath = Path.Combine(Server.MapPath(".."), "chart", sNewFileName)
+                If Not IsInsideFolder(Path.Combine(Server.MapPath(".."), "chart"), sFilePath) Then
                     sCellType += "feedback(""" & mRm.GetString("S00270") & """);"
                     bError = True
                 Else
@@ -208,7 +208,7 @@ Public Class FileUpload
         Return True
     End Function
     Private Function IsInsideFolder(ByVal baseDir As String, ByVal candidate As String) As Boolean
-        Dim sBase As String = Path.GetFullPath(baseDir).TrimEnd("\"c) & "\"
+        Dim sBase As String = Path.GetFullPath(baseDir).TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
         Dim sFull As String = Path.GetFullPath(candidate)
         Return sFull.Length > sBase.Length AndAlso sFull.StartsWith(sBase, StringComparison.OrdinalIgnoreCase)
     End Function

@@ -34,7 +34,7 @@ Public Class delFile
         ' Directory parts are dropped, keeping only the text after the last slash or backslash.
         ' For example, "a/b\c.png" becomes "c.png".
         oPath = oPath.Substring(oPath.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1)
-        Dim path As String = Server.MapPath("../chart") & "\" & oPath
+        Dim path As String = IO.Path.Combine(Server.MapPath("../chart"), oPath)
         ' A file that does not exist is not an error, and success is still reported.
         If IO.File.Exists(path) Then IO.File.Delete(path)
         oResult.Add("isOk", True)

@@ -109,6 +109,7 @@ Partial Public Class openLink
                                         arrLink(0, cnt) = arrKv(0)
                                         arrLink(1, cnt) = oLinkFld.BaseType
                                         arrLink(2, cnt) = GetVal(oLinkFld, oLinkTable.style, CLng(r1), CLng(c1))
+                                        arrLink(5, cnt) = arrKv(0)
                                         If UBound(arrItem) > 0 Then
                                             arrLink(3, cnt) = arrItem(1)
                                             arrLink(4, cnt) = arrItem(2)
@@ -133,7 +134,7 @@ Partial Public Class openLink
                                             url = url & "|" & arrLink(0, idx) & "=" & arrLink(2, idx)
                                         End If
                                     Next
-                                    Server.Transfer("openLinkBlank.aspx?newUrl=" & url)
+                                    Server.Transfer("openLinkBlank.aspx?newUrl=" & Server.UrlEncode(url))
                                     Return
                                 End If
                                 rcId = ""
@@ -233,23 +234,23 @@ Partial Public Class openLink
         Dim sheetIdx As Integer = f.SheetId - 1
         row = r
         col = c
-        oFXe = moTpRoot.SelectSingleNode("ts/t/f[@i=" & f.Id & "]")
+        oFXe = moTpRoot.SelectSingleNode("t/f[@i=" & f.Id & "]")
         If oFXe Is Nothing Then
             Return vbEmpty
         End If
         If style = 1 Then
-            row = CLng(oFXe.GetAttribute("r1"))
-            col = CLng(oFXe.GetAttribute("c1"))
+            row = CLng(oFXe.GetAttribute("r"))
+            col = CLng(oFXe.GetAttribute("c"))
         ElseIf style = 2 Then
-            col = CLng(oFXe.GetAttribute("c1"))
+            col = CLng(oFXe.GetAttribute("c"))
         ElseIf style = 3 Then
-            row = CLng(oFXe.GetAttribute("r1"))
+            row = CLng(oFXe.GetAttribute("r"))
         ElseIf style = 4 Then
             hm = oFXe.GetAttribute("hm")
             If CDbl(hm) = 1 Then
-                col = CLng(oFXe.GetAttribute("c1"))
+                col = CLng(oFXe.GetAttribute("c"))
             ElseIf CDbl(hm) = 2 Then
-                row = CLng(oFXe.GetAttribute("r1"))
+                row = CLng(oFXe.GetAttribute("r"))
             End If
         End If
         oValue = thisBookData.ArrV(sheetIdx)(row)(col).item("v")

@@ -27,6 +27,8 @@ Namespace ESCommon
         ESDT_int = 2
         ESDT_Double = 3
         ESDT_sString = 4
+        [String] = 1
+        Number = 3
         DATA_TYPE_NUMERIC = 3
         DATA_TYPE_DATETIME = 4
     End Enum

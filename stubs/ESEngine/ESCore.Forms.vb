@@ -79,6 +79,7 @@ Namespace ESCore
                 For Each f As DataRow In Store.Query("select f.*, ifnull(s.stdType, 0) as std from es_rtfld f left join es_std s on s.name=f.stdName where f.rtId=@p0 and f.tabId=@p1 order by f.r, f.c", rtId, t.Id).Rows
                     t.Fields.Add(New ESxlField With {.Id = CLng(f("id")), .TabId = t.Id, .Name = f("name"), .BaseType = CInt(f("baseType")),
                                  .r = CInt(f("r")), .c = CInt(f("c")), .stdName = f("stdName"), .stdType = CInt(f("std")), .NotNull = CLng(f("required")) <> 0})
+                    t.Fields(t.Fields.Count - 1).ReadLink(f, t.Sheet)
                 Next
                 m_items.Add(t)
             Next
@@ -142,6 +143,7 @@ Namespace ESCore
                 Next
                 tr.Commit()
             End Using
+            If rcId <> "" Then CopyLinksAndPics(kk, rcId, False)
             Return True
         End Function
 
@@ -228,6 +230,7 @@ Namespace ESCore
                 Next
                 tr.Commit()
             End Using
+            CopyLinksAndPics(kk, rcId, True)
             isNew = False
             updId = rcId
             prompt = ""

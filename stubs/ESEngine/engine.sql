@@ -163,3 +163,16 @@ CREATE TABLE es_casev (rcId INTEGER NOT NULL, tabId INTEGER NOT NULL, rn INTEGER
 -- case (rcId) and the step before it (prevWiId).
 CREATE TABLE es_wft (rtId TEXT NOT NULL, id INTEGER NOT NULL, name TEXT NOT NULL, nextIds TEXT NOT NULL DEFAULT '',
   roles TEXT NOT NULL DEFAULT '', depts TEXT NOT NULL DEFAULT '', PRIMARY KEY (rtId, id));
+-- Links between cases, attachments and pictures, printing (issue 7): a field's link (linkType 1: a case of linkRtId, 2: the
+-- address linkUrl, 3: a case of the template named in the cell; linkPara "linkedFldId=thisFldId[:match:pass],…";
+-- linkEditMode 0 read-only, 1 editable, 2 a new case when none matches); a case's print time and count; its attachments
+-- (es_caselink) and pictures (es_casepic), files under the application's chart folder.
+ALTER TABLE es_rtfld ADD COLUMN linkType INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE es_rtfld ADD COLUMN linkPara TEXT NOT NULL DEFAULT '';
+ALTER TABLE es_rtfld ADD COLUMN linkRtId TEXT NOT NULL DEFAULT '';
+ALTER TABLE es_rtfld ADD COLUMN linkUrl TEXT NOT NULL DEFAULT '';
+ALTER TABLE es_rtfld ADD COLUMN linkEditMode INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE es_case ADD COLUMN printTime TEXT;
+ALTER TABLE es_case ADD COLUMN printCount INTEGER NOT NULL DEFAULT 0;
+CREATE TABLE es_caselink (rcId TEXT NOT NULL, no TEXT, state INTEGER, name TEXT, type TEXT, path TEXT, rtfId TEXT, sh TEXT, r TEXT, c TEXT, display TEXT, fileName TEXT);
+CREATE TABLE es_casepic (rcId TEXT NOT NULL, no TEXT, state INTEGER, name TEXT, type TEXT, path TEXT, rtfId TEXT, sh TEXT, r TEXT, c TEXT);

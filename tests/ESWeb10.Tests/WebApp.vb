@@ -73,7 +73,7 @@ Public Class WebCollection
 End Class
 
 ''' <summary>One browser: its cookies, and the hidden fields of Web Forms pages.</summary>
-Public Class Browser
+Partial Public Class Browser
     Private ReadOnly m_app As WebApp
     Private ReadOnly m_client As HttpClient
 
