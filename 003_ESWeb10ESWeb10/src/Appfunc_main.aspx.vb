@@ -97,6 +97,7 @@ Public Class Appfunc_main
                 fe.SetAttribute("nn", IIf(f.NotNull, 1, 0))
             Next
         Next
+        EsMsChart.AddCharts(root, tmp, Server.MapPath("../chart/"))
         Return root
     End Function
 
@@ -200,6 +201,7 @@ Public Class Appfunc_main
                 End If
                 sb.Append("</table>")
             Next
+            sb.Append(EsMsChart.ChartImgs(Session, ViewState("k"), sh))
             sb.Append("</fieldset>")
         Next
         litForm.Text = sb.ToString

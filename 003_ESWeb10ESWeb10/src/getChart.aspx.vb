@@ -82,6 +82,7 @@ Public Class getChart
 
 
         oResult.Add("isOk", Not Me.mbHasError)
+        If Not Me.mbHasError Then oResult.Add("src", sChartRet)
         If Me.mbHasError Then
             oResult.Add("errNum", Me.miErrNum)
             oResult.Add("errMsg", Me.msErrMsg)
@@ -98,6 +99,7 @@ Public Class getChart
     ''' 更新图表
     ''' </summary>
     ''' <param name="filePath">图表临时文件</param>
+    ''' <param name="s">the chart image's address, once drawn</param>
     ''' <param name="chartType">
     '''                  owcChInChartType.owcChInBarClustered = 51,
     '''         owcChInBarStacked = 52,
@@ -149,7 +151,7 @@ Public Class getChart
     '''         owcChInLineStacked = 1185,
     '''         owcChInLineStacked100 = 1186
     ''' </param>
-    Private Function updateChart(ByVal filePath As String, ByVal chartType As Integer, ByVal s As String) As Boolean
+    Private Function updateChart(ByVal filePath As String, ByVal chartType As Integer, ByRef s As String) As Boolean
 
         Dim xmlDoc As New XmlDocument
         ' With no resolver, references inside the decrypted template are not fetched from outside.
@@ -181,6 +183,7 @@ Public Class getChart
             ' reported as -89.
             Dim formatObj As New ESFormat(tpRoot.SelectSingleNode("WebContent").SelectSingleNode("sts"))
             ExprotOneChartImage(eChart, mArrv, formatObj, tpRoot)
+            s = "../chart/" & IO.Path.GetFileName(filePath)
             updateChart = True
         Catch ex As Exception
             Me.mbHasError = True

@@ -1,7 +1,7 @@
 ' Stand-in for the engine's ESCore library, its part for links between cases, a case's attachments and pictures and its
 ' printing: link fields (es_rtfld's link columns), the case that a link field leads to (ESM.GetLinkCaseRcId), a user's
 ' rights on a template (ESM.GetTmpAcl_withUser, es_tmpacl), a work item or a case by id (ESWorkItem, ESRepCase.GetOne),
-' a case's print time (es_case.printTime), and a case's attachments and pictures (es_caselink, es_casepic: what the
+' a case's print time (es_case.printTime), a template's charts (es_rtchart), and a case's attachments and pictures (es_caselink, es_casepic: what the
 ' local tables case_link/case_pic of its workbook hold), on the engine stand-in's SQLite store.
 Imports ESCommon
 
@@ -92,6 +92,13 @@ Namespace ESCore
                 End Using
             Next
         End Sub
+    End Class
+
+    Partial Public Class ESTmp
+        ''' <summary>The charts of the template that GetOne read (es_rtchart): id, sheet, name, chartType, r1, c1, r2, c2.</summary>
+        Public Function GetCharts() As DataTable
+            Return Store.Query("select id, sheet, name, chartType, r1, c1, r2, c2 from es_rtchart where rtId=@p0 order by id", rtId)
+        End Function
     End Class
 
     ''' <summary>A work item by its id.</summary>

@@ -176,3 +176,7 @@ ALTER TABLE es_case ADD COLUMN printTime TEXT;
 ALTER TABLE es_case ADD COLUMN printCount INTEGER NOT NULL DEFAULT 0;
 CREATE TABLE es_caselink (rcId TEXT NOT NULL, no TEXT, state INTEGER, name TEXT, type TEXT, path TEXT, rtfId TEXT, sh TEXT, r TEXT, c TEXT, display TEXT, fileName TEXT);
 CREATE TABLE es_casepic (rcId TEXT NOT NULL, no TEXT, state INTEGER, name TEXT, type TEXT, path TEXT, rtfId TEXT, sh TEXT, r TEXT, c TEXT);
+-- A template's charts (issue 7): the data of sheet `sheet` in the cells r1..r2, c1..c2 (the first row: the series' names,
+-- the first column: the categories, each further column a series), drawn as chartType (Excel's chart type numbers).
+CREATE TABLE es_rtchart (rtId TEXT NOT NULL, id INTEGER NOT NULL, sheet INTEGER NOT NULL, name TEXT NOT NULL DEFAULT '',
+  chartType INTEGER NOT NULL DEFAULT 51, r1 INTEGER NOT NULL, c1 INTEGER NOT NULL, r2 INTEGER NOT NULL, c2 INTEGER NOT NULL, PRIMARY KEY (rtId, id));

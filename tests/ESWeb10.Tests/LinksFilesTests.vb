@@ -12,7 +12,8 @@ Public Class LinksFilesTests
         m_app = app
         m_app.Store(File.ReadAllText(Path.Combine(app.Root, "templates", "expense.sql")))
         ' Fields: 101 Title, 102 Ref (opens the LNK case titled so, mode 1: editable), 103 NewRef (mode 2: a new case with the
-        ' title passed when none matches), 104 Site (an outside address, with the title), 105 Region (a tree: the form's key).
+        ' title passed when none matches), 104 Site (an outside address, with the title), 105 Region (a tree: the form's key);
+        ' sheet 2: rows of 106 Label and 107 Qty, and a chart of them.
         m_app.Store("INSERT OR REPLACE INTO es_rt (id, name, menuPath) VALUES ('LNK', 'Linked', 'Tests');
             INSERT OR REPLACE INTO es_rtacl (rtId, userId, itmType) VALUES ('LNK', 1, 'TRWC');
             INSERT OR REPLACE INTO es_rtsheet (rtId, no, name) VALUES ('LNK', 1, 'Main');
@@ -21,7 +22,11 @@ Public Class LinksFilesTests
               ('LNK', 101, 101, 'Title', 2, 2, 2, '', 0, '', '', '', 0), ('LNK', 102, 101, 'Ref', 2, 3, 2, '', 1, '101=102', 'LNK', '', 1),
               ('LNK', 103, 101, 'NewRef', 2, 4, 2, '', 1, '101=103:1:1', 'LNK', '', 2),
               ('LNK', 104, 101, 'Site', 2, 5, 2, '', 2, 'q=101', '', @p0, 0), ('LNK', 105, 101, 'Region', 4, 6, 2, 'Regions', 0, '', '', '', 0);
-            DELETE FROM es_tmpacl WHERE rtId = 'LNK';", m_app.BaseUrl & "index.aspx")
+            DELETE FROM es_tmpacl WHERE rtId = 'LNK';
+            INSERT OR REPLACE INTO es_rtsheet (rtId, no, name) VALUES ('LNK', 2, 'Data');
+            INSERT OR REPLACE INTO es_rttab (rtId, id, name, sheet, style) VALUES ('LNK', 102, 'Data', 2, 2);
+            INSERT OR REPLACE INTO es_rtfld (rtId, id, tabId, name, baseType, r, c) VALUES ('LNK', 106, 102, 'Label', 2, 2, 1), ('LNK', 107, 102, 'Qty', 1, 2, 2);
+            INSERT OR REPLACE INTO es_rtchart (rtId, id, sheet, name, chartType, r1, c1, r2, c2) VALUES ('LNK', 1, 2, 'Qty by label', 51, 1, 1, 4, 2);", m_app.BaseUrl & "index.aspx")
     End Sub
 
     ''' <summary>A case of LNK with the given title, made in the store.</summary>
@@ -143,6 +148,24 @@ Public Class LinksFilesTests
         Assert.Matches("bOk\W+true", b.Post("RequestUrl/delFile.aspx", New Dictionary(Of String, String) From {{"sfN", "../web.config/" & name}}, xhId:="1"))
         Assert.False(IO.File.Exists(file))
         Assert.True(IO.File.Exists(Path.Combine(m_app.Root, "web", "web.config")))
+    End Sub
+
+    <Fact>
+    Public Sub Chart_DrawnWithTheForm_AndRedrawnWithANewTypeAndData()
+        Dim k = "", form = ""
+        Dim b = OpenForm(k, form)
+        Dim src = Regex.Match(form, "<img class=""chart"" alt=""Qty by label"" src=""(\.\./chart/\w+\.png)""").Groups(1).Value
+        Dim file = Path.Combine(m_app.Root, "web", src.Substring(3))
+        Dim before = IO.File.ReadAllBytes(file)
+        Dim data = "[{""t"":1,""r"":2,""c"":1,""v"":""a""},{""t"":1,""r"":2,""c"":2,""v"":""5""},{""t"":1,""r"":3,""c"":1,""v"":""b""},{""t"":1,""r"":3,""c"":2,""v"":""15""}]"
+        Dim answer = b.Post("RequestUrl/getChart.aspx?k=" & k, New Dictionary(Of String, String) From {{"p", src & "?1"}, {"t", "61"}, {"data", data}}, xhId:="5")
+        Assert.Matches("isOk\W+true", answer)
+        Assert.Contains(src, answer)
+        Assert.NotEqual(before, IO.File.ReadAllBytes(file))
+        Dim after As New Drawing.Bitmap(New MemoryStream(IO.File.ReadAllBytes(file)))
+        Assert.NotEqual(Drawing.Color.White.ToArgb, after.GetPixel(185, 60).ToArgb)
+        Assert.Matches("errNum\W+-69", b.Post("RequestUrl/getChart.aspx?k=" & k, New Dictionary(Of String, String) From {{"p", src}, {"t", ""}, {"data", ""}}, xhId:="5"))
+        Assert.Matches("isOk\W+false", b.Post("RequestUrl/getChart.aspx?k=" & k, New Dictionary(Of String, String) From {{"p", "../chart/none.png"}, {"t", "61"}, {"data", ""}}, xhId:="5"))
     End Sub
 
     <Fact>
