@@ -204,6 +204,7 @@ Public Class Appfunc_main
             sb.Append(EsMsChart.ChartImgs(Session, ViewState("k"), sh))
             sb.Append("</fieldset>")
         Next
+        sb.Append(FileUpload.ListHtml(thisConn.localDba, book.kk))
         litForm.Text = sb.ToString
     End Sub
 

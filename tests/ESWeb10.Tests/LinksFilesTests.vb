@@ -129,6 +129,8 @@ Public Class LinksFilesTests
         Dim dialog = Web.HttpUtility.HtmlDecode(Regex.Match(saved, "<iframe name=""preSave"" id=""preSave"" src=""([^""]+)""").Groups(1).Value)
         Assert.Contains("保存成功。", b.Get("Appfunc/" & dialog))
         Assert.Equal("a.txt", CStr(m_app.Store("SELECT l.fileName FROM es_caselink l JOIN es_casev v ON v.rcId = l.rcId WHERE v.v = @p0 AND l.no = @p1", t, no)))
+        Dim rcId = CStr(m_app.Store("SELECT rcId FROM es_casev WHERE fldId = 101 AND v = @p0", t))
+        Assert.Contains("<a href=""../chart/" & no & "_a.txt"">a.txt</a>", b.Get("Appfunc/main.aspx?repref=LNK&isReadOnly=1&rcId=" & rcId))
 
         Dim del = b.Post("RequestUrl/FileUploadStatus.aspx?k=" & k, New Dictionary(Of String, String) From {
                          {"fileName", no & "_a.txt"}, {"OpType", "DeleteFile"}, {"ExtraParas", no & "|0-5-2"}}, xhId:="7")
