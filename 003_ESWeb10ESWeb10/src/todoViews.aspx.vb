@@ -335,6 +335,13 @@ Public Class Main_todoViews
         If panelMain.Controls.Count > 0 Then
             panelMain.Controls.Clear()
         End If
+        ' The detail column: each table after the first, for the selected row.
+        If miTid <> 0 Then
+            For i = 2 To m_oTabs.Count
+                newDetailTable(m_oTabs.Item(i), dbGrid1.SelectedItem.Cells(thisColIndex.rcId + miFixCol).Text, dbGrid1.SelectedItem.Cells(thisColIndex.wiId + miFixCol).Text,
+                               CESEnum_wiState.WFISSUPEND Or CESEnum_wiState.WFISRUNNING, CESEnum_wiState1.WFISNOTACTION)
+            Next
+        End If
         Exit Sub
 ' Empty or failed query: hide the grid and reset to a single page, so the pager shows page 1 of 1
 ' with all links disabled.

@@ -104,10 +104,10 @@ Namespace ESCore
         Inherits EngineObject
 
         ' The columns a list may show (the c entries of the fields XML) and the system columns after them.
-        Private Shared ReadOnly m_cols As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
+        Friend Shared ReadOnly m_cols As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
             {"tName", "t.name"}, {"CreByName", "coalesce(c.name,'')"}, {"CreDate", "w.creDate"}, {"wiDesc", "w.wiDesc"},
             {"dlDate", "w.dlDate"}, {"ComDate", "w.comDate"}, {"ComByName_A", "coalesce(a.name,'')"}}
-        Private Const SysCols As String = "w.id as _wiId, w.rcId as _rcId, w.state1 as _state1, w.isFirst as _first, w.dlDate as _dlDate, 0 as _lockState, 0 as _lockDeleteState, 1 as _del"
+        Friend Const SysCols As String = "w.id as _wiId, w.rcId as _rcId, w.state1 as _state1, w.isFirst as _first, w.dlDate as _dlDate, 0 as _lockState, 0 as _lockDeleteState, 1 as _del"
 
         Public Sub connect(ByVal state As CESType_ConnState)
             conn(state)
@@ -155,7 +155,7 @@ Namespace ESCore
         End Function
 
         ''' <summary>A copy of t whose date columns hold DateTime values.</summary>
-        Private Shared Function Typed(ByVal t As DataTable, ByVal dates As List(Of String)) As DataTable
+        Friend Shared Function Typed(ByVal t As DataTable, ByVal dates As List(Of String)) As DataTable
             For Each d As String In dates
                 Dim c As DataColumn = t.Columns(d), n As New DataColumn(d & "~", GetType(Date))
                 t.Columns.Add(n)
@@ -210,28 +210,6 @@ Namespace ESCore
 
     Public Class ESNoticeListClass
         Inherits ESNoticeList
-    End Class
-
-    ' The tables of a template and their rows are kept by the forms' part of the stand-in; the lists of form rows
-    ' (tid other than 0) read them through these members.
-    Partial Public Class ESxlTable
-        Public [Alias] As String = ""
-
-        Public Function GetData(ByVal userId As Object, Optional ByVal filter As String = "", Optional ByVal rcId As String = "", Optional ByVal tid As Integer = 0,
-                                Optional ByVal pageSize As Integer = 0, Optional ByVal page As Integer = 1, Optional ByVal cond As String = "", Optional ByVal showFlds As String = "",
-                                Optional ByVal state As CESEnum_wiState = CESEnum_wiState.wiState_ALL, Optional ByVal state1 As CESEnum_wiState1 = CESEnum_wiState1.wiState1_normal,
-                                Optional ByVal wiId As String = "", Optional ByRef hiddenCols As String = "", Optional ByVal ordFld As String = "",
-                                Optional ByVal ordType As CESEnum_OrdType = CESEnum_OrdType.OrdType_Asc, Optional ByRef recCount As Integer = 0, Optional ByVal p16 As String = "") As IRecordset
-            NotHeld()
-            Return Nothing
-        End Function
-    End Class
-
-    Partial Public Class ESxlTables
-        Public Function ReplaceFilterFlds(ByVal cond As String, ByVal p2 As Boolean) As String
-            NotHeld()
-            Return ""
-        End Function
     End Class
 
 End Namespace

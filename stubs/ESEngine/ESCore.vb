@@ -1,6 +1,6 @@
 ' Stand-in for the engine's ESCore library: the parts that sign-in, sign-out and the menus use (ESM, ESMenu,
 ' ESAgentSet, ESNoticeList, ESTmp, ESTmpClass), working on the engine stand-in's SQLite store (see ESCommon.vb).
-' Workbooks, cases and their tables (ESxlTables, ESRepCase, ESQry, ...) are not held yet: those members report so.
+' Members that the stand-in does not hold yet (of ESRepCase, ESQry, ...) report so.
 Imports ESCommon
 
 Namespace ESCore
@@ -95,10 +95,6 @@ Namespace ESCore
         Public Sub TerminateSession(ByVal sesId As String)
             Store.Exec("update es_session set endTime=@p0 where sesId=@p1 and endTime is null", Store.Now(), sesId)
         End Sub
-
-        Public Function getBenchTmpTable(ByVal rtId As String, ByVal userId As String, ByVal tId As Integer, ByRef tabs As ESxlTables) As Boolean
-            Return NotHeld()
-        End Function
 
         Public Function picToLocal(ByVal picNo As String, ByVal p2 As Integer) As String
             NotHeld()
@@ -413,20 +409,11 @@ Namespace ESCore
         Public Id As Integer
         Public style As CESEnum_TabStyle
         Public ReadOnly Fields As New ESxlFields
-
-        Public Function GetGrpTree(ByVal userId As String, ByVal withFlow As Integer, ByVal taskId As Long, ByRef rest As String, Optional ByVal p5 As Object = Nothing) As IRecordset
-            NotHeld()
-            Return Nothing
-        End Function
     End Class
 
     ''' <summary>The tables of a template; Item takes a 1-based index or "T" and the table id.</summary>
     Partial Public Class ESxlTables
         Inherits EngineList(Of ESxlTable)
-
-        Public Function setUserAuthData(ByVal rtId As String, ByVal userId As String, ByVal tId As Integer) As Boolean
-            Return NotHeld()
-        End Function
 
         Default Public Overloads ReadOnly Property Item(ByVal key As String) As ESxlTable Implements _ESxlTables.Item
             Get

@@ -259,4 +259,71 @@ Public Class WorkListTests
         Assert.Equal("<TREENODES/>", b.Get("Appfunc/getTreeWi.aspx"))
         Assert.Contains("isOk:false", b.Post("Appfunc/getTreeProp.aspx", New Dictionary(Of String, String) From {{"tid", "1"}}, xhId:="1").Replace("""", ""))
     End Sub
+    ''' <summary>
+    ''' A case of templates/expense.sql (its title and department, and an item when given) with a work item of userId at
+    ''' task on it, to do (1) or done today (2).
+    ''' </summary>
+    Private Sub ExpCase(title As String, dept As String, userId As Long, state As Integer, Optional task As Integer = 1, Optional item As String = "")
+        m_app.Store(IO.File.ReadAllText(IO.Path.Combine(m_app.Root, "templates", "expense.sql")))
+        m_app.Store("INSERT INTO es_case (rtId, userId, creTime, updTime) VALUES ('EXP', @p0, datetime('now', 'localtime'), datetime('now', 'localtime'))", userId)
+        Dim rc = m_app.Store("SELECT max(rcId) FROM es_case")
+        m_app.Store("INSERT INTO es_casev (rcId, tabId, rn, fldId, v) VALUES (@p0, 1, 1, 1, @p1), (@p0, 1, 1, 2, @p2)", rc, title, dept)
+        If item <> "" Then m_app.Store("INSERT INTO es_casev (rcId, tabId, rn, fldId, v) VALUES (@p0, 2, 1, 5, @p1), (@p0, 2, 1, 7, '10')", rc, item)
+        m_app.Store("INSERT INTO es_wi (rtId, wftId, wftName, userId, state, rcId, creBy, creDate, comDate) VALUES ('EXP', @p0, 'Fill', @p1, @p2, " &
+                    "cast(@p3 AS TEXT), @p1, datetime('now', 'localtime'), CASE WHEN @p2 = 2 THEN datetime('now', 'localtime') END)", task, userId, state, rc)
+    End Sub
+
+    <Fact>
+    Public Sub TaskList_ShowsTheTasksFormRows_WithBatchAndDetail()
+        Dim t = "trip " & m_rt
+        ExpCase(t & " a", "Sales", m_aId, 1)
+        ExpCase(t & " b", "Finance", m_aId, 1, item:="Taxi " & m_rt)
+        ExpCase(t & " next", "Sales", m_aId, 1, task:=2)
+        ExpCase(t & " done", "Sales", m_aId, 2)
+        ExpCase(t & " theirs", "Sales", m_bId, 1)
+        Dim url = "main/todolist.aspx?tid1=1&repref=EXP"
+        Dim page = m_a.Get(url)
+        Assert.Contains(t & " a", page)
+        Assert.Contains(t & " b", page)
+        For Each other In {" next", " done", " theirs"}
+            Assert.DoesNotContain(t & other, page)
+        Next
+        Assert.Contains("id=""btnBatchDowi""", page)
+        Assert.Contains("Finance</td>", page)
+        Assert.DoesNotContain("Taxi " & m_rt, page)
+        Assert.Contains("Taxi " & m_rt, Click(m_a, url, t & " b", "明细"))
+        m_app.Store("INSERT INTO es_tmpacl (rtId, userId, fldsHidden) VALUES ('EXP', @p0, 'Department')", m_aId)
+        Assert.DoesNotContain("Finance</td>", m_a.Get(url))
+    End Sub
+
+    <Fact>
+    Public Sub DoneTaskList_ShowsTheTasksDoneRows_WithinTheDates()
+        ExpCase("done " & m_rt, "Sales", m_aId, 2)
+        ExpCase("todo " & m_rt, "Sales", m_aId, 1)
+        Dim page = m_a.Get("Appfunc/havedone.aspx?tid=1&repref=EXP")
+        Assert.Contains("done " & m_rt, page)
+        Assert.DoesNotContain("todo " & m_rt, page)
+        Dim past = Date.Today.AddDays(-10).ToString("yyyy-MM-dd"), yesterday = Date.Today.AddDays(-1).ToString("yyyy-MM-dd")
+        page = m_a.PostBack("Appfunc/DoWiCond.aspx", New Dictionary(Of String, String) From {
+            {"cond", "rboCond"}, {"txtStartDate", past}, {"txtEndDate", yesterday}, {"btnQry", "查询"}})
+        Assert.DoesNotContain("done " & m_rt, page)
+    End Sub
+
+    <Fact>
+    Public Sub GroupTree_ListsTheTasksGroups_AndANodeFiltersTheList()
+        ExpCase("s " & m_rt, "Sales", m_aId, 1)
+        ExpCase("f " & m_rt, "Finance", m_aId, 1)
+        Dim tree = m_a.Get("Appfunc/GetTreeGrp.aspx?flag=1&rtId=EXP_1&url=" & Uri.EscapeDataString("../main/todolist.aspx?tid1=1&repref=EXP"))
+        Assert.Contains("Text=""Finance""", tree)
+        Dim nav = Web.HttpUtility.HtmlDecode(Regex.Match(tree, "Text=""Sales"" NavigateUrl=""\.\./([^""]+)""").Groups(1).Value)
+        Dim page = m_a.Get(nav)
+        Assert.Contains("s " & m_rt, page)
+        Assert.DoesNotContain("f " & m_rt, page)
+    End Sub
+
+    <Fact>
+    Public Sub TaskLists_OfAnUnknownTaskOrTemplate_ShowTheEnginesMessage()
+        Assert.Contains("No such task: 99", m_a.Get("main/todolist.aspx?tid1=99&repref=EXP"))
+        Assert.Contains("No such template", m_a.Get("Appfunc/havedone.aspx?tid=1&repref=NONE" & m_rt))
+    End Sub
 End Class
