@@ -297,6 +297,20 @@ Public Class WorkListTests
     End Sub
 
     <Fact>
+    Public Sub TaskList_SortsByAField()
+        ExpCase("b-" & m_rt, "Sales", m_aId, 1)
+        ExpCase("a-" & m_rt, "Sales", m_aId, 1)
+        Dim url = "main/todolist.aspx?tid1=1&repref=EXP"
+        Dim html = m_a.Get(url)
+        Assert.True(html.IndexOf("b-" & m_rt) < html.IndexOf("a-" & m_rt))
+        Dim f = Browser.HiddenFields(html)
+        f("__EVENTTARGET") = Regex.Match(html, "__doPostBack\((?:'|&#39;)([^'&]+)(?:'|&#39;)[^>]*>Title<").Groups(1).Value
+        f("__EVENTARGUMENT") = ""
+        Dim page = m_a.Post(url, f)
+        Assert.True(page.IndexOf("a-" & m_rt) < page.IndexOf("b-" & m_rt))
+    End Sub
+
+    <Fact>
     Public Sub DoneTaskList_ShowsTheTasksDoneRows_WithinTheDates()
         ExpCase("done " & m_rt, "Sales", m_aId, 2)
         ExpCase("todo " & m_rt, "Sales", m_aId, 1)
