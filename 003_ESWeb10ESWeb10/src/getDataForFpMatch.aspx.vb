@@ -86,7 +86,7 @@ Partial Public Class getDataForFpMatch
                 bkp = thisBook.BookProp
                 ' With no workflow (wftId 0), the owner-act scope is widened to all. This also
                 ' changes the scope test just below.
-                If bkp.wftId = 0 Then   '模板功能
+                If Val(bkp.wftId) = 0 Then   '模板功能
                     If field.ScopeOfFpMatch = ESCore.CESEnum_ScopeOfFpMatch.FpMatchOwnerAct Then
                         field.ScopeOfFpMatch = ESCore.CESEnum_ScopeOfFpMatch.FpMatchAll
                     End If

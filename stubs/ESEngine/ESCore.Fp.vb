@@ -17,6 +17,8 @@ Namespace ESCore
     Partial Public Class ESxlField
         ''' <summary>Whose fingerprint the field asks for, as its template sets it.</summary>
         Public ScopeOfFpMatch As CESEnum_ScopeOfFpMatch
+        ''' <summary>For FpMatchSpecValue: the id of the field whose cell names the user.</summary>
+        Public RtfIdForFpMatch As Integer
     End Class
 
     Partial Public Class ESM

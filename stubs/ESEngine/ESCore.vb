@@ -29,6 +29,10 @@ Namespace ESCore
         TABSTYLE_CB = 2
         TABSTYLE_ZH = 3
         TABSTYLE_BC = 4
+        ' And as the fingerprint check names them: a field's own cell, a row of its column, a column of its row.
+        TabStyle_Horizon = 1
+        TabStyle_Vertical = 2
+        TabStyle_Simple = 4
     End Enum
 
     Public Enum CESEnum_StdType

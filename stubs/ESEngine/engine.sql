@@ -163,3 +163,7 @@ CREATE TABLE es_casev (rcId INTEGER NOT NULL, tabId INTEGER NOT NULL, rn INTEGER
 -- case (rcId) and the step before it (prevWiId).
 CREATE TABLE es_wft (rtId TEXT NOT NULL, id INTEGER NOT NULL, name TEXT NOT NULL, nextIds TEXT NOT NULL DEFAULT '',
   roles TEXT NOT NULL DEFAULT '', depts TEXT NOT NULL DEFAULT '', PRIMARY KEY (rtId, id));
+-- A field that asks for a fingerprint: whose (fpScope, as ESCore.CESEnum_ScopeOfFpMatch: 0 the work item's user, 1 all
+-- users, 2 the user that field fpFld's cell names).
+ALTER TABLE es_rtfld ADD COLUMN fpScope INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE es_rtfld ADD COLUMN fpFld INTEGER NOT NULL DEFAULT 0;

@@ -1,7 +1,11 @@
+Imports System.IO
 Imports CoESFpAppLib
 Imports CoESFpDriverLib
 
-''' <summary>Sign-in with a fingerprint (index.aspx, ESWeb10/matchFp.aspx) on templates made as 002's dialog makes them.</summary>
+''' <summary>
+''' Sign-in with a fingerprint (index.aspx, ESWeb10/matchFp.aspx) and a form's fingerprint fields
+''' (RequestUrl/getDataForFpMatch.aspx), on templates made as 002's dialog makes them.
+''' </summary>
 <Collection("web")>
 Public Class FingerprintTests
     Private ReadOnly m_app As WebApp
@@ -64,5 +68,76 @@ Public Class FingerprintTests
         Assert.DoesNotContain("main/frameset.aspx", page)
         Assert.DoesNotContain("OpenFpWindow();", page)
         Assert.NotEqual("", Browser.Status(page))
+    End Sub
+
+    ''' <summary>
+    ''' A one-row form whose fields ask for a fingerprint: of the work item's user (F3), of all users (F4), of the user that
+    ''' Signer (F1) names (F5). Region (F2) is a tree field: its button holds the open form's key.
+    ''' </summary>
+    Private Const SignedForm As String = "
+INSERT OR REPLACE INTO es_rt (id, name, menuPath) VALUES ('FPT', 'Signed form', 'Test');
+INSERT OR REPLACE INTO es_rtsheet (rtId, no, name) VALUES ('FPT', 1, 'Form');
+INSERT OR REPLACE INTO es_rttab (rtId, id, name, sheet, style) VALUES ('FPT', 1, 'Form', 1, 1);
+INSERT OR REPLACE INTO es_rtfld (rtId, id, tabId, name, baseType, r, c, stdName, fpScope, fpFld) VALUES
+  ('FPT', 1, 1, 'Signer', 2, 2, 2, '', 0, 0), ('FPT', 2, 1, 'Region', 4, 3, 2, 'Regions', 0, 0),
+  ('FPT', 3, 1, 'Owner', 2, 4, 2, '', 0, 0), ('FPT', 4, 1, 'Anyone', 2, 5, 2, '', 1, 0), ('FPT', 5, 1, 'Named', 2, 6, 2, '', 2, 1);"
+
+    ''' <summary>Signs in as login and opens the signed form, as a work item on its to-do list or new; gives the form's key.</summary>
+    Private Function OpenForm(b As Browser, login As String, workItem As Boolean) As String
+        m_app.Store(File.ReadAllText(Path.Combine(m_app.Root, "templates", "expense.sql")) & SignedForm)
+        Dim url = "Appfunc/main.aspx?repref=FPT&isReadOnly=0"
+        If workItem Then url &= "&wiId=" & CStr(m_app.Store("INSERT INTO es_case (rtId, userId, creTime, updTime) SELECT 'FPT', id, '', '' FROM es_user WHERE login = @p0;
+            INSERT INTO es_wi (rtId, wftId, wftName, userId, state, rcId) SELECT 'FPT', 1, 'Sign', id, 1, last_insert_rowid() FROM es_user WHERE login = @p0;
+            SELECT last_insert_rowid();", login))
+        b.SignIn(login, "p1")
+        Return Regex.Match(b.Get(url), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+    End Function
+
+    ''' <summary>What getDataForFpMatch answers for the field at row r, column 2 of the form's sheet, after the cells in data.</summary>
+    Private Shared Function FpData(b As Browser, k As String, r As Integer, Optional data As String = "") As String
+        Return b.Post("RequestUrl/getDataForFpMatch.aspx?k=" & k, New Dictionary(Of String, String) From {
+            {"t", "0"}, {"r", CStr(r)}, {"c", "2"}, {"data", data}}, xhId:="7")
+    End Function
+
+    ''' <summary>The form's changed cells: Signer holds login.</summary>
+    Private Shared Function Signer(login As String) As String
+        Return "[{""t"":0,""r"":2,""c"":2,""v"":""" & login & """}]"
+    End Function
+
+    ''' <summary>The value of key in the page's JSON answer.</summary>
+    Private Shared Function Part(json As String, key As String) As String
+        Return Regex.Match(json, key & """?:(""(?<v>[^""]*)""|(?<v>[^,}]*))").Groups("v").Value
+    End Function
+
+    <Fact>
+    Public Sub FingerprintField_GetsTheTemplatesOfTheUsersItAsksFor()
+        Dim finger = "fp-" & Guid.NewGuid().ToString("N")
+        Dim login = UserWithFinger(finger), other = UserWithFinger("fp-" & Guid.NewGuid().ToString("N"))
+        Dim id = CStr(m_app.Store("SELECT id FROM es_user WHERE login = @p0", login))
+        Dim otherId = CStr(m_app.Store("SELECT id FROM es_user WHERE login = @p0", other))
+        Dim b As New Browser(m_app)
+        Dim k = OpenForm(b, login, True)
+
+        Dim owner = FpData(b, k, 4)
+        Assert.Equal("true", Part(owner, "needMatchFp"))
+        Assert.Equal(id, Part(owner, "users"))
+        Assert.True(App.MatchFpFeatures(Convert.FromBase64String(Part(owner, "fpTmps")), 1, Press(finger)) >= 0)
+
+        Dim all = Part(FpData(b, k, 5), "users").Split(","c)
+        Assert.Contains(id, all)
+        Assert.Contains(otherId, all)
+
+        Assert.Equal(otherId, Part(FpData(b, k, 6, Signer(other)), "users"))
+    End Sub
+
+    ''' <summary>On a new form (no process step), Signer names a user who has no template.</summary>
+    <Fact>
+    Public Sub FingerprintField_NamingAUserWithoutATemplate_AnswersAnError()
+        Dim b As New Browser(m_app)
+        Dim k = OpenForm(b, UserWithFinger("fp-" & Guid.NewGuid().ToString("N")), False)
+        Dim answer = FpData(b, k, 6, Signer("admin"))
+        Assert.Equal("false", Part(answer, "isOk"))
+        Assert.Equal("-107", Part(answer, "errNum"))
+        Assert.Contains("fingerprint template", answer)
     End Sub
 End Class
