@@ -1,6 +1,11 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ESWeb10.ESWeb10.sysDeptsSet" %>
 <!DOCTYPE html>
-<html><head><meta charset="utf-8" /><title>部门设置</title><link rel="stylesheet" href="../css/es.css" /></head>
+<html><head><meta charset="utf-8" /><title>部门设置</title><link rel="stylesheet" href="../css/es.css" />
+<script>
+// sysDept and sysDeptAdmin, opened in frmGrd, call these when they are done.
+function ReturnDeptsSet(changed) { if (changed) location.href = 'sysDeptsSet.aspx'; else AfterDeptAdmin(); }
+function AfterDeptAdmin() { var f = document.getElementById('frmGrd'); f.src = f.getAttribute('src'); }
+</script></head>
 <body><form id="frmDepts" runat="server">
   <asp:TreeView ID="tvTreeView" runat="server" />
   <iframe id="frmGrd" runat="server"></iframe>

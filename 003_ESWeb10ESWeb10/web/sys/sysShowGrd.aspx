@@ -1,11 +1,49 @@
 <%@ Page Language="C#" AutoEventWireup="false" EnableEventValidation="false" Inherits="ESWeb10.ESWeb10.sysShowGrd" %>
 <%@ Register TagPrefix="es" Namespace="ESWeb10.ESWeb10" Assembly="ESWeb10" %>
 <!DOCTYPE html>
-<html><head><meta charset="utf-8" /><title>部门和用户</title><link rel="stylesheet" href="../css/es.css" /></head>
+<html><head><meta charset="utf-8" /><title>部门和用户</title><link rel="stylesheet" href="../css/es.css" />
+<script>
+function $(id) { return document.getElementById(id); }
+var isDept = function () { return $('hidType').value == 'dept'; };
+// The server writes some calls at the top of the form: they run once the page is there.
+function later(f) { if (document.readyState == 'loading') document.addEventListener('DOMContentLoaded', f); else f(); }
+// Row n (1 = first data row) becomes the current one.
+function setRow(n, sel, out) { later(function () {
+  var rows = $('grd').rows;
+  for (var i = 1; i < rows.length; i++) rows[i].style.backgroundColor = (i == n ? sel : out);
+  $('hidCurruntRow').value = n - 1;
+}); }
+function cur() { return $('grd').rows[(+$('hidCurruntRow').value || 0) + 1].cells; }
+// "id|no" of the ticked rows (departments: id in cell 5, number in 1; users: id in 1, login in 2), else of the current row.
+function selIds() {
+  var rows = $('grd').rows, a = [];
+  for (var i = 1; i < rows.length; i++) {
+    var c = rows[i].cells, chk = c[0].getElementsByTagName('input')[0];
+    if (chk && chk.checked) a.push(isDept() ? c[5].innerText + '|' + c[1].innerText : c[1].innerText + '|' + c[2].innerText);
+  }
+  if (a.length == 0 && rows.length > 1) { var c = cur(); a.push(isDept() ? c[5].innerText + '|' + c[1].innerText : c[1].innerText + '|' + c[2].innerText); }
+  return a.join(',');
+}
+// The server's answer to a delete: builtIns cannot go; ids are deleted once confirmed.
+function setDel(ids, nos, builtIns) { later(function () {
+  if (builtIns != '') alert(builtIns);
+  if (ids == '' || !confirm(nos)) { $('hidSelIds').value = ''; return; }
+  $('hidSelIds').value = ids; $('hidIsDel').value = '1'; $('btnDelete').click();
+}); }
+function showProp() {
+  if (!isDept()) return;
+  var c = cur();
+  location.href = 'sysDept.aspx?dept=' + encodeURIComponent(c[2].innerText) + '&isOuter=' + c[4].innerText;
+}
+function showAdmin() {
+  var c = cur();
+  location.href = 'sysDeptAdmin.aspx?deptId=' + c[5].innerText + '&deptName=' + encodeURIComponent(c[2].innerText);
+}
+</script></head>
 <body><form id="Form1" runat="server">
-  <input type="button" id="btnProp" runat="server" value="属性" />
-  <asp:Button ID="btnDelete" runat="server" Text="删除" />
-  <input type="button" id="btnDeptAdmin" runat="server" value="管理员" />
+  <input type="button" id="btnProp" runat="server" value="属性" onclick="showProp()" />
+  <asp:Button ID="btnDelete" runat="server" Text="删除" OnClientClick="if ($('hidIsDel').value == '') $('hidSelIds').value = selIds();" />
+  <input type="button" id="btnDeptAdmin" runat="server" value="管理员" onclick="showAdmin()" />
   <asp:Button ID="btnUnLock" runat="server" Text="解锁" />
   <asp:Button ID="btnClearPwd" runat="server" Text="清空密码" />
   <input type="button" id="btnHandOverJob" runat="server" value="交接工作" />
