@@ -12,6 +12,11 @@ function setRow(n, sel, out) { later(function () {
   var rows = $('grd').rows;
   for (var i = 1; i < rows.length; i++) rows[i].style.backgroundColor = (i == n ? sel : out);
   $('hidCurruntRow').value = n - 1;
+  if (isDept()) return;
+  // Users: unlock only a locked one (cell 6), delete no built-in one (cell 5).
+  var c = rows[n].cells;
+  $('btnUnLock').style.display = c[6].innerText.trim() == '' ? 'none' : '';
+  $('btnDelete').style.display = c[5].innerText.trim() == '' || c[5].innerText.trim() == '否' ? '' : 'none';
 }); }
 function cur() { return $('grd').rows[(+$('hidCurruntRow').value || 0) + 1].cells; }
 // "id|no" of the ticked rows (departments: id in cell 5, number in 1; users: id in 1, login in 2), else of the current row.
