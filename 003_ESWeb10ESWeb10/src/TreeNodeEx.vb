@@ -5,9 +5,10 @@ Public Class TreeNodeEx
   Inherits TreeNode
 
   Protected Overrides Sub RenderPreText(ByVal writer As System.Web.UI.HtmlTextWriter)
-    ' Queued before the base call so the next rendered tag gets it; the page must define
-    ' nodeClicked.
+    ' Queued before the base call so the next rendered tag gets them; the page must define
+    ' nodeClicked, which reads the node's value from the value attribute.
     writer.AddAttribute("onclick", "nodeClicked(this);")
+    writer.AddAttribute("value", Me.Value)
     MyBase.RenderPreText(writer)
   End Sub
 

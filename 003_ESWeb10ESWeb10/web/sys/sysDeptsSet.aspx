@@ -2,6 +2,12 @@
 <!DOCTYPE html>
 <html><head><meta charset="utf-8" /><title>部门设置</title><link rel="stylesheet" href="../css/es.css" />
 <script>
+// A node of the tree (value "T12", an outer one "O12") shows its departments or users in frmGrd.
+function nodeClicked(a) {
+  if (window.event) window.event.preventDefault();
+  var v = a.getAttribute('value') || '';
+  document.getElementById('frmGrd').src = 'sysShowGrd.aspx?t=dept&rootDeptId=' + v.substring(1) + '&rootDeptName=' + encodeURIComponent(a.innerText) + (v.charAt(0) == 'O' ? '&isOuter=1' : '');
+}
 // sysDept and sysDeptAdmin, opened in frmGrd, call these when they are done.
 function ReturnDeptsSet(changed) { if (changed) location.href = 'sysDeptsSet.aspx'; else AfterDeptAdmin(); }
 function AfterDeptAdmin() { var f = document.getElementById('frmGrd'); f.src = f.getAttribute('src'); }
