@@ -18,6 +18,9 @@ Public Class Global_asax
         style.thselBgColor = GetSettings("thselBgColor", "#FFE6A0")
         style.thoverColor = GetSettings("thoverColor", "#EEF3FB")
         style.thoutColor = GetSettings("thoutColor", "#FFFFFF")
+        ' The grids write these into each cell's style: a size of 0 hid the rows' text.
+        style.HbgFontSize = GetSettings("HbgFontSize", "12")
+        style.HbgFontColor = GetSettings("HbgFontColor", "#000000")
         Session("GridStyleStructure") = style
     End Sub
 End Class
