@@ -12,6 +12,7 @@ function ShowLinkAcl(roleIds, roleNames, deptIds, deptNames) {
   $('hidRoles').value = roles.join(':'); $('hidDepts').value = depts.join(':');
   $('divRoles').innerText = roleNames;
 }
+function ReturnSelectRoles(ids, names) { var d = ids == '' ? '' : new Array(ids.split(',').length).join('|'); ShowLinkAcl(ids, names, d, d); }
 function selRoles() { window.open('ShowSelectRoles.aspx?Ids=' + $('hidRoleIds').value + '&Nms=' + encodeURIComponent($('hidRoleNames').value), 'roles', 'width=420,height=320'); }
 function checkUrlData() { if ($('txtUrlName').value.trim() == '') { alert('请输入链接名称。'); return false; } return true; }
 function GoDefinedUrlList() { location.href = 'DefinedUrlList.aspx?sSendDgridCurPage=' + $('hidDridCurPage').value + '&sSendDgridSortExp=' + encodeURIComponent($('hidDridSortExp').value); }

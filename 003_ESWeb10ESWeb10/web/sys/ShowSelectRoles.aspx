@@ -10,9 +10,9 @@ function move(from, to, all) {
 }
 // Hands the chosen roles back to the page that opened the picker.
 function ok() {
-  var o = $('lstSelRoles').options, ids = [], nms = [], d = [];
-  for (var i = 0; i < o.length; i++) { ids.push(o[i].value); nms.push(o[i].text); d.push(''); }
-  window.opener.ShowLinkAcl(ids.join(','), nms.join(','), d.join('|'), d.join('|')); window.close();
+  var o = $('lstSelRoles').options, ids = [], nms = [];
+  for (var i = 0; i < o.length; i++) { ids.push(o[i].value); nms.push(o[i].text); }
+  window.opener.ReturnSelectRoles(ids.join(','), nms.join(',')); window.close();
 }
 </script></head>
 <body><form id="Form1" runat="server">
