@@ -121,8 +121,8 @@ Public Class ShowSelectDepts
                         .Cells(enumGrdCol.col_check).Controls.Add(j)
                         ' Clicking the cell calls the client function GetDeptNames.
                         .Cells(enumGrdCol.col_check).Attributes.Add("onclick", "javascript:GetDeptNames()")
-                        ' Pre-ticks the row when its id text occurs anywhere in sDeptIds.
-                        If InStr(sDeptIds, .Cells(enumGrdCol.col_id).Text) > 0 Then
+                        ' Pre-ticks the row when its id is one of sDeptIds.
+                        If InStr("," & sDeptIds & ",", "," & .Cells(enumGrdCol.col_id).Text & ",") > 0 Then
                             CType(.Cells(enumGrdCol.col_check).Controls(0), CheckBox).Checked = True
                         End If
                     End With
