@@ -39,7 +39,7 @@ Namespace inc
 
         ''' <summary>The 0-based place in moArrV of the sheet of table t.</summary>
         Private Function SheetIndex(ByVal t As XmlElement) As Integer
-            Return CInt(CType(moTpRoot.SelectSingleNode("WebContent/bk/sh[@no='" & t.GetAttribute("sheet") & "']"), XmlElement).GetAttribute("i")) - 1
+            Return SheetIndex(CInt(t.GetAttribute("sheet")))
         End Function
 
         ''' <summary>
