@@ -12,7 +12,8 @@ Public Class LinksFilesTests
         m_app = app
         m_app.Store(File.ReadAllText(Path.Combine(app.Root, "templates", "expense.sql")))
         ' Fields: 101 Title, 102 Ref (opens the LNK case titled so, mode 1: editable), 103 NewRef (mode 2: a new case with the
-        ' title passed when none matches), 104 Site (an outside address, with the title), 105 Region (a tree: the form's key);
+        ' title passed when none matches), 104 Site (an outside address, with the title), 105 Region (a tree: the form's key),
+        ' 108 Tmpl (opens the case titled as Ref of the template named in its cell);
         ' sheet 2: rows of 106 Label and 107 Qty, and a chart of them.
         m_app.Store("INSERT OR REPLACE INTO es_rt (id, name, menuPath) VALUES ('LNK', 'Linked', 'Tests');
             INSERT OR REPLACE INTO es_rtacl (rtId, userId, itmType) VALUES ('LNK', 1, 'TRWC');
@@ -21,7 +22,8 @@ Public Class LinksFilesTests
             INSERT OR REPLACE INTO es_rtfld (rtId, id, tabId, name, baseType, r, c, stdName, linkType, linkPara, linkRtId, linkUrl, linkEditMode) VALUES
               ('LNK', 101, 101, 'Title', 2, 2, 2, '', 0, '', '', '', 0), ('LNK', 102, 101, 'Ref', 2, 3, 2, '', 1, '101=102', 'LNK', '', 1),
               ('LNK', 103, 101, 'NewRef', 2, 4, 2, '', 1, '101=103:1:1', 'LNK', '', 2),
-              ('LNK', 104, 101, 'Site', 2, 5, 2, '', 2, 'q=101', '', @p0, 0), ('LNK', 105, 101, 'Region', 4, 6, 2, 'Regions', 0, '', '', '', 0);
+              ('LNK', 104, 101, 'Site', 2, 5, 2, '', 2, 'q=101', '', @p0, 0), ('LNK', 105, 101, 'Region', 4, 6, 2, 'Regions', 0, '', '', '', 0),
+              ('LNK', 108, 101, 'Tmpl', 2, 7, 2, '', 3, '101=102', '', '', 1);
             DELETE FROM es_tmpacl WHERE rtId = 'LNK';
             INSERT OR REPLACE INTO es_rtsheet (rtId, no, name) VALUES ('LNK', 2, 'Data');
             INSERT OR REPLACE INTO es_rttab (rtId, id, name, sheet, style) VALUES ('LNK', 102, 'Data', 2, 2);
@@ -76,6 +78,16 @@ Public Class LinksFilesTests
         Dim page = Follow(b, k, 103, 4, t)
         Assert.Contains("name=""f101"" value=""" & t & """ />", page)
         Assert.Contains("window.close()", Follow(b, k, 102, 3, t))
+    End Sub
+
+    <Fact>
+    Public Sub Link_ToTheTemplateNamedInTheCell()
+        Dim t = Title(), rcId = NewCase(t), k = ""
+        Dim b = OpenForm(k)
+        Dim url = "RequestUrl/openLink.aspx?k=" & k & "&fld=108&r=7&c=2&v="
+        Dim cells = "[{""t"":0,""r"":3,""c"":2,""v"":""" & t & """},{""t"":0,""r"":7,""c"":2,""v"":""{0}""}]"
+        Assert.Contains("value=""" & t & """ disabled=""disabled""", b.Get(url & Web.HttpUtility.UrlEncode(cells.Replace("{0}", "LNK"))))
+        Assert.Contains("window.close()", b.Get(url & Web.HttpUtility.UrlEncode(cells.Replace("{0}", "NOPE"))))
     End Sub
 
     <Fact>
