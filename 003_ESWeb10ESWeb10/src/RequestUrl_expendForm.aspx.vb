@@ -95,10 +95,10 @@ Public Class RequestUrl_expendForm
                 Dim oRules As New Rules
 
                 Dim cellCol1 As Integer = CDbl(Me.sCS) + 1
-                Dim row1 As Integer
-                Dim col1 As Integer
-                Dim addNumBeforeRow As Integer = CInt(row1 = CDbl(Me.sCR))
-                Dim addNumBeforeCol As Integer = CInt(col1 = CDbl(Me.sCC))
+                Dim row1 As Integer = CDbl(Me.sCR)
+                Dim col1 As Integer = CDbl(Me.sCC)
+                Dim addNumBeforeRow As Integer = row1
+                Dim addNumBeforeCol As Integer = col1
 
                 If (Sequence = "r") Then
                     row1 = addNumBeforeRow + Me.iFillRows - 1

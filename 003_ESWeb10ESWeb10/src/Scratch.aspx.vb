@@ -517,7 +517,7 @@ Public Class Scratch
                 Next
             End If
         End If
-        localDB.RcXml2LocalDB(oXmlElmtD, thisBook.RtId, thisBook.kk, thisConn.conn, False)
+        localDB.RcXml2LocalDB(oXmlElmtD, thisBook.RtId, thisBook.kk, thisConn.localDba, thisConn.localDBKey, False)
     End Sub
 
     Private Sub showTree(ByRef oTree As ESCore.ESStdTree)
