@@ -20,3 +20,5 @@ INSERT OR REPLACE INTO es_stdval (stdName, k, v, fk) VALUES
   ('Kinds', 'K1', 'Travel', ''), ('Kinds', 'K2', 'Meals', ''), ('Kinds', 'K3', 'Hotel', ''),
   ('Regions', 'R1', 'Europe', ''), ('Regions', 'R11', 'France', 'R1'), ('Regions', 'R12', 'Spain', 'R1'), ('Regions', 'R2', 'Asia', '');
 INSERT OR REPLACE INTO es_wft (rtId, id, name, nextIds) VALUES ('EXP', 1, 'Fill', '2'), ('EXP', 2, 'Approve', '');
+-- A saved view of the claims' items (Appfunc/view.aspx?repref=1), which everybody may see and export.
+INSERT OR REPLACE INTO es_view (id, name, rtId, tabId, userId, bExport) VALUES (1, 'Expense items', 'EXP', 2, 0, 1);

@@ -356,17 +356,8 @@ Namespace ESCore
         End Function
     End Class
 
-    Public Class ESQry
+    Partial Public Class ESQry
         Inherits EngineObject
-
-        Public Function GetOne(ByVal right As Short, ByVal rtId As String, ByVal userId As String, ByVal p4 As Boolean) As Boolean
-            Return NotHeld()
-        End Function
-
-        Public Function GetData(ByVal rtId As String, ByVal p2 As Integer, ByVal p3 As Integer, ByVal p4 As String, ByVal p5 As String, ByVal p6 As Boolean, ByVal p7 As String, ByVal p8 As String, ByVal ord As CESEnum_OrdType, ByVal p10 As Integer, ByVal p11 As String, ByVal p12 As Integer) As IRecordset
-            NotHeld()
-            Return Nothing
-        End Function
 
         ''' <summary>A field of the view by its column name.</summary>
         Public Function Fld(ByVal name As String) As CESType_ListFld

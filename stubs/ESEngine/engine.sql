@@ -163,3 +163,7 @@ CREATE TABLE es_casev (rcId INTEGER NOT NULL, tabId INTEGER NOT NULL, rn INTEGER
 -- case (rcId) and the step before it (prevWiId).
 CREATE TABLE es_wft (rtId TEXT NOT NULL, id INTEGER NOT NULL, name TEXT NOT NULL, nextIds TEXT NOT NULL DEFAULT '',
   roles TEXT NOT NULL DEFAULT '', depts TEXT NOT NULL DEFAULT '', PRIMARY KEY (rtId, id));
+-- Saved query views (Appfunc/view.aspx): the rows of one table of a template across its saved cases, seen by userId
+-- (0: everybody); bExport: the view offers an export.
+CREATE TABLE es_view (id INTEGER PRIMARY KEY, name TEXT NOT NULL, rtId TEXT NOT NULL, tabId INTEGER NOT NULL,
+  userId INTEGER NOT NULL DEFAULT 0, bExport INTEGER NOT NULL DEFAULT 0);
