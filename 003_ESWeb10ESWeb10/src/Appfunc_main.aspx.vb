@@ -94,6 +94,7 @@ Public Class Appfunc_main
                 fe.SetAttribute("c", f.c)
                 fe.SetAttribute("std", f.stdName)
                 fe.SetAttribute("nn", IIf(f.NotNull, 1, 0))
+                If f.opCondSpec <> "" Then fe.SetAttribute("op", f.opCondSpec)
             Next
         Next
         Return root

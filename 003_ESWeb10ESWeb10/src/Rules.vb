@@ -1,5 +1,5 @@
 ''' <summary>The rules of an open workbook, as the form's pages apply them.</summary>
-Public Class Rules
+Partial Public Class Rules
     ''' <summary>
     ''' The value that a standard's parameter takes in the open workbook: a cell address (A1 style) names a cell of the
     ''' first sheet, whose value it takes (r, c: the cell being filled, for parameters relative to it); anything else is

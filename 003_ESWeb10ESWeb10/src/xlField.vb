@@ -1,7 +1,7 @@
 ''' <summary>
 ''' A field of an open workbook's template, with the standard (list, tree, dynamic) that fills it.
 ''' </summary>
-Public Class xlField
+Partial Public Class xlField
     Public m_oFldStdList As ESCore.ESFldStdList
     Public Property StdType As ESCore.CESEnum_StdType
     Public Property stdName As String
@@ -21,12 +21,12 @@ Public Class xlField
 End Class
 
 ''' <summary>A range of cells of a sheet: rows r1 to r2, columns c1 to c2.</summary>
-Public Class xlRng
+Partial Public Class xlRng
     Public r1, c1, r2, c2 As Integer
 End Class
 
 ''' <summary>A table of an open workbook's template: its style and its fields by local name.</summary>
-Public Class xlTable
+Partial Public Class xlTable
     Public Style As ESCore.CESEnum_TabStyle
     Public ReadOnly Fields As New Dictionary(Of String, xlField)
 
@@ -40,7 +40,7 @@ Public Class xlTable
 End Class
 
 ''' <summary>The tables of an open workbook's template by local name.</summary>
-Public Class xlTables
+Partial Public Class xlTables
     Public ReadOnly Tables As New Dictionary(Of String, xlTable)
 
     Public Function item(ByVal name As String) As xlTable

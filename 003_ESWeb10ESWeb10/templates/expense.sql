@@ -2,7 +2,7 @@
 -- client, is not here): sqlite3 web/App_Data/engine/es.db < templates/expense.sql
 -- Template EXP "Expense claim": sheet 1 holds the claim (a one-row table), sheet 2 its items (a repeating table); the
 -- department and the kind of an item come from standard lists, the region from a tree; the title must be filled;
--- two pre-save rules; a process of two tasks (Fill, then Approve). The administrator (user 1) may fill it and read its cases.
+-- a dynamic field (the item's detail); two pre-save rules; a process of two tasks (Fill, then Approve). The administrator (user 1) may fill it and read its cases.
 INSERT OR REPLACE INTO es_rt (id, name, menuPath) VALUES ('EXP', 'Expense claim', 'Finance');
 INSERT OR REPLACE INTO es_rtacl (rtId, userId, itmType) VALUES ('EXP', 1, 'TRWC');
 INSERT OR REPLACE INTO es_rtsheet (rtId, no, name) VALUES ('EXP', 1, 'Claim'), ('EXP', 2, 'Items');
@@ -10,7 +10,11 @@ INSERT OR REPLACE INTO es_rttab (rtId, id, name, sheet, style) VALUES ('EXP', 1,
 INSERT OR REPLACE INTO es_rtfld (rtId, id, tabId, name, baseType, r, c, stdName, required) VALUES
   ('EXP', 1, 1, 'Title', 2, 2, 2, '', 1), ('EXP', 2, 1, 'Department', 4, 3, 2, 'Depts', 0), ('EXP', 3, 1, 'Region', 4, 4, 2, 'Regions', 0),
   ('EXP', 4, 1, 'Date', 6, 5, 2, '', 0),
-  ('EXP', 5, 2, 'Item', 2, 2, 1, '', 0), ('EXP', 6, 2, 'Kind', 4, 2, 2, 'Kinds', 0), ('EXP', 7, 2, 'Amount', 1, 2, 3, '', 0);
+  ('EXP', 5, 2, 'Item', 2, 2, 1, '', 0), ('EXP', 6, 2, 'Kind', 4, 2, 2, 'Kinds', 0), ('EXP', 7, 2, 'Amount', 1, 2, 3, '', 0),
+  ('EXP', 8, 2, 'Detail', 2, 2, 4, '', 0);
+-- The item's detail is a dynamic field: a travel item's is picked from the Regions tree (standard 3), a meal's from the
+-- Depts list (1), any other's is typed.
+INSERT OR REPLACE INTO es_rtdyn (rtId, fldId, opCond) VALUES ('EXP', 8, 'case F6 when ''Travel'' then 3 when ''Meals'' then 1 end');
 INSERT OR REPLACE INTO es_rule (rtId, id, tabId, cond, msg) VALUES
   ('EXP', 1, 1, 'F1 <> ''''', 'The claim needs a title.'),
   ('EXP', 2, 2, 'F7 > 0', 'Each item needs an amount above 0.');

@@ -96,23 +96,6 @@ Namespace ESCore
         End Function
     End Class
 
-    ''' <summary>Applies a template's rules to an open workbook; the store holds no query-backed rules.</summary>
-    Public Class ESRuleAgent
-        Inherits EngineObject
-
-        Public Sub connect(ByVal state As CESType_ConnState, Optional ByVal localDBKey As Object = "")
-            conn(state)
-        End Sub
-
-        Public Function initForApply(ByVal rtId As String, ByVal userId As String, ByVal rcId As String, ByVal kk As String, ByVal wftName As String, ByVal tabsProp As Object) As Boolean
-            Return NotHeld()
-        End Function
-
-        Public Function ApplySimple(ByVal spec As String) As IRecordset
-            NotHeld()
-            Return Nothing
-        End Function
-    End Class
 
     ''' <summary>The items of a standard (1-based).</summary>
     Public Class _ESStdValSet

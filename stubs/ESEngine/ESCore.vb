@@ -29,6 +29,8 @@ Namespace ESCore
         TABSTYLE_CB = 2
         TABSTYLE_ZH = 3
         TABSTYLE_BC = 4
+        ' Columns across: each record is a column.
+        TabStyle_Hor = 4
     End Enum
 
     Public Enum CESEnum_StdType
@@ -36,6 +38,8 @@ Namespace ESCore
         CES_List = 1
         CES_Tree = 2
         CES_Dynamic = 4
+        ' A standard named by its id (as a dynamic field's rule gives it).
+        StdType_Txt = 0
     End Enum
 
     Public Enum CESEnum_GetRight
@@ -371,9 +375,12 @@ Namespace ESCore
     End Structure
 
     Public Class ESFldStdList
+        ''' <summary>The standard whose id is key (stdId 0 when there is none).</summary>
         Default Public ReadOnly Property Item(ByVal key As Object) As CesFldStdList
             Get
-                Return New CesFldStdList
+                Dim r As DataRow = Store.Row("select * from es_std where id=@p0", Val(key))
+                If r Is Nothing Then Return New CesFldStdList
+                Return New CesFldStdList With {.stdId = r("id"), .stdType = CInt(r("stdType")), .stdName = r("name"), .StdMia = r("mia"), .multiSelList = r("multiSelect")}
             End Get
         End Property
 

@@ -167,3 +167,6 @@ CREATE TABLE es_wft (rtId TEXT NOT NULL, id INTEGER NOT NULL, name TEXT NOT NULL
 -- (0: everybody); bExport: the view offers an export.
 CREATE TABLE es_view (id INTEGER PRIMARY KEY, name TEXT NOT NULL, rtId TEXT NOT NULL, tabId INTEGER NOT NULL,
   userId INTEGER NOT NULL DEFAULT 0, bExport INTEGER NOT NULL DEFAULT 0);
+-- A dynamic field's rule (ESRuleAgent): an SQL expression over the fields F<id> of the cell's row, whose value is the id
+-- of the standard (es_std) that fills the field there (none: 0 or null).
+CREATE TABLE es_rtdyn (rtId TEXT NOT NULL, fldId INTEGER NOT NULL, opCond TEXT NOT NULL, PRIMARY KEY (rtId, fldId));

@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>Forms, continued: a saved view of the cases of templates/expense.sql.</summary>
+''' <summary>Forms, continued: a saved view of the cases of templates/expense.sql, and the JSON calls of its form's script.</summary>
 <Collection("web")>
 Public Class FormsCallsTests
     Private ReadOnly m_app As WebApp
@@ -17,39 +17,25 @@ Public Class FormsCallsTests
         Return b
     End Function
 
-    ''' <summary>A saved case with the given items (item, amount), as the form saves it.</summary>
-    Private Function NewCase(b As Browser, ParamArray items() As String) As String
-        Dim title = "Trip " & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Dim url = "Appfunc/main.aspx?repref=EXP&isReadOnly=0"
-        Dim fields As New Dictionary(Of String, String) From {{"f1", title}, {"btnSave", "保存"}}
-        For i = 0 To items.Length - 1 Step 2
-            fields("f5_" & (i \ 2 + 1)) = items(i)
-            fields("f7_" & (i \ 2 + 1)) = items(i + 1)
-        Next
-        Dim page = b.PostBack(url, fields)
-        Dim dialog = Web.HttpUtility.HtmlDecode(Regex.Match(page, "<iframe name=""preSave"" id=""preSave"" src=""([^""]+)""").Groups(1).Value)
-        Assert.Contains("保存成功。", b.Get("Appfunc/" & dialog))
-        Return CStr(m_app.Store("SELECT rcId FROM es_casev WHERE fldId = 1 AND v = @p0", title))
-    End Function
-
     <Fact>
     Public Sub View_ListsTheItemsOfSavedCases_AndSortsThem()
+        ' A template of its own, with two saved cases of one item each, and a view of its items.
+        Dim rt = "V" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        m_app.Store("INSERT INTO es_rt (id, name) VALUES (@p0, 'Items'); INSERT INTO es_rttab (rtId, id, name, sheet, style) VALUES (@p0, 1, 'Items', 1, 2);" &
+            "INSERT INTO es_rtfld (rtId, id, tabId, name, baseType, r, c) VALUES (@p0, 1, 1, 'Item', 2, 2, 1), (@p0, 2, 1, 'Amount', 1, 2, 2);" &
+            "INSERT INTO es_case (rtId, userId, creTime, updTime) VALUES (@p0, 1, '', ''); INSERT INTO es_casev VALUES ((SELECT max(rcId) FROM es_case), 1, 1, 1, 'Taxi'), ((SELECT max(rcId) FROM es_case), 1, 1, 2, '12.5');" &
+            "INSERT INTO es_case (rtId, userId, creTime, updTime) VALUES (@p0, 1, '', ''); INSERT INTO es_casev VALUES ((SELECT max(rcId) FROM es_case), 1, 1, 1, 'Hotel'), ((SELECT max(rcId) FROM es_case), 1, 1, 2, '80');" &
+            "INSERT INTO es_view (name, rtId, tabId, bExport) VALUES ('Items', @p0, 1, 1)", rt)
         Dim b = Admin()
-        Dim item1 = "Z" & Guid.NewGuid().ToString("N").Substring(0, 6), item2 = "A" & Guid.NewGuid().ToString("N").Substring(0, 6)
-        NewCase(b, item1, "12.5", item2, "80")
-        Dim url = "Appfunc/view.aspx?repref=1"
+        Dim url = "Appfunc/view.aspx?repref=" & CStr(m_app.Store("SELECT id FROM es_view WHERE rtId = @p0", rt))
         Dim page = b.Get(url)
         Assert.Contains(">Amount<", page)
-        Assert.Contains(item1, page)
-        Assert.Contains(item2, page)
         Assert.Contains("getExportViewUrl", page)
-        Dim total = CLng(m_app.Store("SELECT count(*) FROM (SELECT DISTINCT v.rcId, v.rn FROM es_casev v JOIN es_case c ON c.rcId = v.rcId WHERE c.rtId = 'EXP' AND v.tabId = 2)"))
-        Assert.Contains("共 <span id=""lblRecordNum"">" & total & "</span>", page)
+        Assert.Contains("共 <span id=""lblRecordNum"">2</span>", page)
+        Assert.True(page.IndexOf(">Taxi<") < page.IndexOf(">Hotel<"))
         Dim sortLink = Regex.Match(page, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"" style=""[^""]*"">Item<").Groups(1).Value
-        Assert.NotEqual("", sortLink)
         Dim sorted = b.PostBack(url, New Dictionary(Of String, String) From {{"__EVENTTARGET", sortLink}, {"__EVENTARGUMENT", ""}})
-        Dim first = Regex.Match(sorted, ">([A-Z][0-9a-f]{6})</td>").Groups(1).Value
-        Assert.Equal(m_app.Store("SELECT min(v) FROM es_casev v JOIN es_case c ON c.rcId = v.rcId WHERE c.rtId = 'EXP' AND v.fldId = 5 AND v.v GLOB '[A-Z][0-9a-f][0-9a-f][0-9a-f][0-9a-f][0-9a-f][0-9a-f]'"), first)
+        Assert.True(sorted.IndexOf(">Hotel<") > 0 AndAlso sorted.IndexOf(">Hotel<") < sorted.IndexOf(">Taxi<"))
     End Sub
 
     <Fact>
@@ -57,5 +43,31 @@ Public Class FormsCallsTests
         Dim page = Admin().Get("Appfunc/view.aspx?repref=999")
         Assert.Contains("No such view: 999", page)
         Assert.DoesNotContain("dbGrid1", page)
+    End Sub
+
+    ''' <summary>What the form's script hears for the dynamic field Detail (8) in item row r when that row's kind is typed as kind.</summary>
+    Private Shared Function DynamicStd(b As Browser, k As String, r As Integer, kind As String) As String
+        Dim data = "[{""t"":1,""r"":" & r & ",""c"":2,""v"":""" & kind & """}]"
+        Return b.Post("RequestUrl/ESTable_getStd_forDynamicV1.aspx?k=" & k, New Dictionary(Of String, String) From {
+            {"fid", "8"}, {"t", "1"}, {"r", CStr(r)}, {"c", "4"}, {"data", data}}, xhId:="7")
+    End Function
+
+    <Fact>
+    Public Sub DynamicField_TakesTheStandardThatItsRuleNamesForTheRow()
+        Dim b = Admin()
+        Dim k = Regex.Match(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim travel = DynamicStd(b, k, 3, "Travel")
+        Assert.Contains("""isOk"":true", travel)
+        Assert.Contains("""sn"":""Regions,8""", travel)
+        Assert.Equal("7", b.LastHeaders.GetValues("xh-id").First())
+        Assert.Contains("""sn"":""Depts,8""", DynamicStd(b, k, 2, "Meals"))
+        Assert.Contains("""sn"":"",8""", DynamicStd(b, k, 2, "Hotel"))
+    End Sub
+
+    <Fact>
+    Public Sub DynamicField_WithoutSignIn_IsRefused()
+        Dim answer = New Browser(m_app).Post("RequestUrl/ESTable_getStd_forDynamicV1.aspx?k=x", New Dictionary(Of String, String) From {{"fid", "8"}}, xhId:="8")
+        Assert.Contains("""isOk"":false", answer)
+        Assert.Contains("""errNum"":-2", answer)
     End Sub
 End Class

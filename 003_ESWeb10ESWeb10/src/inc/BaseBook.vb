@@ -7,7 +7,7 @@ Namespace inc
     ''' The template XML: &lt;tp&gt;&lt;WebContent&gt;&lt;bk&gt;&lt;sh i n no/&gt; (i: the sheet's 1-based place in moArrV, n: its
     ''' name, no: its number) and &lt;t i style sheet&gt;&lt;f i name bt r c std nn/&gt; (nn: must be filled).
     ''' </summary>
-    Public Class BaseBook
+    Partial Public Class BaseBook
         Public BookProp As BookProp
         Public moArrV As ArrayList
         Public moTpRoot As XmlElement
