@@ -70,4 +70,15 @@ Public Class FormsCallsTests
         Assert.Contains("""isOk"":false", answer)
         Assert.Contains("""errNum"":-2", answer)
     End Sub
+
+    <Fact>
+    Public Sub DynamicField_WhoseRuleFails_SaysWhy()
+        m_app.Store("UPDATE es_rtdyn SET opCond = 'F6 +' WHERE rtId = 'EXP' AND fldId = 8")
+        Dim b = Admin()
+        Dim k = Regex.Match(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim answer = DynamicStd(b, k, 2, "Travel")
+        Assert.Contains("""isOk"":false", answer)
+        Assert.Contains("获取动态数据规范出错", answer)
+        Assert.DoesNotContain("""sn""", answer)
+    End Sub
 End Class
