@@ -19,13 +19,12 @@ Partial Public Class xlField
 End Class
 
 Partial Public Class xlTable
-    Public Id As Long
     ''' <summary>The place of the table's sheet in the workbook's cells (BookData.ArrV), from 1.</summary>
     Public SheetId As Integer
 
     Public ReadOnly Property LocalName As String
         Get
-            Return MakeLocalName(Id)
+            Return MakeLocalName(tabId)
         End Get
     End Property
 End Class

@@ -21,7 +21,7 @@ Partial Public Class xlField
 End Class
 
 ''' <summary>A range of cells of a sheet: rows r1 to r2, columns c1 to c2.</summary>
-Public Class xlRng
+Partial Public Class xlRng
     Public r1, c1, r2, c2 As Integer
 End Class
 

@@ -33,6 +33,8 @@ Namespace ESCore
         TabStyle_Horizon = 1
         TabStyle_Vertical = 2
         TabStyle_Simple = 4
+        ' Columns across: each record is a column.
+        TabStyle_Hor = 4
     End Enum
 
     Public Enum CESEnum_StdType
@@ -40,6 +42,8 @@ Namespace ESCore
         CES_List = 1
         CES_Tree = 2
         CES_Dynamic = 4
+        ' A standard named by its id (as a dynamic field's rule gives it).
+        StdType_Txt = 0
     End Enum
 
     Public Enum CESEnum_GetRight
@@ -356,17 +360,8 @@ Namespace ESCore
         End Function
     End Class
 
-    Public Class ESQry
+    Partial Public Class ESQry
         Inherits EngineObject
-
-        Public Function GetOne(ByVal right As Short, ByVal rtId As String, ByVal userId As String, ByVal p4 As Boolean) As Boolean
-            Return NotHeld()
-        End Function
-
-        Public Function GetData(ByVal rtId As String, ByVal p2 As Integer, ByVal p3 As Integer, ByVal p4 As String, ByVal p5 As String, ByVal p6 As Boolean, ByVal p7 As String, ByVal p8 As String, ByVal ord As CESEnum_OrdType, ByVal p10 As Integer, ByVal p11 As String, ByVal p12 As Integer) As IRecordset
-            NotHeld()
-            Return Nothing
-        End Function
 
         ''' <summary>A field of the view by its column name.</summary>
         Public Function Fld(ByVal name As String) As CESType_ListFld
@@ -380,9 +375,12 @@ Namespace ESCore
     End Structure
 
     Public Class ESFldStdList
+        ''' <summary>The standard whose id is key (stdId 0 when there is none).</summary>
         Default Public ReadOnly Property Item(ByVal key As Object) As CesFldStdList
             Get
-                Return New CesFldStdList
+                Dim r As DataRow = Store.Row("select * from es_std where id=@p0", Val(key))
+                If r Is Nothing Then Return New CesFldStdList
+                Return New CesFldStdList With {.stdId = r("id"), .stdType = CInt(r("stdType")), .stdName = r("name"), .StdMia = r("mia"), .multiSelList = r("multiSelect")}
             End Get
         End Property
 

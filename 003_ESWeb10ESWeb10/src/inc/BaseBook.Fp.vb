@@ -36,9 +36,10 @@ Namespace inc
                 If m_tables Is Nothing Then
                     m_tables = New xlTables
                     For Each et As ESxlTable In EsTables
-                        Dim t As New xlTable With {.Id = et.Id, .Style = et.style, .SheetId = SheetIndex(et.Sheet) + 1}
+                        Dim t As New xlTable With {.tabId = et.Id, .Style = et.style, .SheetId = SheetIndex(et.Sheet) + 1}
                         For Each ef As ESxlField In et.Fields
-                            Dim f As New xlField With {.Parent = t, .Id = ef.Id, .FldName = ef.Name, .stdName = ef.stdName,
+                            Dim f As New xlField With {.Parent = t, .Id = ef.Id, .FldName = ef.Name, .stdName = ef.stdName, .r = ef.r, .c = ef.c,
+                                                       .opCondSpec = ef.opCondSpec, .m_oFldStdList = New ESFldStdList,
                                                        .ScopeOfFpMatch = ef.ScopeOfFpMatch, .RtfIdForFpMatch = ef.RtfIdForFpMatch}
                             f.rng.r1 = ef.r : f.rng.r2 = ef.r : f.rng.c1 = ef.c : f.rng.c2 = ef.c
                             t.Fields(f.LocalName) = f
