@@ -43,7 +43,7 @@ Namespace ESCore
     End Interface
 
     ''' <summary>A table's fields; Item also takes "F" and the field id (Nothing when the table has no such field).</summary>
-    Public Class ESxlFields
+    Partial Public Class ESxlFields
         Inherits List(Of ESxlField)
         Implements _ESxlFields
 

@@ -119,6 +119,21 @@ Public Class AdminTests
     End Sub
 
     <Fact>
+    Public Sub RolesSet_OpensEachRolesUsers()
+        Dim r = Role("Listed")
+        Assert.Contains("sysRoleUser.aspx?roleId=" & r & "&amp;roleName=Listed" & m_tag & "&amp;builtIn=0", Admin().Get("sys/sysRolesSet.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub ShowTmpList_ListsTheFoldersTemplatesOnly()
+        Dim cls = Add("INSERT INTO es_rtclass (name, fullName) VALUES (@p0, @p0)", "In" & m_tag)
+        m_app.Store("INSERT INTO es_rt (id, name, menuPath) VALUES (@p0, @p0, @p2), (@p1, @p1, '')", "A" & m_tag, "B" & m_tag, "In" & m_tag)
+        Dim page = Admin().Get("sys/sysShowTmpList.aspx?n=T" & cls)
+        Assert.Contains("A" & m_tag, page)
+        Assert.DoesNotContain("B" & m_tag, page)
+    End Sub
+
+    <Fact>
     Public Sub TemplateRights_SavedWithLinkSave_AndDesignersWithOk()
         Dim b = Admin()
         Dim rt = "T" & m_tag

@@ -83,7 +83,7 @@ function saveAcl() {
   <input type="button" id="btnDelItem" runat="server" value="删除" onclick="delItem()" />
   <input type="button" id="btnAcl" runat="server" value="字段权限" />
   <input type="button" id="btnSave" runat="server" value="保存" onclick="saveAcl()" />
-  <input type="button" id="btnCancel" runat="server" value="取消" />
+  <input type="button" id="btnCancel" runat="server" value="取消" onclick="window.parent.closeAcl()" />
   <asp:LinkButton ID="linkSave" runat="server" Text="保存" />
   <input type="hidden" id="hidRoleIds" runat="server" />
   <input type="hidden" id="hidRoleNames" runat="server" />
