@@ -103,7 +103,23 @@ Partial Public Class Browser
 
     Private Function Send(req As HttpRequestMessage, referer As String) As String
         If referer IsNot Nothing Then req.Headers.Referrer = New Uri(referer)
+        Dim body0 As Byte() = If(req.Content Is Nothing, Nothing, req.Content.ReadAsByteArrayAsync().Result)
         Dim r = m_client.SendAsync(req).Result
+        If r.StatusCode = HttpStatusCode.BadGateway Then
+            ' mono-fastcgi-server4 now and then loses a response after a page's thread abort (nginx: "unexpected
+            ' FastCGI record"): the host's fault, not the page's; the request is sent once more.
+            Dim again As New HttpRequestMessage(req.Method, req.RequestUri)
+            For Each h In req.Headers
+                again.Headers.TryAddWithoutValidation(h.Key, h.Value)
+            Next
+            If body0 IsNot Nothing Then
+                again.Content = New ByteArrayContent(body0)
+                For Each h In req.Content.Headers
+                    again.Content.Headers.TryAddWithoutValidation(h.Key, h.Value)
+                Next
+            End If
+            r = m_client.SendAsync(again).Result
+        End If
         LastHeaders = r.Headers
         Dim body = r.Content.ReadAsStringAsync().Result
         If CInt(r.StatusCode) >= 500 Then Throw New HttpRequestException(CInt(r.StatusCode) & ": " & body)
