@@ -204,7 +204,7 @@ Public Class Appfunc_main
             sb.Append(EsMsChart.ChartImgs(Session, ViewState("k"), sh))
             sb.Append("</fieldset>")
         Next
-        sb.Append(FileUpload.ListHtml(thisConn.localDba, book.kk))
+        sb.Append(ToolsHtml(book))
         litForm.Text = sb.ToString
     End Sub
 
@@ -228,7 +228,7 @@ Public Class Appfunc_main
             Dim url As String = String.Format("popupTree.aspx?k={0}&treeName={1}&id={2}&r={3}&c={4}&f={5}&value=", ViewState("k"), HttpUtility.UrlEncode(f.stdName), f.Id, f.r, f.c, name)
             Return box & String.Format("<input type=""button"" value=""..."" onclick=""window.open('{0}' + encodeURIComponent(this.previousSibling.value), 'popupTree', 'width=320,height=420')"" />", HttpUtility.JavaScriptStringEncode(url))
         End If
-        Return box
+        Return box & LinkHtml(f)
     End Function
 
     ''' <summary>
@@ -260,6 +260,32 @@ Public Class Appfunc_main
         Return String.Format("preSave.aspx?k={0}&repref={1}&rcId={2}&wiId={3}&aepUrl={4}",
             book.kk, HttpUtility.UrlEncode(book.RtId), HttpUtility.UrlEncode(book.RcId), HttpUtility.UrlEncode(book.WiId), HttpUtility.UrlEncode(ViewState("aepUrl")))
     End Function
+
+#Region "Links, attachments, printing and charts (issue 7): what the form's script links.js works with"
+    ''' <summary>Beside a link field's box, a link that follows it (openLink.aspx, in a new window).</summary>
+    Private Function LinkHtml(ByVal f As ESxlField) As String
+        Return If(f.linkType = 0, "", String.Format("<a class=""lnk"" href=""#"" onclick=""return esLink(this, {0})"">链接</a>", f.Id))
+    End Function
+
+    ''' <summary>
+    ''' The form's attachments (with delete links on a form that can be edited), the upload frame FileUploadStatus.aspx
+    ''' with the field that the file goes on, and the print button; data-cells maps each field to its cell [sheet, r, c].
+    ''' </summary>
+    Private Function ToolsHtml(ByVal book As BookProp) As String
+        Dim cells As New List(Of String), fields As New Text.StringBuilder, sheets As New List(Of Integer)(SheetNos())
+        For i As Integer = 1 To m_tables.Count
+            Dim t As ESxlTable = m_tables.Item(i)
+            For Each f As ESxlField In t.Fields
+                cells.Add(String.Format("""{0}"":[{1},{2},{3}]", f.Id, sheets.IndexOf(t.Sheet), f.r, f.c))
+                If t.style = CESEnum_TabStyle.ESTS_1 Then fields.AppendFormat("<option value=""{0}|{1}-{2}-{3}"">{4}</option>", f.Id, sheets.IndexOf(t.Sheet), f.r, f.c, HttpUtility.HtmlEncode(f.Name))
+            Next
+        Next
+        Dim sb As New Text.StringBuilder(String.Format("<div id=""esTools"" data-k=""{0}"" data-rc=""{1}"" data-cells=""{2}"">", book.kk, HttpUtility.HtmlAttributeEncode(book.RcId), HttpUtility.HtmlAttributeEncode("{" & String.Join(",", cells) & "}")))
+        sb.Append(FileUpload.ListHtml(thisConn.localDba, book.kk, Not book.IsReadOnly))
+        If Not book.IsReadOnly Then sb.AppendFormat("<div class=""upload""><select id=""upFld"">{0}</select><select id=""upOp""><option value=""InsertFile"">附件</option><option value=""InsertImage"">图片</option></select><br /><iframe id=""upFrame"" style=""height:70px"" src=""../RequestUrl/FileUploadStatus.aspx?k={1}"" onload=""esUpFrame(this)""></iframe></div>", fields, book.kk)
+        Return sb.Append("<input type=""button"" id=""btnPrint"" value=""打印"" onclick=""esPrint()"" /></div>").ToString
+    End Function
+#End Region
 
     ''' <summary>The frame of the save dialog, once Save was pressed.</summary>
     Public litSave As String = ""

@@ -46,6 +46,12 @@ Public Module EsMsChart
         Next
     End Sub
 
+    ''' <summary>The chart-type menu under a chart: its codes (see owcType2xlType) go to getChart.aspx, which draws the chart again.</summary>
+    Private Const ChartMenu As String = "<br /><select class=""chartType"" onchange=""esChart(this)""><option value="""">图表类型</option><option value=""54"">簇状柱形图</option>" &
+        "<option value=""55"">堆积柱形图</option><option value=""56"">百分比堆积柱形图</option><option value=""51"">簇状条形图</option><option value=""52"">堆积条形图</option>" &
+        "<option value=""57"">折线图</option><option value=""503"">面积图</option><option value=""59"">堆积面积图</option><option value=""61"">饼图</option>" &
+        "<option value=""509"">圆环图</option><option value=""65"">散点图</option></select>"
+
     ''' <summary>The images of the charts of sheet number sh of the open book k, each drawn from the book's cells when it has no file yet.</summary>
     Public Function ChartImgs(ByVal session As SessionState.HttpSessionState, ByVal k As String, ByVal sh As Integer) As String
         Dim bd As BookData = CType(session("bookDatas"), Hashtable)(k)
@@ -55,6 +61,7 @@ Public Module EsMsChart
         For Each e As XmlElement In doc.DocumentElement.SelectNodes("charts/chart[@sh='" & sh & "']")
             If Not IO.File.Exists(e.GetAttribute("fileName")) Then ExprotOneChartImage(e, bd.ArrV, New ESFormat(doc.DocumentElement.SelectSingleNode("WebContent/sts")), doc.DocumentElement)
             sb.AppendFormat("<img class=""chart"" alt=""{0}"" src=""../chart/{1}"" />", HttpUtility.HtmlAttributeEncode(e.GetAttribute("name")), IO.Path.GetFileName(e.GetAttribute("fileName")))
+            sb.Append(ChartMenu)
         Next
         Return sb.ToString
     End Function

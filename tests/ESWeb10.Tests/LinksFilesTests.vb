@@ -183,6 +183,19 @@ Public Class LinksFilesTests
     End Sub
 
     <Fact>
+    Public Sub Form_OffersLinks_Upload_Print_AndTheChartMenu()
+        Dim k = "", form = ""
+        OpenForm(k, form)
+        Assert.Contains("name=""f102"" value="""" /><a class=""lnk"" href=""#"" onclick=""return esLink(this, 102)"">", form)
+        Assert.DoesNotContain("esLink(this, 101)", form)
+        Assert.Contains("data-cells=""{&quot;101&quot;:[0,2,2]", form)
+        Assert.Contains("<option value=""101|0-2-2"">Title</option>", form)
+        Assert.Contains("src=""../RequestUrl/FileUploadStatus.aspx?k=" & k & """ onload=""esUpFrame(this)""", form)
+        Assert.Contains("onclick=""esPrint()""", form)
+        Assert.Matches("<img class=""chart""[^>]+/><br /><select class=""chartType"" onchange=""esChart\(this\)"">", form)
+    End Sub
+
+    <Fact>
     Public Sub AfterPrint_RecordsThePrintTime_AndRefusesAnUnknownCase()
         Dim k = ""
         Dim b = OpenForm(k)

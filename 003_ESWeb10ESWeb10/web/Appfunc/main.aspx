@@ -12,7 +12,8 @@
   }
   function handleSaveOut() { top.location.href = '../main/frameset.aspx'; }
   function OpenPrint(aepUrl, msg, updId, nextUrl) { handleSaveResponse(aepUrl, msg, updId, nextUrl); }
-</script></head>
+</script>
+<script type="text/javascript" src="../Appfunc/links.js"></script></head>
 <body>
 <form id="form1" runat="server">
   <h3><%= HttpUtility.HtmlEncode(a_sRptName) %></h3>
