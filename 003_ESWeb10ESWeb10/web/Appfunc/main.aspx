@@ -10,7 +10,8 @@
     if (msg) alert(msg.replace(/<br>/g, '\n').replace(/&nbsp;/g, ' '));
     if (nextUrl && confirm('继续新建?')) location.href = nextUrl; else if (aepUrl && aepUrl != '?') location.href = aepUrl.indexOf('rcFrame.aspx') == 0 ? location.href.split('?')[0] + '?' + aepUrl.split('?')[1] : aepUrl;
   }
-  function handleSaveOut() { top.location.href = '../main/frameset.aspx'; }
+  // Back to the main screen: the frameset's main frame (reloading the frameset itself would sign out on its unload).
+  function handleSaveOut() { if (top.frames['main']) top.frames['main'].location.href = '../main/Framemain.aspx'; else top.location.href = '../main/frameset.aspx'; }
   function OpenPrint(aepUrl, msg, updId, nextUrl) { handleSaveResponse(aepUrl, msg, updId, nextUrl); }
 </script>
 <script type="text/javascript" src="../Appfunc/links.js"></script></head>
