@@ -427,7 +427,7 @@ GoCodeErr:
             ' them as the last and second-last cells.
             If (thisColIndex.wiId > 0) Then
                 CType(g.Columns(3), System.Web.UI.WebControls.HyperLinkColumn).DataNavigateUrlField = "_wiId"
-                If (thisConn.m_login.isProcessAdmin() <> 0) Then
+                If thisConn.m_login.isProcessAdmin Then
                     dt.Columns.Add("delProc")
                 End If
 
@@ -1164,13 +1164,15 @@ GoOn:
         End If
 
         j = e.Item.Cells.Count
-        For i = miFixCol To j - 1
+        ' Only the main grid has the declared columns before its data; a detail grid's data starts at cell 0.
+        Dim fixCol As Integer = If(CType(sender, DataGrid).ID.ToLower = "dbgrid0", miFixCol, 0)
+        For i = fixCol To j - 1
             ' Only data columns after the first data column are formatted, and rcId is skipped.
             ' With mIMaxLen 50, a longer value shows its first 50 characters followed by " ...".
-            If e.Item.Cells(CInt(i)).Visible And i > miFixCol And (i <> (Me.thisColIndex.rcId + miFixCol)) Then
+            If e.Item.Cells(CInt(i)).Visible And i > fixCol And (i <> (Me.thisColIndex.rcId + miFixCol)) Then
                 ItemValue = e.Item.Cells(CInt(i)).Text.Trim
                 If ItemValue <> "" Then
-                    If IsDate(ItemValue) And e.Item.DataItem(CInt(i - miFixCol)).GetType().ToString.ToLower = "system.datetime" Then
+                    If IsDate(ItemValue) And e.Item.DataItem(CInt(i - fixCol)).GetType().ToString.ToLower = "system.datetime" Then
                         '日期
                         If Hour(CDate(ItemValue)) = 0 And Minute(CDate(ItemValue)) = 0 And Second(CDate(ItemValue)) = 0 Then
                             e.Item.Cells(CInt(i)).Text = CDate(ItemValue).ToShortDateString
@@ -1189,7 +1191,7 @@ GoOn:
         If thisstyle.setHWeight <> "1" Then
             intSum = 0
             For j = 0 To e.Item.Cells.Count - 1 Step 1
-                If m_sHiddenCols.Length = 0 OrElse Not f_itemExists(j - Me.miFixCol, m_sHiddenCols, ",") Then
+                If m_sHiddenCols.Length = 0 OrElse Not f_itemExists(j - fixCol, m_sHiddenCols, ",") Then
                     intSum = intSum + Text.Encoding.Default.GetByteCount(e.Item.Cells(CInt(j)).Text)
                 End If
 
@@ -1205,8 +1207,6 @@ GoOn:
         Dim openCase As ESRepCase
         Dim sState As String = "", openMsgName As String = "", rcId As String
         rcId = CStr(e.CommandArgument)
-        ' Both commands make the same openLock(rcId, -1) call. The command name changes only the
-        ' log message.
         If e.CommandName = "lock" Then
             openMsgName = PubWeb.rmFunc(mRm.GetString("S00299"), New String() {rcId})
         ElseIf e.CommandName = "open" Then
@@ -1216,7 +1216,7 @@ GoOn:
         openCase = New ESRepCase
         openCase.connect(thisConn.m_state)
 
-        If Not openCase.openLock(rcId, -1) Then
+        If Not openCase.openLock(rcId, e.CommandName = "lock") Then
 
             errWindow.errDebug(Me, openCase.errNumber - vbObjectError, openCase.errDescription, True)
             Exit Sub

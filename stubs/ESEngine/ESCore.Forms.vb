@@ -75,7 +75,7 @@ Namespace ESCore
                 SheetNames(CInt(r("no"))) = r("name")
             Next
             For Each r As DataRow In Store.Query("select * from es_rttab where rtId=@p0 order by id", rtId).Rows
-                Dim t As New ESxlTable With {.Id = CInt(r("id")), .Name = r("name"), .Sheet = CInt(r("sheet")), .style = CInt(r("style"))}
+                Dim t As New ESxlTable With {.RtId = rtId, .Id = CInt(r("id")), .Name = r("name"), .Sheet = CInt(r("sheet")), .style = CInt(r("style"))}
                 For Each f As DataRow In Store.Query("select f.*, ifnull(s.stdType, 0) as std from es_rtfld f left join es_std s on s.name=f.stdName where f.rtId=@p0 and f.tabId=@p1 order by f.r, f.c", rtId, t.Id).Rows
                     t.Fields.Add(New ESxlField With {.Id = CLng(f("id")), .TabId = t.Id, .Name = f("name"), .BaseType = CInt(f("baseType")),
                                  .r = CInt(f("r")), .c = CInt(f("c")), .stdName = f("stdName"), .stdType = CInt(f("std")), .NotNull = CLng(f("required")) <> 0})

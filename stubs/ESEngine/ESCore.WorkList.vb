@@ -222,15 +222,13 @@ Namespace ESCore
                                 Optional ByVal state As CESEnum_wiState = CESEnum_wiState.wiState_ALL, Optional ByVal state1 As CESEnum_wiState1 = CESEnum_wiState1.wiState1_normal,
                                 Optional ByVal wiId As String = "", Optional ByRef hiddenCols As String = "", Optional ByVal ordFld As String = "",
                                 Optional ByVal ordType As CESEnum_OrdType = CESEnum_OrdType.OrdType_Asc, Optional ByRef recCount As Integer = 0, Optional ByVal p16 As String = "") As IRecordset
-            NotHeld()
-            Return Nothing
+            Return QueryCases(userId, filter, rcId, pageSize, page, cond, hiddenCols, ordFld, ordType, recCount)
         End Function
     End Class
 
     Partial Public Class ESxlTables
         Public Function ReplaceFilterFlds(ByVal cond As String, ByVal p2 As Boolean) As String
-            NotHeld()
-            Return ""
+            Return FilterFlds(cond)
         End Function
     End Class
 

@@ -97,7 +97,7 @@ Namespace ESCore
         End Sub
 
         Public Function getBenchTmpTable(ByVal rtId As String, ByVal userId As String, ByVal tId As Integer, ByRef tabs As ESxlTables) As Boolean
-            Return NotHeld()
+            Return BenchTables(rtId, tabs)
         End Function
 
         Public Function picToLocal(ByVal picNo As String, ByVal p2 As Integer) As String
@@ -106,7 +106,7 @@ Namespace ESCore
         End Function
 
         Public Function CaseDelete(ByVal rcId As String, ByVal rtId As String, ByVal p3 As Object) As Boolean
-            Return NotHeld()
+            Return DeleteCase(rcId, rtId)
         End Function
     End Class
 
@@ -352,7 +352,7 @@ Namespace ESCore
         End Sub
 
         Public Function checkState(ByVal rcId As String, ByVal p2 As Object, ByVal p3 As Object, ByVal p4 As Object, ByRef selected As Boolean, ByRef cur As String, ByRef desc As String, ByVal userId As String, ByRef readOnly_ As Boolean) As Boolean
-            Return NotHeld()
+            Return CaseState(rcId, selected, cur, desc, userId, readOnly_)
         End Function
     End Class
 
@@ -425,7 +425,7 @@ Namespace ESCore
         Inherits EngineList(Of ESxlTable)
 
         Public Function setUserAuthData(ByVal rtId As String, ByVal userId As String, ByVal tId As Integer) As Boolean
-            Return NotHeld()
+            Return UserAuthData(rtId, userId)
         End Function
 
         Default Public Overloads ReadOnly Property Item(ByVal key As String) As ESxlTable Implements _ESxlTables.Item

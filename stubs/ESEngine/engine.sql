@@ -163,3 +163,6 @@ CREATE TABLE es_casev (rcId INTEGER NOT NULL, tabId INTEGER NOT NULL, rn INTEGER
 -- case (rcId) and the step before it (prevWiId).
 CREATE TABLE es_wft (rtId TEXT NOT NULL, id INTEGER NOT NULL, name TEXT NOT NULL, nextIds TEXT NOT NULL DEFAULT '',
   roles TEXT NOT NULL DEFAULT '', depts TEXT NOT NULL DEFAULT '', PRIMARY KEY (rtId, id));
+-- A case locked by a user (dataQuery's lock/unlock): locked 1, lockBy the user.
+ALTER TABLE es_case ADD COLUMN locked INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE es_case ADD COLUMN lockBy INTEGER NOT NULL DEFAULT 0;

@@ -325,5 +325,58 @@ Namespace Global.ESWeb10.Resources
                 Return ResourceManager.GetString("S24577")
             End Get
         End Property
+        Public Shared ReadOnly Property S00183 As String
+            Get
+                Return ResourceManager.GetString("S00183")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00297 As String
+            Get
+                Return ResourceManager.GetString("S00297")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00298 As String
+            Get
+                Return ResourceManager.GetString("S00298")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00299 As String
+            Get
+                Return ResourceManager.GetString("S00299")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00300 As String
+            Get
+                Return ResourceManager.GetString("S00300")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00301 As String
+            Get
+                Return ResourceManager.GetString("S00301")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00303 As String
+            Get
+                Return ResourceManager.GetString("S00303")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00310 As String
+            Get
+                Return ResourceManager.GetString("S00310")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00190 As String
+            Get
+                Return ResourceManager.GetString("S00190")
+            End Get
+        End Property
     End Class
 End Namespace

@@ -1,0 +1,122 @@
+Imports System.IO
+
+''' <summary>
+''' Queries of a template's cases (Appfunc/dataQuery.aspx): paging, sorting, hidden columns, detail grids, lock, unlock and
+''' delete. The set-up loads templates/expense.sql (EXP, a claim with its items) and makes a second template of one table
+''' with 25 cases.
+''' </summary>
+<Collection("web")>
+Public Class QueryExportTests
+    Private ReadOnly m_app As WebApp
+    Private ReadOnly m_rt As String = "Q" & Guid.NewGuid().ToString("N").Substring(0, 8)
+    Private ReadOnly m_b As Browser
+
+    Public Sub New(app As WebApp)
+        m_app = app
+        app.Store(File.ReadAllText(Path.Combine(app.Root, "templates", "expense.sql")))
+        app.Store("INSERT INTO es_rt (id, name) VALUES (@p0, 'Stock ' || @p0)", m_rt)
+        app.Store("INSERT INTO es_rttab (rtId, id, name, sheet, style) VALUES (@p0, 1, 'Stock', 1, 1)", m_rt)
+        app.Store("INSERT INTO es_rtfld (rtId, id, tabId, name, baseType, r, c, stdName, required) VALUES (@p0, 1, 1, 'Part', 2, 2, 2, '', 0), (@p0, 2, 1, 'Qty', 1, 3, 2, '', 0)", m_rt)
+        For i As Integer = 1 To 25
+            Dim rc = NewCase(m_rt)
+            app.Store("INSERT INTO es_casev (rcId, tabId, rn, fldId, v) VALUES (@p0, 1, 1, 1, @p1), (@p0, 1, 1, 2, @p2)", rc, m_rt & "-part" & i.ToString("00"), i)
+        Next
+        m_b = New Browser(app)
+        m_b.SignIn("admin", "admin")
+        m_b.Get("main/frameset.aspx")
+    End Sub
+
+    Private Function NewCase(rt As String) As Long
+        m_app.Store("INSERT INTO es_case (rtId, userId, creTime, updTime) VALUES (@p0, 1, datetime('now'), datetime('now'))", rt)
+        Return m_app.Store("SELECT max(rcId) FROM es_case")
+    End Function
+
+    Private Function Query(rt As String) As String
+        m_b.Get("Appfunc/rcFrame.aspx?repref=" & rt & "&flag=TR")
+        Return m_b.Get("Appfunc/dataQuery.aspx")
+    End Function
+
+    ''' <summary>Posts the page back through the control whose postback link matches pattern.</summary>
+    Private Function Click(html As String, pattern As String, Optional within As String = Nothing) As String
+        Dim m = Regex.Match(If(within, html), pattern, RegexOptions.Singleline)
+        Assert.True(m.Success, "no " & pattern)
+        Dim f = Browser.HiddenFields(html)
+        f("__EVENTTARGET") = m.Groups(1).Value
+        f("__EVENTARGUMENT") = ""
+        Return m_b.Post("Appfunc/dataQuery.aspx", f)
+    End Function
+
+    Private Const PostBackOf As String = "__doPostBack\((?:'|&#39;)([^'&]+)(?:'|&#39;)"
+
+    <Fact>
+    Public Sub Query_PagesAndSorts()
+        Dim page = Query(m_rt)
+        Assert.Contains(m_rt & "-part01", page)
+        Assert.Contains(m_rt & "-part20", page)
+        Assert.DoesNotContain(m_rt & "-part21", page)
+        Assert.Matches(">\s*25\s*<", page)
+        Dim page2 = Click(page, PostBackOf & "[^>]*>下一页<")
+        Assert.Contains(m_rt & "-part25", page2)
+        Assert.DoesNotContain(m_rt & "-part01", page2)
+        ' Sorted by Qty, then again: descending, the last part comes first.
+        Dim asc = Click(Query(m_rt), PostBackOf & "[^>]*>Qty")
+        Dim desc = Click(asc, PostBackOf & "[^>]*>Qty")
+        Assert.True(desc.IndexOf(m_rt & "-part25") < desc.IndexOf(m_rt & "-part24"))
+        Assert.Contains(m_rt & "-part25", desc)
+    End Sub
+
+    <Fact>
+    Public Sub Query_HidesTheFieldsTheUserMayNotSee()
+        m_app.Store("INSERT INTO es_tmpacl (rtId, userId, r, fldsHidden) VALUES (@p0, 1, 1, 'Qty')", m_rt)
+        Dim page = Query(m_rt)
+        Assert.Contains(m_rt & "-part01", page)
+        Assert.DoesNotMatch(">Qty<", page)
+    End Sub
+
+    <Fact>
+    Public Sub Query_ShowsTheSelectedCasesItems_InADetailGrid()
+        Dim rc = NewCase("EXP")
+        m_app.Store("INSERT INTO es_casev (rcId, tabId, rn, fldId, v) VALUES (@p0, 1, 1, 1, 'Trip ' || @p0), (@p0, 2, 1, 5, 'Train ' || @p0), (@p0, 2, 1, 7, 12.5), (@p0, 2, 2, 5, 'Taxi ' || @p0), (@p0, 2, 2, 7, 30)", rc)
+        Dim page = Query("EXP")
+        Dim sel = Regex.Match(page, "<tr[^>]*>(?:(?!</tr>).)*Trip " & rc & "<(?:(?!</tr>).)*</tr>", RegexOptions.Singleline).Value
+        Dim detail = Click(page, PostBackOf & "[^>]*>明细<", sel)
+        Assert.Contains("id=""dbGrid2""", detail)
+        Assert.Contains("Train " & rc, detail)
+        Assert.Contains("Taxi " & rc, detail)
+    End Sub
+
+    <Fact>
+    Public Sub Query_LocksAndUnlocksACase()
+        Dim rc = m_app.Store("SELECT min(rcId) FROM es_case WHERE rtId = @p0", m_rt)
+        Dim page = Query(m_rt)
+        Click(page, "id=""lock-0"" href=""javascript:" & PostBackOf)
+        Assert.Equal(1L, m_app.Store("SELECT locked FROM es_case WHERE rcId = @p0", rc))
+        Click(Query(m_rt), "id=""open-0"" href=""javascript:" & PostBackOf)
+        Assert.Equal(0L, m_app.Store("SELECT locked FROM es_case WHERE rcId = @p0", rc))
+    End Sub
+
+    <Fact>
+    Public Sub Query_RefusesToUnlock_ACaseLockedByAnother()
+        Dim rc = m_app.Store("SELECT min(rcId) FROM es_case WHERE rtId = @p0", m_rt)
+        m_app.Store("UPDATE es_case SET locked = 1, lockBy = 999 WHERE rcId = @p0", rc)
+        Dim page = Query(m_rt)
+        Assert.DoesNotContain("id=""open-0""", page)
+        Assert.DoesNotContain("id=""lock-0""", page)
+    End Sub
+
+    <Fact>
+    Public Sub Query_DeletesACase()
+        Dim rc = m_app.Store("SELECT min(rcId) FROM es_case WHERE rtId = @p0", m_rt)
+        Dim page = Query(m_rt)
+        Dim row = Regex.Match(page, "<tr[^>]*>(?:(?!</tr>).)*" & m_rt & "-part01<(?:(?!</tr>).)*</tr>", RegexOptions.Singleline).Value
+        Dim after = Click(page, PostBackOf & "[^>]*>删除<", row)
+        Assert.Equal(0L, m_app.Store("SELECT count(*) FROM es_case WHERE rcId = @p0", rc))
+        Assert.DoesNotContain(m_rt & "-part01<", after)
+    End Sub
+
+    <Fact>
+    Public Sub Query_WithoutSignIn_SaysSo()
+        Dim page = New Browser(m_app).Get("Appfunc/dataQuery.aspx")
+        Assert.DoesNotContain("-part01", page)
+    End Sub
+End Class
