@@ -10,7 +10,7 @@ Namespace ESCore
         Friend RtId As String = ""
 
         ''' <summary>
-        ''' The rows of this table in the saved cases of its template: system columns (_rcId, _wiId, _lstFiller,
+        ''' The rows of this table in the saved cases of its template: system columns (_rcId, _wiId: the user's last work item of the case, else its last one, _lstFiller: who it is for,
         ''' _lockState, _lockDeleteState, _upd, _del, _lock, _unlock, _first), then one column per field under the
         ''' field's name. rcId: one case; cond and filter: filter XML (&lt;cond rtfId op1 v1 v2/&gt;, &lt;f id v/&gt;);
         ''' page is 1-based; recCount the count before paging; hiddenCols the fields hidden from the user (es_tmpacl.fldsHidden).
@@ -34,11 +34,11 @@ Namespace ESCore
                 If name = ordFld Then ordFld = "F" & f.Id
             Next
             Dim joinV As String = If(style = CESEnum_TabStyle.ESTS_1, " left join ", " join ")
-            Dim inner As String = "select c.rcId as _rcId, ifnull(w.id, '') as _wiId, ifnull(w.userId, c.userId) as _lstFiller, c.locked as _lockState, 0 as _lockDeleteState," &
+            Dim inner As String = "select c.rcId as _rcId, ifnull(cast(w.id as text), '') as _wiId, ifnull(w.userId, c.userId) as _lstFiller, c.locked as _lockState, 0 as _lockDeleteState," &
                 " 1 as _upd, 1 as _del, case when c.locked=0 then 1 else 0 end as _lock, case when c.locked<>0 and c.lockBy=@p2 then 1 else 0 end as _unlock," &
                 " ifnull(w.isFirst, 0) as _first, v.rn as rn" & If(piv.Count > 0, ", ", "") & String.Join(", ", piv) &
                 " from es_case c" & joinV & "es_casev v on v.rcId=c.rcId and v.tabId=@p1" &
-                " left join es_wi w on w.id=(select max(id) from es_wi where rcId=c.rcId)" &
+                " left join es_wi w on w.id=ifnull((select max(id) from es_wi where rcId=c.rcId and userId=@p2), (select max(id) from es_wi where rcId=c.rcId))" &
                 " where c.rtId=@p0" & If(rcId <> "", " and c.rcId=@p3", "") & " group by c.rcId, v.rn"
             If rcId <> "" Then args.Add(Val(rcId))
             Dim where As String = FilterSql(cond, args) & FilterSql(filter, args)

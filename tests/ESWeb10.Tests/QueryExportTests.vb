@@ -78,8 +78,7 @@ Public Class QueryExportTests
         Dim rc = NewCase("EXP")
         m_app.Store("INSERT INTO es_casev (rcId, tabId, rn, fldId, v) VALUES (@p0, 1, 1, 1, 'Trip ' || @p0), (@p0, 2, 1, 5, 'Train ' || @p0), (@p0, 2, 1, 7, 12.5), (@p0, 2, 2, 5, 'Taxi ' || @p0), (@p0, 2, 2, 7, 30)", rc)
         Dim page = Query("EXP")
-        Dim sel = Regex.Match(page, "<tr[^>]*>(?:(?!</tr>).)*Trip " & rc & "<(?:(?!</tr>).)*</tr>", RegexOptions.Singleline).Value
-        Dim detail = Click(page, PostBackOf & "[^>]*>明细<", sel)
+        Dim detail = Click(page, PostBackOf & "[^>]*>明细<", RowOf(page, "Trip " & rc))
         Assert.Contains("id=""dbGrid2""", detail)
         Assert.Contains("Train " & rc, detail)
         Assert.Contains("Taxi " & rc, detail)
@@ -108,10 +107,67 @@ Public Class QueryExportTests
     Public Sub Query_DeletesACase()
         Dim rc = m_app.Store("SELECT min(rcId) FROM es_case WHERE rtId = @p0", m_rt)
         Dim page = Query(m_rt)
-        Dim row = Regex.Match(page, "<tr[^>]*>(?:(?!</tr>).)*" & m_rt & "-part01<(?:(?!</tr>).)*</tr>", RegexOptions.Singleline).Value
-        Dim after = Click(page, PostBackOf & "[^>]*>删除<", row)
+        Dim after = Click(page, PostBackOf & "[^>]*>删除<", RowOf(page, m_rt & "-part01"))
         Assert.Equal(0L, m_app.Store("SELECT count(*) FROM es_case WHERE rcId = @p0", rc))
         Assert.DoesNotContain(m_rt & "-part01<", after)
+    End Sub
+
+    ''' <summary>A case of the second template with the admin's done step and the next one to do (isFirst: the first step).</summary>
+    Private Function CaseInProcess(part As String, Optional isFirst As Integer = 0) As Long()
+        Dim rc = NewCase(m_rt)
+        m_app.Store("INSERT INTO es_casev (rcId, tabId, rn, fldId, v) VALUES (@p0, 1, 1, 1, @p1)", rc, part)
+        m_app.Store("INSERT INTO es_proc (rtId, rcId, name, creBy, creDate) VALUES (@p0, @p1, @p2, 1, datetime('now'))", m_rt, rc, part)
+        Dim proc = m_app.Store("SELECT max(id) FROM es_proc")
+        m_app.Store("INSERT INTO es_wi (rtId, wftId, wftName, userId, state, rcId, procId, creBy, creDate, comDate, comBy, isFirst) VALUES (@p0, 1, 'Fill', 1, 2, @p1, @p2, 1, datetime('now'), datetime('now'), 1, @p3)", m_rt, rc, proc, isFirst)
+        Dim done = m_app.Store("SELECT max(id) FROM es_wi")
+        m_app.Store("INSERT INTO es_wi (rtId, wftId, wftName, userId, state, rcId, procId, prevWiId, creBy, creDate) VALUES (@p0, 2, 'Approve', 999, 1, @p1, @p2, @p3, 1, datetime('now'))", m_rt, rc, proc, done)
+        Return {rc, done, proc}
+    End Function
+
+    Private Function RowOf(page As String, text As String) As String
+        Return Regex.Match(page, "<tr[^>]*>(?:(?!</tr>).)*" & text & "<(?:(?!</tr>).)*</tr>", RegexOptions.Singleline).Value
+    End Function
+
+    <Fact>
+    Public Sub Query_WithdrawsTheUsersStep()
+        Dim ids = CaseInProcess(m_rt & "-sent")
+        Dim page = Click(Query(m_rt), PostBackOf & "[^>]*>下一页<")
+        Click(page, PostBackOf & "[^>]*>撤回<", RowOf(page, m_rt & "-sent"))
+        Assert.Equal(1L, m_app.Store("SELECT state FROM es_wi WHERE id = @p0", ids(1)))
+        Assert.Equal(0L, m_app.Store("SELECT count(*) FROM es_wi WHERE prevWiId = @p0", ids(1)))
+    End Sub
+
+    <Fact>
+    Public Sub Query_DeletesAFirstStep_ThroughItsWorkItem()
+        Dim ids = CaseInProcess(m_rt & "-first", isFirst:=2)
+        Dim page = Click(Query(m_rt), PostBackOf & "[^>]*>下一页<")
+        Click(page, PostBackOf & "[^>]*>删除<", RowOf(page, m_rt & "-first"))
+        Assert.Equal(0L, m_app.Store("SELECT count(*) FROM es_wi WHERE procId = @p0", ids(2)))
+    End Sub
+
+    <Fact>
+    Public Sub Query_DeletesAProcess_ForAProcessAdministrator()
+        m_app.Store("UPDATE es_user SET isProcAdmin = 1 WHERE id = 1")
+        Try
+            Dim ids = CaseInProcess(m_rt & "-proc")
+            Dim b As New Browser(m_app)
+            b.SignIn("admin", "admin")
+            b.Get("Appfunc/rcFrame.aspx?repref=" & m_rt & "&flag=TR")
+            Dim page = b.Get("Appfunc/dataQuery.aspx")
+            Dim f = Browser.HiddenFields(page)
+            f("__EVENTTARGET") = Regex.Match(page, PostBackOf & "[^>]*>下一页<").Groups(1).Value
+            f("__EVENTARGUMENT") = ""
+            page = b.Post("Appfunc/dataQuery.aspx", f)
+            Dim m = Regex.Match(RowOf(page, m_rt & "-proc"), "id=""delProc-\d+""[^>]*href=""javascript:" & PostBackOf)
+            Assert.True(m.Success)
+            f = Browser.HiddenFields(page)
+            f("__EVENTTARGET") = m.Groups(1).Value
+            f("__EVENTARGUMENT") = ""
+            b.Post("Appfunc/dataQuery.aspx", f)
+            Assert.Equal(0L, m_app.Store("SELECT count(*) FROM es_proc WHERE id = @p0", ids(2)))
+        Finally
+            m_app.Store("UPDATE es_user SET isProcAdmin = 0 WHERE id = 1")
+        End Try
     End Sub
 
     <Fact>
