@@ -24,7 +24,7 @@ Namespace ESCore
         TREESTYLE_CNM = 2
     End Enum
 
-    Public Structure CESType_StdDs
+    Partial Public Structure CESType_StdDs
         Public dsType As CESEnum_dsType
     End Structure
 
@@ -151,6 +151,8 @@ Namespace ESCore
             multiSelect = CLng(r("multiSelect")) <> 0
             leafOnly = CLng(r("leafOnly")) <> 0
             ds.dsType = CESEnum_dsType.CES_dsValSet
+            ds.dtName = Name
+            ds.dtId = Id
             valSet.Load(Name)
             Return True
         End Function
@@ -177,7 +179,7 @@ Namespace ESCore
     End Class
 
     ''' <summary>A standard list (es_std with stdType 1).</summary>
-    Public Class ESStdList
+    Partial Public Class ESStdList
         Inherits StdBase
 
         Protected Overrides ReadOnly Property StdType As Integer

@@ -200,4 +200,28 @@ Namespace ESCore
         End Function
     End Class
 
+    Partial Public Structure CESType_StdDs
+        ''' <summary>The list's data table: its name and id.</summary>
+        Public dtName As String
+        Public dtId As Integer
+    End Structure
+
+    Partial Public Structure CESType_ListFld
+        Public dispName As String
+        Public BaseType As Integer
+    End Structure
+
+    Partial Public Class ESStdList
+        ''' <summary>The fields of the list that a filter may test: its key (1) and its value (2), both text.</summary>
+        Public ReadOnly Property CountListFld As Integer
+            Get
+                Return 2
+            End Get
+        End Property
+
+        Public Function ListFld(ByVal i As Integer) As CESType_ListFld
+            Return New CESType_ListFld With {.FldId = i, .dispName = If(i = 1, "k", "v"), .BaseType = CInt(CESEnum_BaseType.ESBT_STRING)}
+        End Function
+    End Class
+
 End Namespace

@@ -375,7 +375,7 @@ Namespace ESCore
         End Function
     End Class
 
-    Public Structure CESType_ListFld
+    Partial Public Structure CESType_ListFld
         Public FldId As Integer
     End Structure
 

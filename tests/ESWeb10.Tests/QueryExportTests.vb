@@ -171,6 +171,31 @@ Public Class QueryExportTests
     End Sub
 
     <Fact>
+    Public Sub Query_FiltersByTheGroupsField()
+        m_b.Get("Appfunc/rcFrame.aspx?repref=" & m_rt & "&flag=TR&fldId=1&fldV=" & m_rt & "-part07")
+        Dim page = m_b.Get("Appfunc/dataQuery.aspx")
+        Assert.Contains(m_rt & "-part07", page)
+        Assert.DoesNotContain(m_rt & "-part08", page)
+        Assert.Matches(">\s*1\s*<", page)
+    End Sub
+
+    <Fact>
+    Public Sub DataFilter_BuildsTheFilter_AndKeepsIt()
+        Dim page = m_b.Get("Appfunc/dataFilter.aspx?tbName=Kinds")
+        Dim f = Browser.HiddenFields(page)
+        f("__EVENTTARGET") = "btnOk"
+        f("__EVENTARGUMENT") = ""
+        f("opDll1") = "like"
+        f("opDll2") = "="
+        f("ctl02") = "Hotel"
+        Assert.Contains("window.close()", m_b.Post("Appfunc/dataFilter.aspx?tbName=Kinds", f))
+        ' Opened again, the page shows the saved condition (on v) first, then the field left free.
+        Dim again = m_b.Get("Appfunc/dataFilter.aspx?tbName=Kinds")
+        Assert.Matches("<td>v</td><td><select name=""opDll2""(?:(?!</select>).)*<option selected=""selected"" value=""="">(?:(?!</tr>).)*value=""Hotel""", again.Replace(vbLf, " "))
+        Assert.True(again.IndexOf("<td>v</td>") < again.IndexOf("<td>k</td>"))
+    End Sub
+
+    <Fact>
     Public Sub Query_WithoutSignIn_SaysSo()
         Dim page = New Browser(m_app).Get("Appfunc/dataQuery.aspx")
         Assert.DoesNotContain("-part01", page)

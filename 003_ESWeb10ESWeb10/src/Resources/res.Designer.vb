@@ -378,5 +378,34 @@ Namespace Global.ESWeb10.Resources
                 Return ResourceManager.GetString("S00190")
             End Get
         End Property
+        Public Shared ReadOnly Property S01048 As String
+            Get
+                Return ResourceManager.GetString("S01048")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S01044 As String
+            Get
+                Return ResourceManager.GetString("S01044")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S01045 As String
+            Get
+                Return ResourceManager.GetString("S01045")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S01049 As String
+            Get
+                Return ResourceManager.GetString("S01049")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S01050 As String
+            Get
+                Return ResourceManager.GetString("S01050")
+            End Get
+        End Property
     End Class
 End Namespace
