@@ -232,7 +232,7 @@ Partial Class Appfunc_view
                     showGrid(dbGrid1, rs, sViewFrom, lRecordNum)
                     ' The export settings are semicolon-separated key|value pairs. Whatever reads
                     ' them must use exactly these key names.
-                    Session("exportPara") = "viewId|" & viewId & ";iPageSize|" & iPageSize & ";CurrentPageIndex|" & ViewState("CurrentPageIndex") + 1 & ";sFilter|" & sFilter & ";sGrpFilter|" & sGrpFilter & ";OrdByFld=|" & msOrdByFld & ";OrdBy|" & miOrdBy
+                    Session("exportPara") = "viewId|" & viewId & ";iPageSize|" & iPageSize & ";CurrentPageIndex|" & ViewState("CurrentPageIndex") + 1 & ";sFilter|" & sFilter & ";sGrpFilter|" & sGrpFilter & ";OrdByFld|" & msOrdByFld & ";OrdBy|" & miOrdBy
                     ' Leaving here skips the reset below, which runs only on a load error, a
                     ' missing recordset or an empty result.
                     Exit Sub

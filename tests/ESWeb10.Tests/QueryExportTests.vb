@@ -15,6 +15,7 @@ Public Class QueryExportTests
         m_app = app
         app.Store(File.ReadAllText(Path.Combine(app.Root, "templates", "expense.sql")))
         app.Store("INSERT INTO es_rt (id, name) VALUES (@p0, 'Stock ' || @p0)", m_rt)
+        app.Store("INSERT INTO es_rtsheet (rtId, no, name) VALUES (@p0, 1, 'Stock')", m_rt)
         app.Store("INSERT INTO es_rttab (rtId, id, name, sheet, style) VALUES (@p0, 1, 'Stock', 1, 1)", m_rt)
         app.Store("INSERT INTO es_rtfld (rtId, id, tabId, name, baseType, r, c, stdName, required) VALUES (@p0, 1, 1, 'Part', 2, 2, 2, '', 0), (@p0, 2, 1, 'Qty', 1, 3, 2, '', 0)", m_rt)
         For i As Integer = 1 To 25
@@ -193,6 +194,64 @@ Public Class QueryExportTests
         Dim again = m_b.Get("Appfunc/dataFilter.aspx?tbName=Kinds")
         Assert.Matches("<td>v</td><td><select name=""opDll2""(?:(?!</select>).)*<option selected=""selected"" value=""="">(?:(?!</tr>).)*value=""Hotel""", again.Replace(vbLf, " "))
         Assert.True(again.IndexOf("<td>v</td>") < again.IndexOf("<td>k</td>"))
+    End Sub
+
+    ''' <summary>The texts of the workbook at url (its shared strings), fetched as a browser downloads it.</summary>
+    Private Shared Function WorkbookTexts(url As String) As String
+        Dim bytes = New Net.Http.HttpClient().GetByteArrayAsync(url).Result
+        Using z As New Compression.ZipArchive(New MemoryStream(bytes))
+            Using r As New StreamReader(z.GetEntry("xl/sharedStrings.xml").Open())
+                Return r.ReadToEnd() & String.Join(",", z.Entries.Select(Function(e) e.FullName))
+            End Using
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub GetExportUrl_WritesTheTemplatesWorkbook_ForDownload()
+        Dim answer = m_b.Post("RequestUrl/getExportUrl.aspx", New Dictionary(Of String, String) From {
+            {"sTid", "EXP"}, {"sPath", "D:\claims"}, {"urlInBw", m_app.BaseUrl & "Appfunc/Export.aspx"}}, xhId:="7")
+        Dim url = Regex.Match(answer, "sRturl""?:\s*""([^""]+)").Groups(1).Value
+        Assert.Matches("^http://[^/]+/chart/[0-9a-f]{32}\.xlsx$", url)
+        Dim texts = WorkbookTexts(url)
+        Assert.Contains("Title", texts)
+        Assert.Contains("Amount", texts)
+        Assert.Contains("xl/worksheets/sheet2.xml", texts)
+        ' The path is remembered for the export dialog.
+        Assert.Contains("D:\claims", m_b.Get("Appfunc/Export.aspx?t=EXP"))
+    End Sub
+
+    <Fact>
+    Public Sub GetDloadRtUrl_AnswersTheWorkbooksRelativeUrl()
+        Dim answer = m_b.Post("RequestUrl/getDloadRtUrl.aspx", New Dictionary(Of String, String) From {{"sTid", m_rt}}, xhId:="8")
+        Dim url = Regex.Match(answer, "sRturl""?:\s*""\.\./([^""]+)").Groups(1).Value
+        Assert.Contains("Part", WorkbookTexts(m_app.BaseUrl & url))
+        Assert.Equal("8", m_b.LastHeaders.GetValues("xh-id").First())
+    End Sub
+
+    <Fact>
+    Public Sub GetDloadRtUrl_OfAnUnknownTemplate_AnswersNoUrl()
+        Dim answer = m_b.Post("RequestUrl/getDloadRtUrl.aspx", New Dictionary(Of String, String) From {{"sTid", "no-" & m_rt}}, xhId:="9")
+        ' The page answers no URL (its error goes through errWindow, which a request without a page does not show).
+        Assert.DoesNotContain("sRturl", answer)
+    End Sub
+
+    <Fact>
+    Public Sub Export_IsRefused_ToAUserWhoMayNotSeeTheTemplate()
+        Dim other As New Browser(m_app)
+        other.SignIn(other.NewAccount(), "p1")
+        Assert.Contains("不能导出", other.Get("Appfunc/Export.aspx?t=" & m_rt))
+        m_app.Store("INSERT INTO es_rtacl (rtId, userId, itmType) SELECT @p0, id, 'TR' FROM es_user WHERE id = (SELECT max(id) FROM es_user)", m_rt)
+        Assert.Contains("hidRtId", other.Get("Appfunc/Export.aspx?t=" & m_rt))
+    End Sub
+
+    <Fact>
+    Public Sub DownloadXl_ClearsYesterdaysFiles()
+        Dim old = Path.Combine(m_app.Root, "web", "chart", "old" & m_rt & ".xlsx")
+        Directory.CreateDirectory(Path.GetDirectoryName(old))
+        File.WriteAllText(old, "x")
+        File.SetLastWriteTime(old, Now.AddDays(-2))
+        Assert.Contains("下载", m_b.Get("Appfunc/downloadXl.aspx"))
+        Assert.False(File.Exists(old))
     End Sub
 
     <Fact>

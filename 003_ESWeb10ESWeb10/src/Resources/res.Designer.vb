@@ -407,5 +407,40 @@ Namespace Global.ESWeb10.Resources
                 Return ResourceManager.GetString("S01050")
             End Get
         End Property
+        Public Shared ReadOnly Property S00353 As String
+            Get
+                Return ResourceManager.GetString("S00353")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00354 As String
+            Get
+                Return ResourceManager.GetString("S00354")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00355 As String
+            Get
+                Return ResourceManager.GetString("S00355")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00356 As String
+            Get
+                Return ResourceManager.GetString("S00356")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00357 As String
+            Get
+                Return ResourceManager.GetString("S00357")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00360 As String
+            Get
+                Return ResourceManager.GetString("S00360")
+            End Get
+        End Property
     End Class
 End Namespace

@@ -4,7 +4,7 @@
 <html><head><meta charset="utf-8" /><title>数据查询</title><link rel="stylesheet" href="../css/es.css" /></head>
 <body><form id="Form1" runat="server">
   <asp:LinkButton ID="btnGotoCond" runat="server" Text="查询条件" />
-  <span id="export" runat="server"><a href="#" onclick="window.open('../RequestUrl/Export.aspx');return false;">导出</a></span>
+  <span id="export" runat="server"><a href="#" onclick="window.open('Export.aspx');return false;">导出</a></span>
   <asp:Label ID="lbl0" runat="server" />
   <es:DataGridEx ID="dbGrid0" runat="server" AutoGenerateColumns="true" AllowSorting="true" OnSortCommand="dataGridSort" CellPadding="3">
     <Columns>
