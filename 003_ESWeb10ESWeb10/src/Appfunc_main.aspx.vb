@@ -42,6 +42,7 @@ Public Class Appfunc_main
                 Exit Sub
             End If
             book.IsNew = book.RcId = ""
+            If Request.QueryString("hasTransData") = "1" Then openLink.PassTransData(Session, book.kk, m_tables, thisConn.localDba)
             Dim data As New BookData With {.thisBook = book, .TpXml = Text.Encoding.UTF8.GetBytes(TpXml(tmp).OuterXml)}
             FillCells(data)
             EsWebCore.SaveBookToSession(Me, New BaseBook(thisConn, data))
@@ -94,8 +95,10 @@ Public Class Appfunc_main
                 fe.SetAttribute("c", f.c)
                 fe.SetAttribute("std", f.stdName)
                 fe.SetAttribute("nn", IIf(f.NotNull, 1, 0))
+                If f.opCondSpec <> "" Then fe.SetAttribute("op", f.opCondSpec)
             Next
         Next
+        EsMsChart.AddCharts(root, tmp, Server.MapPath("../chart/"))
         Return root
     End Function
 
@@ -199,8 +202,10 @@ Public Class Appfunc_main
                 End If
                 sb.Append("</table>")
             Next
+            sb.Append(EsMsChart.ChartImgs(Session, ViewState("k"), sh))
             sb.Append("</fieldset>")
         Next
+        sb.Append(FileUpload.ListHtml(thisConn.localDba, book.kk))
         litForm.Text = sb.ToString
     End Sub
 

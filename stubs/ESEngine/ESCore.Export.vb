@@ -54,7 +54,7 @@ Namespace ESCore
                 If i > 0 Then p(kv.Substring(0, i)) = kv.Substring(i + 1)
             Next
             Dim v As String = Nothing
-            If Not p.TryGetValue("viewId", v) Then Return Fail(24694, "No view to export.")
+            If Not p.TryGetValue("viewId", v) Then Return Fail(24697, "No view to export.")
             Dim rs As IRecordset = GetData(v, If(all, 0, CInt(Val(p("iPageSize")))), If(all, 1, CInt(Val(p("CurrentPageIndex")))), p("sFilter"), p("sGrpFilter"),
                                            False, "", p("OrdByFld"), CInt(Val(p("OrdBy"))), 0, "", 0)
             If rs Is Nothing Then Return False

@@ -1,6 +1,6 @@
 ' Stand-in for the engine's ESCore library: the parts that sign-in, sign-out and the menus use (ESM, ESMenu,
 ' ESAgentSet, ESNoticeList, ESTmp, ESTmpClass), working on the engine stand-in's SQLite store (see ESCommon.vb).
-' Workbooks, cases and their tables (ESxlTables, ESRepCase, ESQry, ...) are not held yet: those members report so.
+' Members that the stand-in does not hold yet (of ESRepCase, ESQry, ...) report so.
 Imports ESCommon
 
 Namespace ESCore
@@ -29,6 +29,12 @@ Namespace ESCore
         TABSTYLE_CB = 2
         TABSTYLE_ZH = 3
         TABSTYLE_BC = 4
+        ' And as the fingerprint check names them: a field's own cell, a row of its column, a column of its row.
+        TabStyle_Horizon = 1
+        TabStyle_Vertical = 2
+        TabStyle_Simple = 4
+        ' Columns across: each record is a column.
+        TabStyle_Hor = 4
     End Enum
 
     Public Enum CESEnum_StdType
@@ -36,6 +42,8 @@ Namespace ESCore
         CES_List = 1
         CES_Tree = 2
         CES_Dynamic = 4
+        ' A standard named by its id (as a dynamic field's rule gives it).
+        StdType_Txt = 0
     End Enum
 
     Public Enum CESEnum_GetRight
@@ -95,10 +103,6 @@ Namespace ESCore
         Public Sub TerminateSession(ByVal sesId As String)
             Store.Exec("update es_session set endTime=@p0 where sesId=@p1 and endTime is null", Store.Now(), sesId)
         End Sub
-
-        Public Function getBenchTmpTable(ByVal rtId As String, ByVal userId As String, ByVal tId As Integer, ByRef tabs As ESxlTables) As Boolean
-            Return BenchTables(rtId, tabs)
-        End Function
 
         Public Function picToLocal(ByVal picNo As String, ByVal p2 As Integer) As String
             NotHeld()
@@ -356,17 +360,8 @@ Namespace ESCore
         End Function
     End Class
 
-    Public Class ESQry
+    Partial Public Class ESQry
         Inherits EngineObject
-
-        Public Function GetOne(ByVal right As Short, ByVal rtId As String, ByVal userId As String, ByVal p4 As Boolean) As Boolean
-            Return NotHeld()
-        End Function
-
-        Public Function GetData(ByVal rtId As String, ByVal p2 As Integer, ByVal p3 As Integer, ByVal p4 As String, ByVal p5 As String, ByVal p6 As Boolean, ByVal p7 As String, ByVal p8 As String, ByVal ord As CESEnum_OrdType, ByVal p10 As Integer, ByVal p11 As String, ByVal p12 As Integer) As IRecordset
-            NotHeld()
-            Return Nothing
-        End Function
 
         ''' <summary>A field of the view by its column name.</summary>
         Public Function Fld(ByVal name As String) As CESType_ListFld
@@ -380,9 +375,12 @@ Namespace ESCore
     End Structure
 
     Public Class ESFldStdList
+        ''' <summary>The standard whose id is key (stdId 0 when there is none).</summary>
         Default Public ReadOnly Property Item(ByVal key As Object) As CesFldStdList
             Get
-                Return New CesFldStdList
+                Dim r As DataRow = Store.Row("select * from es_std where id=@p0", Val(key))
+                If r Is Nothing Then Return New CesFldStdList
+                Return New CesFldStdList With {.stdId = r("id"), .stdType = CInt(r("stdType")), .stdName = r("name"), .StdMia = r("mia"), .multiSelList = r("multiSelect")}
             End Get
         End Property
 
@@ -413,20 +411,11 @@ Namespace ESCore
         Public Id As Integer
         Public style As CESEnum_TabStyle
         Public ReadOnly Fields As New ESxlFields
-
-        Public Function GetGrpTree(ByVal userId As String, ByVal withFlow As Integer, ByVal taskId As Long, ByRef rest As String, Optional ByVal p5 As Object = Nothing) As IRecordset
-            NotHeld()
-            Return Nothing
-        End Function
     End Class
 
     ''' <summary>The tables of a template; Item takes a 1-based index or "T" and the table id.</summary>
     Partial Public Class ESxlTables
         Inherits EngineList(Of ESxlTable)
-
-        Public Function setUserAuthData(ByVal rtId As String, ByVal userId As String, ByVal tId As Integer) As Boolean
-            Return UserAuthData(rtId, userId)
-        End Function
 
         Default Public Overloads ReadOnly Property Item(ByVal key As String) As ESxlTable Implements _ESxlTables.Item
             Get

@@ -166,3 +166,31 @@ CREATE TABLE es_wft (rtId TEXT NOT NULL, id INTEGER NOT NULL, name TEXT NOT NULL
 -- A case locked by a user (dataQuery's lock/unlock): locked 1, lockBy the user.
 ALTER TABLE es_case ADD COLUMN locked INTEGER NOT NULL DEFAULT 0;
 ALTER TABLE es_case ADD COLUMN lockBy INTEGER NOT NULL DEFAULT 0;
+-- Links between cases, attachments and pictures, printing (issue 7): a field's link (linkType 1: a case of linkRtId, 2: the
+-- address linkUrl, 3: a case of the template named in the cell; linkPara "linkedFldId=thisFldId[:match:pass],…";
+-- linkEditMode 0 read-only, 1 editable, 2 a new case when none matches); a case's print time and count; its attachments
+-- (es_caselink) and pictures (es_casepic), files under the application's chart folder.
+ALTER TABLE es_rtfld ADD COLUMN linkType INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE es_rtfld ADD COLUMN linkPara TEXT NOT NULL DEFAULT '';
+ALTER TABLE es_rtfld ADD COLUMN linkRtId TEXT NOT NULL DEFAULT '';
+ALTER TABLE es_rtfld ADD COLUMN linkUrl TEXT NOT NULL DEFAULT '';
+ALTER TABLE es_rtfld ADD COLUMN linkEditMode INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE es_case ADD COLUMN printTime TEXT;
+ALTER TABLE es_case ADD COLUMN printCount INTEGER NOT NULL DEFAULT 0;
+CREATE TABLE es_caselink (rcId TEXT NOT NULL, no TEXT, state INTEGER, name TEXT, type TEXT, path TEXT, rtfId TEXT, sh TEXT, r TEXT, c TEXT, display TEXT, fileName TEXT);
+CREATE TABLE es_casepic (rcId TEXT NOT NULL, no TEXT, state INTEGER, name TEXT, type TEXT, path TEXT, rtfId TEXT, sh TEXT, r TEXT, c TEXT);
+-- A template's charts (issue 7): the data of sheet `sheet` in the cells r1..r2, c1..c2 (the first row: the series' names,
+-- the first column: the categories, each further column a series), drawn as chartType (Excel's chart type numbers).
+CREATE TABLE es_rtchart (rtId TEXT NOT NULL, id INTEGER NOT NULL, sheet INTEGER NOT NULL, name TEXT NOT NULL DEFAULT '',
+  chartType INTEGER NOT NULL DEFAULT 51, r1 INTEGER NOT NULL, c1 INTEGER NOT NULL, r2 INTEGER NOT NULL, c2 INTEGER NOT NULL, PRIMARY KEY (rtId, id));
+-- A field that asks for a fingerprint: whose (fpScope, as ESCore.CESEnum_ScopeOfFpMatch: 0 the work item's user, 1 all
+-- users, 2 the user that field fpFld's cell names).
+ALTER TABLE es_rtfld ADD COLUMN fpScope INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE es_rtfld ADD COLUMN fpFld INTEGER NOT NULL DEFAULT 0;
+-- Saved query views (Appfunc/view.aspx): the rows of one table of a template across its saved cases, seen by userId
+-- (0: everybody); bExport: the view offers an export.
+CREATE TABLE es_view (id INTEGER PRIMARY KEY, name TEXT NOT NULL, rtId TEXT NOT NULL, tabId INTEGER NOT NULL,
+  userId INTEGER NOT NULL DEFAULT 0, bExport INTEGER NOT NULL DEFAULT 0);
+-- A dynamic field's rule (ESRuleAgent): an SQL expression over the fields F<id> of the cell's row, whose value is the id
+-- of the standard (es_std) that fills the field there (none: 0 or null).
+CREATE TABLE es_rtdyn (rtId TEXT NOT NULL, fldId INTEGER NOT NULL, opCond TEXT NOT NULL, PRIMARY KEY (rtId, fldId));

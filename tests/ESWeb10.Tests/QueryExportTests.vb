@@ -20,7 +20,7 @@ Public Class QueryExportTests
         app.Store("INSERT INTO es_rtfld (rtId, id, tabId, name, baseType, r, c, stdName, required) VALUES (@p0, 1, 1, 'Part', 2, 2, 2, '', 0), (@p0, 2, 1, 'Qty', 1, 3, 2, '', 0)", m_rt)
         For i As Integer = 1 To 25
             Dim rc = NewCase(m_rt)
-            app.Store("INSERT INTO es_casev (rcId, tabId, rn, fldId, v) VALUES (@p0, 1, 1, 1, @p1), (@p0, 1, 1, 2, @p2)", rc, m_rt & "-part" & i.ToString("00"), i)
+            app.Store("INSERT INTO es_casev (rcId, tabId, rn, fldId, v) VALUES (@p0, 1, 1, 1, @p1), (@p0, 1, 1, 2, @p2)", rc, m_rt & "-part" & i.ToString("00"), 26 - i)
         Next
         m_b = New Browser(app)
         m_b.SignIn("admin", "admin")
@@ -59,11 +59,12 @@ Public Class QueryExportTests
         Dim page2 = Click(page, PostBackOf & "[^>]*>下一页<")
         Assert.Contains(m_rt & "-part25", page2)
         Assert.DoesNotContain(m_rt & "-part01", page2)
-        ' Sorted by Qty, then again: descending, the last part comes first.
+        ' Sorted by Qty (26 less the part's number), then again: descending.
         Dim asc = Click(Query(m_rt), PostBackOf & "[^>]*>Qty")
+        Assert.True(asc.IndexOf(m_rt & "-part25<") < asc.IndexOf(m_rt & "-part24<"))
         Dim desc = Click(asc, PostBackOf & "[^>]*>Qty")
-        Assert.True(desc.IndexOf(m_rt & "-part25") < desc.IndexOf(m_rt & "-part24"))
-        Assert.Contains(m_rt & "-part25", desc)
+        Assert.True(desc.IndexOf(m_rt & "-part01<") < desc.IndexOf(m_rt & "-part02<"))
+        Assert.DoesNotContain(m_rt & "-part25<", desc)
     End Sub
 
     <Fact>
@@ -100,8 +101,9 @@ Public Class QueryExportTests
         Dim rc = m_app.Store("SELECT min(rcId) FROM es_case WHERE rtId = @p0", m_rt)
         m_app.Store("UPDATE es_case SET locked = 1, lockBy = 999 WHERE rcId = @p0", rc)
         Dim page = Query(m_rt)
-        Assert.DoesNotContain("id=""open-0""", page)
         Assert.DoesNotContain("id=""lock-0""", page)
+        Assert.Contains("24696", Click(page, "id=""open-0"" href=""javascript:" & PostBackOf))
+        Assert.Equal(1L, m_app.Store("SELECT locked FROM es_case WHERE rcId = @p0", rc))
     End Sub
 
     <Fact>
@@ -173,7 +175,7 @@ Public Class QueryExportTests
 
     <Fact>
     Public Sub Query_FiltersByTheGroupsField()
-        m_b.Get("Appfunc/rcFrame.aspx?repref=" & m_rt & "&flag=TR&fldId=1&fldV=" & m_rt & "-part07")
+        m_b.Get("Appfunc/rcFrame.aspx?repref=" & m_rt & "&flag=TR&fldId=F1&fldV=" & m_rt & "-part07")
         Dim page = m_b.Get("Appfunc/dataQuery.aspx")
         Assert.Contains(m_rt & "-part07", page)
         Assert.DoesNotContain(m_rt & "-part08", page)
@@ -218,6 +220,27 @@ Public Class QueryExportTests
         Assert.Contains("xl/worksheets/sheet2.xml", texts)
         ' The path is remembered for the export dialog.
         Assert.Contains("D:\claims", m_b.Get("Appfunc/Export.aspx?t=EXP"))
+    End Sub
+
+    <Fact>
+    Public Sub GetExportViewUrl_WritesTheViewsRows_InItsOrder()
+        m_app.Store("INSERT INTO es_view (name, rtId, tabId, bExport) VALUES ('Stock', @p0, 1, 1)", m_rt)
+        Dim url = "Appfunc/view.aspx?repref=" & CStr(m_app.Store("SELECT id FROM es_view WHERE rtId = @p0", m_rt))
+        Dim page = m_b.Get(url)
+        ' Sorted by Qty (26 less the part's number): the export keeps the view's order.
+        Dim sortLink = Regex.Match(page, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"" style=""[^""]*"">Qty<").Groups(1).Value
+        Dim f = Browser.HiddenFields(page)
+        f("__EVENTTARGET") = sortLink
+        f("__EVENTARGUMENT") = ""
+        page = m_b.Post(url, f)
+        Assert.True(page.IndexOf(m_rt & "-part25<") < page.IndexOf(m_rt & "-part24<"))
+        Dim answer = m_b.Post("RequestUrl/getExportViewUrl.aspx?fileType=1&exportAll=False", New Dictionary(Of String, String) From {{"sPath", "D:\views"}}, xhId:="5")
+        Dim file = Regex.Match(answer, "sRturl""?:\s*""([^""]+)").Groups(1).Value
+        Assert.EndsWith(".txt", file)
+        Dim lines = New Net.Http.HttpClient().GetStringAsync(file).Result.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.Equal(21, lines.Length)
+        Assert.StartsWith("Part" & vbTab & "Qty", lines(0))
+        Assert.StartsWith(m_rt & "-part25" & vbTab, lines(1))
     End Sub
 
     <Fact>

@@ -6,9 +6,9 @@
 function doExport() {
   var t = document.getElementById("rdoFileType1").checked ? 1 : document.getElementById("rdoFileType2").checked ? 2 : 0;
   var x = new XMLHttpRequest();
-  x.open("POST", "../RequestUrl/getExportViewUrl.aspx?exportAll=" + document.getElementById("rdoAll").checked, false);
+  x.open("POST", "../RequestUrl/getExportViewUrl.aspx?fileType=" + t + "&exportAll=" + document.getElementById("rdoAll").checked, false);
   x.setRequestHeader("Content-Type", "application/x-www-form-urlencoded");
-  x.send("fileType=" + t + "&sPath=" + encodeURIComponent(document.getElementById("txtPath").value));
+  x.send("sPath=" + encodeURIComponent(document.getElementById("txtPath").value));
   var r = eval("(" + x.responseText + ")");
   if (r.isOk) location.href = r.sRturl; else document.getElementById("message").innerText = r.errMsg || x.responseText;
 }
