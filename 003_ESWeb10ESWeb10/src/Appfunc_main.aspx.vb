@@ -14,10 +14,9 @@ Public Class Appfunc_main
     Protected WithEvents form1 As System.Web.UI.HtmlControls.HtmlForm
     Protected WithEvents litForm As System.Web.UI.WebControls.Literal
     Protected WithEvents btnSave As System.Web.UI.WebControls.Button
-    ''' <summary>Blank rows that a repeating table offers below its filled ones.</summary>
-    Private Const BlankRows As Integer = 3
     Public a_sRptName As String = ""
-    Private m_tables As New ESxlTables
+    Private m_book As WebBook
+    Private m_tables As ESxlTables
 
     Private Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If Session("conn") Is Nothing Then
@@ -25,27 +24,17 @@ Public Class Appfunc_main
             btnSave.Visible = False
             Exit Sub
         End If
+        m_book = New WebBook(thisConn, thisConn.localDba)
+        m_tables = m_book.Tables
         If Not IsPostBack Then
-            Dim tmp As New ESTmpClass_2
-            tmp.conn(thisConn.m_state)
             Dim book As New BookProp(Request.QueryString("isReadOnly") = "1", Request.QueryString("repref"), If(Request.QueryString("rcId"), ""), If(Request.QueryString("wiId"), ""), False)
-            Dim esm As New ESM
-            esm.connect(thisConn.m_state, thisConn.localDBKey, 1)
-            If Not tmp.GetOne(book.RtId) OrElse Not m_tables.GetAll(book.RtId, thisConn.localDBKey, True) Then
-                errDebug(Me, tmp.errNumber + m_tables.errNumber - vbObjectError, tmp.errDescription & m_tables.errDescription, True)
+            If Not m_book.Open(book) Then
+                errDebug(Me, m_book.errNumber, m_book.errDesc, True)
                 btnSave.Visible = False
                 Exit Sub
             End If
-            If Not esm.OpenCase(book.kk, book.RtId, book.RcId, book.WiId, book.wftId, book.wftName) Then
-                errDebug(Me, esm.errNumber - vbObjectError, esm.errDescription, True)
-                btnSave.Visible = False
-                Exit Sub
-            End If
-            book.IsNew = book.RcId = ""
             If Request.QueryString("hasTransData") = "1" Then openLink.PassTransData(Session, book.kk, m_tables, thisConn.localDba)
-            Dim data As New BookData With {.thisBook = book, .TpXml = Text.Encoding.UTF8.GetBytes(TpXml(tmp).OuterXml)}
-            FillCells(data)
-            EsWebCore.SaveBookToSession(Me, New BaseBook(thisConn, data))
+            EsWebCore.SaveBookToSession(Me, m_book.Build(book))
             ViewState("k") = book.kk
             ViewState("aepUrl") = If(Request.QueryString("aepUrl"), "")
             btnSave.Visible = Not book.IsReadOnly
@@ -64,123 +53,18 @@ Public Class Appfunc_main
         ViewState("book") = bd.thisBook
     End Sub
 
-    ''' <summary>The template as the session keeps it: &lt;tp rtId name popNext&gt;&lt;t i style sheet&gt;&lt;f i name bt r c std nn/&gt; (see BaseBook).</summary>
-    Private Function TpXml(ByVal tmp As ESTmp) As XmlElement
-        Dim d As New XmlDocument
-        Dim root As XmlElement = d.AppendChild(d.CreateElement("tp"))
-        root.SetAttribute("rtId", tmp.rtId)
-        root.SetAttribute("name", tmp.rtName)
-        root.SetAttribute("popNext", IIf(tmp.Prop.PromptNext, 1, 0))
-        Dim bk As XmlElement = root.AppendChild(d.CreateElement("WebContent")).AppendChild(d.CreateElement("bk"))
-        Dim i As Integer = 0
-        For Each no As Integer In SheetNos()
-            i += 1
-            Dim sh As XmlElement = bk.AppendChild(d.CreateElement("sh"))
-            sh.SetAttribute("i", i)
-            sh.SetAttribute("no", no)
-            sh.SetAttribute("n", If(m_tables.SheetNames.ContainsKey(no), m_tables.SheetNames(no), "Sheet" & no))
-        Next
-        For i = 1 To m_tables.Count
-            Dim t As ESxlTable = m_tables.Item(i)
-            Dim te As XmlElement = root.AppendChild(d.CreateElement("t"))
-            te.SetAttribute("i", t.Id)
-            te.SetAttribute("style", CInt(t.style))
-            te.SetAttribute("sheet", t.Sheet)
-            For Each f As ESxlField In t.Fields
-                Dim fe As XmlElement = te.AppendChild(d.CreateElement("f"))
-                fe.SetAttribute("i", f.Id)
-                fe.SetAttribute("name", f.Name)
-                fe.SetAttribute("bt", CInt(f.BaseType))
-                fe.SetAttribute("r", f.r)
-                fe.SetAttribute("c", f.c)
-                fe.SetAttribute("std", f.stdName)
-                fe.SetAttribute("nn", IIf(f.NotNull, 1, 0))
-                If f.opCondSpec <> "" Then fe.SetAttribute("op", f.opCondSpec)
-            Next
-        Next
-        EsMsChart.AddCharts(root, tmp, Server.MapPath("../chart/"))
-        Return root
-    End Function
-
-    ''' <summary>The rows of table t that the local tables hold for book kk, each a field id → value map.</summary>
-    Private Function LocalRows(ByVal t As ESxlTable, ByVal kk As String) As List(Of Hashtable)
-        Dim rows As New List(Of Hashtable)
-        Dim cols(0) As CESType_dbCol
-        Call New DBPubClass().SetDbCol(cols(0), kk, "kk", CESEnum_DataType.ESDT_String, False, "=", False, False)
-        Dim rs As IRecordset = thisConn.localDba.ExecQuery("select * from T" & t.Id & " where kk=@kk order by rn", cols)
-        While Not rs.EOF
-            Dim h As New Hashtable
-            For Each f As ESxlField In t.Fields
-                h(f.Id) = CStr(If(rs.Fields("F" & f.Id, ""), ""))
-            Next
-            rows.Add(h)
-            rs.moveNext()
-        End While
-        Return rows
-    End Function
-
-    ''' <summary>The numbers of the template's sheets, in order.</summary>
-    Private Function SheetNos() As SortedSet(Of Integer)
-        Dim sheets As New SortedSet(Of Integer)(m_tables.SheetNames.Keys)
-        For i As Integer = 1 To m_tables.Count
-            sheets.Add(m_tables.Item(i).Sheet)
-        Next
-        Return sheets
-    End Function
-
-    ''' <summary>
-    ''' The workbook's cells as the form's script reads them (ESTable_getRowsV1): ArrV(sheet)(row)(column), row and
-    ''' column 0 the headers, each cell a Hashtable (fid, v, txt, s: its editStyle); a field's name stands left of a
-    ''' one-row table's field and above a repeating table's column. No hidden rows or columns; rows of height 18.
-    ''' </summary>
-    Private Sub FillCells(ByRef data As BookData)
-        Dim book As BookProp = data.thisBook
-        data.ArrV = New ArrayList : data.rowsHidden = New ArrayList : data.rowsNotStd = New ArrayList
-        data.rowsStd = New ArrayList : data.colsHidden = New ArrayList
-        For Each sh As Integer In SheetNos()
-            Dim cells As New Dictionary(Of Drawing.Point, Hashtable)
-            For i As Integer = 1 To m_tables.Count
-                Dim t As ESxlTable = m_tables.Item(i)
-                If t.Sheet <> sh Then Continue For
-                Dim rows As List(Of Hashtable) = LocalRows(t, book.kk)
-                Dim n As Integer = If(t.style = CESEnum_TabStyle.ESTS_1, 1, rows.Count + If(book.IsReadOnly, 0, BlankRows))
-                For Each f As ESxlField In t.Fields
-                    Dim label As New Drawing.Point(If(t.style = CESEnum_TabStyle.ESTS_1, f.c - 1, f.c), If(t.style = CESEnum_TabStyle.ESTS_1, f.r, f.r - 1))
-                    If label.X > 0 AndAlso label.Y > 0 Then cells(label) = New Hashtable From {{"txt", f.Name}, {"s", CInt(editStyle.cantEdit)}}
-                    Dim s As editStyle = If(book.IsReadOnly, editStyle.cantEdit, If(f.stdType = CESEnum_StdType.CES_List, editStyle.dropdown, If(f.stdType = CESEnum_StdType.CES_Tree, editStyle.tree, editStyle.textbox)))
-                    For rn As Integer = 1 To n
-                        Dim v As String = If(rn <= rows.Count, rows(rn - 1)(f.Id), "")
-                        cells(New Drawing.Point(f.c, f.r + rn - 1)) = New Hashtable From {{"fid", f.Id}, {"v", v}, {"txt", v}, {"s", CInt(s)}}
-                    Next
-                Next
-            Next
-            Dim maxR As Integer = If(cells.Count = 0, 0, cells.Keys.Max(Function(p) p.Y)), maxC As Integer = If(cells.Count = 0, 0, cells.Keys.Max(Function(p) p.X))
-            Dim sheet As New ArrayList
-            For r As Integer = 0 To maxR
-                Dim row As New ArrayList
-                For c As Integer = 0 To maxC
-                    Dim p As New Drawing.Point(c, r)
-                    row.Add(If(cells.ContainsKey(p), cells(p), New Hashtable))
-                Next
-                sheet.Add(row)
-            Next
-            data.ArrV.Add(sheet)
-            data.rowsHidden.Add(New Hashtable) : data.rowsNotStd.Add(New Hashtable) : data.rowsStd.Add(18) : data.colsHidden.Add(New Hashtable)
-        Next
-    End Sub
-
     ''' <summary>Each sheet as a fieldset of its tables: a one-row table as labelled fields, a repeating one as rows.</summary>
     Private Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
         If ViewState("book") Is Nothing Then Exit Sub
         Dim book As BookProp = ViewState("book")
         Dim dis As String = If(book.IsReadOnly, " disabled=""disabled""", "")
         Dim sb As New Text.StringBuilder
-        For Each sh As Integer In SheetNos()
+        For Each sh As Integer In m_book.SheetNos()
             sb.AppendFormat("<fieldset class=""sheet""><legend>{0}</legend>", HttpUtility.HtmlEncode(If(m_tables.SheetNames.ContainsKey(sh), m_tables.SheetNames(sh), "Sheet" & sh)))
             For i As Integer = 1 To m_tables.Count
                 Dim t As ESxlTable = m_tables.Item(i)
                 If t.Sheet <> sh Then Continue For
-                Dim rows As List(Of Hashtable) = LocalRows(t, book.kk)
+                Dim rows As List(Of Hashtable) = m_book.LocalRows(t, book.kk)
                 sb.AppendFormat("<table class=""tab"" id=""T{0}""><caption>{1}</caption>", t.Id, HttpUtility.HtmlEncode(t.Name))
                 If t.style = CESEnum_TabStyle.ESTS_1 Then
                     For Each f As ESxlField In t.Fields
@@ -192,7 +76,7 @@ Public Class Appfunc_main
                         sb.AppendFormat("<th>{0}</th>", HttpUtility.HtmlEncode(f.Name))
                     Next
                     sb.Append("</tr>")
-                    For n As Integer = 1 To rows.Count + If(book.IsReadOnly, 0, BlankRows)
+                    For n As Integer = 1 To rows.Count + If(book.IsReadOnly, 0, WebBook.BlankRows)
                         sb.AppendFormat("<tr><td>{0}</td>", n)
                         For Each f As ESxlField In t.Fields
                             sb.AppendFormat("<td>{0}</td>", Input(f, "f" & f.Id & "_" & n, If(n <= rows.Count, rows(n - 1)(f.Id), ""), dis))

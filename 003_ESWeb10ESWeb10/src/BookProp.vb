@@ -21,6 +21,8 @@ Public Class BookProp
     Public Property bSaveRetData As Boolean
     Public Property bLogoutAfterCommit As Boolean
     Public Property canPrintCase As Boolean
+    ''' <summary>The template's name (set when the book is opened).</summary>
+    Public Property RtName As String = ""
 
     Public Sub New()
     End Sub

@@ -126,7 +126,7 @@ Public Class ImportExcel
         jsonTable.Add("fileNames", sFileNames)
         jsonTable.Add("serverUrl", sPath)
         jsonTable.Add("isOk", True)
-        jsonTable.Add("tpspec", sTpSpecold)
+        jsonTable.Add("tpspec", sTpSpec)
         jsonTable.Add("rcspec", sRcSpec)
         jsonTable.Add("tpspecold", sTpSpecold)
         jsonTable.Add("sName", sRtName)

@@ -130,6 +130,7 @@ Namespace ESCore
             Dim r As Object = Store.Scalar("select rtId from es_case where rcId=@p0", Val(rcId))
             If r Is Nothing Then Return Fail(24631, "No such case: " & rcId)
             rtId = r
+            ReadFill(rcId)
             Return True
         End Function
 

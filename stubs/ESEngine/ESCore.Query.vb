@@ -32,6 +32,16 @@ Namespace ESCore
     End Class
 
     Partial Public Class ESRepCase
+        ''' <summary>When case rcId was filled (fillDate) and by whom (FillUser, the user's name); GetOne reads them.</summary>
+        Friend Sub ReadFill(ByVal rcId As String)
+            Dim r As DataRow = Store.Row("select c.creTime, ifnull(u.name, '') as name from es_case c left join es_user u on u.id=c.userId where c.rcId=@p0", Val(rcId))
+            fillDate = If(IsDate(r("creTime")), CDate(r("creTime")), Date.Today)
+            FillUser = r("name")
+        End Sub
+
+        Public fillDate As Date = Date.Today
+        Public FillUser As String = ""
+
         ''' <summary>Locks case rcId for the session's user (lock True), or unlocks it (only its locker may).</summary>
         Public Function openLock(ByVal rcId As String, ByVal lock As Boolean) As Boolean
             If Not InSession() Then Return False

@@ -79,7 +79,8 @@ Public Class QueryExportTests
     Public Sub Query_ShowsTheSelectedCasesItems_InADetailGrid()
         Dim rc = NewCase("EXP")
         m_app.Store("INSERT INTO es_casev (rcId, tabId, rn, fldId, v) VALUES (@p0, 1, 1, 1, 'Trip ' || @p0), (@p0, 2, 1, 5, 'Train ' || @p0), (@p0, 2, 1, 7, 12.5), (@p0, 2, 2, 5, 'Taxi ' || @p0), (@p0, 2, 2, 7, 30)", rc)
-        Dim page = Query("EXP")
+        m_b.Get("Appfunc/rcFrame.aspx?repref=EXP&flag=TR&fldId=F1&fldV=Trip%20" & rc)
+        Dim page = m_b.Get("Appfunc/dataQuery.aspx")
         Dim detail = Click(page, PostBackOf & "[^>]*>明细<", RowOf(page, "Trip " & rc))
         Assert.Contains("id=""dbGrid2""", detail)
         Assert.Contains("Train " & rc, detail)
@@ -276,6 +277,55 @@ Public Class QueryExportTests
         Assert.Contains("下载", m_b.Get("Appfunc/downloadXl.aspx"))
         Assert.False(File.Exists(old))
     End Sub
+
+    ''' <summary>A text value of the JSON answer, decrypted with key (the keys that the pages hold).</summary>
+    Private Shared Function Spec(answer As String, name As String, key As String) As String
+        Dim v = Regex.Match(answer, """" & name & """:""([^""]+)""").Groups(1).Value
+        Return New ESCal10.Calculator().DecryptMessage(Regex.Unescape(v), key)
+    End Function
+
+    <Fact>
+    Public Sub ImportExcel_AnswersTheCaseAndItsTemplate_ForTheExcelClient()
+        Dim rc = NewCase("EXP")
+        m_app.Store("INSERT INTO es_casev (rcId, tabId, rn, fldId, v) VALUES (@p0, 1, 1, 1, 'Fair ' || @p0), (@p0, 2, 1, 5, 'Stand'), (@p0, 2, 1, 7, 99)", rc)
+        Dim answer = m_b.Post("RequestUrl/ImportExcel.aspx", New Dictionary(Of String, String) From {
+            {"sRcid", CStr(rc)}, {"sRtId", "EXP"}, {"sFlag", ""}, {"sKK", ""}}, xhId:="3")
+        Assert.Contains("""isOk"":true", answer)
+        Assert.Contains("""sName"":""Expense claim""", answer)
+        Assert.Contains("""sFilter"":""", answer)
+        Dim tp = Spec(answer, "tpspec", "TEMPLATE_KEY_PLACEHOLDER")
+        Assert.Contains("name=""Amount""", tp)
+        Assert.Equal(tp, Spec(answer, "tpspecold", "TEMPLATE_KEY_PLACEHOLDER"))
+        Dim rcXml = Spec(answer, "rcspec", "CASE_KEY_PLACEHOLDER")
+        Assert.Contains("v=""Fair " & rc & """", rcXml)
+        Assert.Contains("v=""99""", rcXml)
+    End Sub
+
+    <Fact>
+    Public Sub ImportExcel_OfAnOpenBook_AnswersItsTemplate_AndTheStoresNow()
+        Dim form = m_b.Get("Appfunc/main.aspx?repref=EXP&aepUrl=rcFrame.aspx")
+        Dim k = Regex.Match(form, "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        ' The template gains a field after the book was opened.
+        m_app.Store("INSERT INTO es_rtfld (rtId, id, tabId, name, baseType, r, c, stdName, required) VALUES ('EXP', 90, 1, @p0, 2, 9, 2, '', 0)", m_rt)
+        Try
+            Dim answer = m_b.Post("RequestUrl/ImportExcel.aspx", New Dictionary(Of String, String) From {
+                {"sRcid", ""}, {"sRtId", "EXP"}, {"sFlag", "Q"}, {"sKK", k}}, xhId:="4")
+            Assert.DoesNotContain(m_rt, Spec(answer, "tpspec", "TEMPLATE_KEY_PLACEHOLDER"))
+            Assert.Contains("name=""" & m_rt & """", Spec(answer, "tpspecold", "TEMPLATE_KEY_PLACEHOLDER"))
+            Assert.Contains("""sDate"":""" & Today.ToString("yyyyMMdd"), answer.Replace("/", ""))
+        Finally
+            m_app.Store("DELETE FROM es_rtfld WHERE rtId = 'EXP' AND id = 90")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SaveByXl_HandsTheExcelClientItsUserAndSession()
+        Dim page = m_b.Get("Appfunc/saveByXl.aspx")
+        Assert.Matches("id=""txtUserId"" type=""hidden"" value=""1""", page)
+        Assert.Matches("id=""txtConnId"" type=""hidden"" value=""\w+""", page)
+        Assert.Contains("新建文件", page)
+    End Sub
+
 
     <Fact>
     Public Sub Query_WithoutSignIn_SaysSo()

@@ -442,5 +442,34 @@ Namespace Global.ESWeb10.Resources
                 Return ResourceManager.GetString("S00360")
             End Get
         End Property
+        Public Shared ReadOnly Property S00191 As String
+            Get
+                Return ResourceManager.GetString("S00191")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00192 As String
+            Get
+                Return ResourceManager.GetString("S00192")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00193 As String
+            Get
+                Return ResourceManager.GetString("S00193")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00194 As String
+            Get
+                Return ResourceManager.GetString("S00194")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S02006 As String
+            Get
+                Return ResourceManager.GetString("S02006")
+            End Get
+        End Property
     End Class
 End Namespace

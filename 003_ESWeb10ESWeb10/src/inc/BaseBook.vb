@@ -75,32 +75,38 @@ Namespace inc
             Return rows
         End Function
 
+        ''' <summary>The workbook's data XML: &lt;d&gt;&lt;t i&gt;&lt;r n [nu="1": a blank row]&gt;&lt;f i bt v/&gt; of its tables' rows.</summary>
+        Private Function RcXml() As XmlElement
+            Dim d As New XmlDocument
+            Dim root As XmlElement = d.AppendChild(d.CreateElement("d"))
+            For Each t As XmlElement In moTpRoot.SelectNodes("t")
+                Dim te As XmlElement = root.AppendChild(d.CreateElement("t"))
+                te.SetAttribute("i", t.GetAttribute("i"))
+                Dim flds As XmlNodeList = t.SelectNodes("f")
+                Dim n As Integer = 0
+                For Each row As List(Of Hashtable) In TableRows(t)
+                    n += 1
+                    Dim re As XmlElement = te.AppendChild(d.CreateElement("r"))
+                    re.SetAttribute("n", n)
+                    If row Is Nothing Then re.SetAttribute("nu", "1")
+                    For j As Integer = 0 To flds.Count - 1
+                        Dim fe As XmlElement = re.AppendChild(d.CreateElement("f"))
+                        fe.SetAttribute("i", CType(flds(j), XmlElement).GetAttribute("i"))
+                        fe.SetAttribute("bt", CType(flds(j), XmlElement).GetAttribute("bt"))
+                        fe.SetAttribute("v", If(row Is Nothing, "", Trim(CStr(PubWeb.getProp(row(j), "v", "")))))
+                    Next
+                Next
+            Next
+            Return root
+        End Function
+
         ''' <summary>
-        ''' Writes the cells' values into the local tables under the book's kk (as the workbook's data XML &lt;d&gt;&lt;t i&gt;
-        ''' &lt;r n [nu="1": a blank row]&gt;&lt;f i bt v/&gt;); False with ErrDescription when that fails.
+        ''' Writes the cells' values into the local tables under the book's kk (as the workbook's data XML, RcXml); False
+        ''' with ErrDescription when that fails.
         ''' </summary>
         Public Function xl_2_localDb() As Boolean
             Try
-                Dim d As New XmlDocument
-                Dim root As XmlElement = d.AppendChild(d.CreateElement("d"))
-                For Each t As XmlElement In moTpRoot.SelectNodes("t")
-                    Dim te As XmlElement = root.AppendChild(d.CreateElement("t"))
-                    te.SetAttribute("i", t.GetAttribute("i"))
-                    Dim flds As XmlNodeList = t.SelectNodes("f")
-                    Dim n As Integer = 0
-                    For Each row As List(Of Hashtable) In TableRows(t)
-                        n += 1
-                        Dim re As XmlElement = te.AppendChild(d.CreateElement("r"))
-                        re.SetAttribute("n", n)
-                        If row Is Nothing Then re.SetAttribute("nu", "1")
-                        For j As Integer = 0 To flds.Count - 1
-                            Dim fe As XmlElement = re.AppendChild(d.CreateElement("f"))
-                            fe.SetAttribute("i", CType(flds(j), XmlElement).GetAttribute("i"))
-                            fe.SetAttribute("bt", CType(flds(j), XmlElement).GetAttribute("bt"))
-                            fe.SetAttribute("v", If(row Is Nothing, "", Trim(CStr(PubWeb.getProp(row(j), "v", "")))))
-                        Next
-                    Next
-                Next
+                Dim root As XmlElement = RcXml()
                 localDB.RcXml2LocalDB(root, BookProp.RtId, BookProp.kk, m_thisConn.localDba, m_thisConn.localDBKey)
                 Return True
             Catch ex As Exception
