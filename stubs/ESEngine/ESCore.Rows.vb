@@ -75,7 +75,8 @@ Namespace ESCore
 
         ''' <summary>
         ''' "from ... where ..." of this table's rows (d: rcId, rn, F&lt;id&gt;...) in the template's cases, with the work
-        ''' items (w) of userId at task tid (0: any) in state (wiState_ALL with no task and no work item: the cases alone),
+        ''' items (w) of userId at task tid (0: any) in state (wiState_ALL with no task and no work item: the cases alone, with
+        ''' CaseCols' joins),
         ''' and t (template), c (creator), a (who did it) for the work item columns.
         ''' </summary>
         Private Function Source(ByVal userId As Object, ByVal rcId As String, ByVal tid As Integer, ByVal state As CESEnum_wiState,
@@ -92,6 +93,8 @@ Namespace ESCore
                 If tid <> 0 Then s &= " and w.wftId=@p" & args.Count : args.Add(tid)
                 If wiId <> "" Then s &= " and w.id=@p" & args.Count : args.Add(Val(wiId))
                 s &= " join es_rt t on t.id=w.rtId left join es_user c on c.id=w.creBy left join es_user a on a.id=w.comBy and w.comBy<>w.userId"
+            Else
+                s &= CaseJoins
             End If
             s &= " where 1=1"
             If rcId <> "" Then s &= " and d.rcId=@p" & args.Count : args.Add(Val(rcId))
@@ -137,7 +140,7 @@ Namespace ESCore
             For Each h In heads
                 sel.Add(h.Value & " as """ & h.Key.Replace("""", "") & """")
             Next
-            sel.Add(If(withWi, ESWorkItems.SysCols, "d.rcId as _rcId") & ", d.rn as _rn")
+            sel.Add(If(withWi, ESWorkItems.SysCols, CaseCols) & ", d.rn as _rn")
             ' The filter: values of the group tree's fields, and the dates.
             If If(filter, "").StartsWith("<") Then
                 doc.LoadXml(filter)

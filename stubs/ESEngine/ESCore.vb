@@ -110,7 +110,7 @@ Namespace ESCore
         End Function
 
         Public Function CaseDelete(ByVal rcId As String, ByVal rtId As String, ByVal p3 As Object) As Boolean
-            Return NotHeld()
+            Return DeleteCase(rcId, rtId)
         End Function
     End Class
 
@@ -356,7 +356,7 @@ Namespace ESCore
         End Sub
 
         Public Function checkState(ByVal rcId As String, ByVal p2 As Object, ByVal p3 As Object, ByVal p4 As Object, ByRef selected As Boolean, ByRef cur As String, ByRef desc As String, ByVal userId As String, ByRef readOnly_ As Boolean) As Boolean
-            Return NotHeld()
+            Return CaseState(rcId, selected, cur, desc, userId, readOnly_)
         End Function
     End Class
 
@@ -370,7 +370,7 @@ Namespace ESCore
         End Function
     End Class
 
-    Public Structure CESType_ListFld
+    Partial Public Structure CESType_ListFld
         Public FldId As Integer
     End Structure
 

@@ -325,5 +325,151 @@ Namespace Global.ESWeb10.Resources
                 Return ResourceManager.GetString("S24577")
             End Get
         End Property
+        Public Shared ReadOnly Property S00183 As String
+            Get
+                Return ResourceManager.GetString("S00183")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00297 As String
+            Get
+                Return ResourceManager.GetString("S00297")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00298 As String
+            Get
+                Return ResourceManager.GetString("S00298")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00299 As String
+            Get
+                Return ResourceManager.GetString("S00299")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00300 As String
+            Get
+                Return ResourceManager.GetString("S00300")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00301 As String
+            Get
+                Return ResourceManager.GetString("S00301")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00303 As String
+            Get
+                Return ResourceManager.GetString("S00303")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00310 As String
+            Get
+                Return ResourceManager.GetString("S00310")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00190 As String
+            Get
+                Return ResourceManager.GetString("S00190")
+            End Get
+        End Property
+        Public Shared ReadOnly Property S01048 As String
+            Get
+                Return ResourceManager.GetString("S01048")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S01044 As String
+            Get
+                Return ResourceManager.GetString("S01044")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S01045 As String
+            Get
+                Return ResourceManager.GetString("S01045")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S01049 As String
+            Get
+                Return ResourceManager.GetString("S01049")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S01050 As String
+            Get
+                Return ResourceManager.GetString("S01050")
+            End Get
+        End Property
+        Public Shared ReadOnly Property S00353 As String
+            Get
+                Return ResourceManager.GetString("S00353")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00354 As String
+            Get
+                Return ResourceManager.GetString("S00354")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00355 As String
+            Get
+                Return ResourceManager.GetString("S00355")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00356 As String
+            Get
+                Return ResourceManager.GetString("S00356")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00357 As String
+            Get
+                Return ResourceManager.GetString("S00357")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00360 As String
+            Get
+                Return ResourceManager.GetString("S00360")
+            End Get
+        End Property
+        Public Shared ReadOnly Property S00191 As String
+            Get
+                Return ResourceManager.GetString("S00191")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00192 As String
+            Get
+                Return ResourceManager.GetString("S00192")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00193 As String
+            Get
+                Return ResourceManager.GetString("S00193")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S00194 As String
+            Get
+                Return ResourceManager.GetString("S00194")
+            End Get
+        End Property
+
+        Public Shared ReadOnly Property S02006 As String
+            Get
+                Return ResourceManager.GetString("S02006")
+            End Get
+        End Property
     End Class
 End Namespace
