@@ -157,7 +157,7 @@ Public Class Appfunc_main
     ''' with the field that the file goes on, and the print button; data-cells maps each field to its cell [sheet, r, c].
     ''' </summary>
     Private Function ToolsHtml(ByVal book As BookProp) As String
-        Dim cells As New List(Of String), fields As New Text.StringBuilder, sheets As New List(Of Integer)(SheetNos())
+        Dim cells As New List(Of String), fields As New Text.StringBuilder, sheets As New List(Of Integer)(m_book.SheetNos())
         For i As Integer = 1 To m_tables.Count
             Dim t As ESxlTable = m_tables.Item(i)
             For Each f As ESxlField In t.Fields

@@ -105,9 +105,11 @@ Partial Public Class Browser
         If referer IsNot Nothing Then req.Headers.Referrer = New Uri(referer)
         Dim body0 As Byte() = If(req.Content Is Nothing, Nothing, req.Content.ReadAsByteArrayAsync().Result)
         Dim r = m_client.SendAsync(req).Result
-        If r.StatusCode = HttpStatusCode.BadGateway Then
-            ' mono-fastcgi-server4 now and then loses a response after a page's thread abort (nginx: "unexpected
-            ' FastCGI record"): the host's fault, not the page's; the request is sent once more.
+        ' mono-fastcgi-server4 now and then loses a response when a page closes it (Response.Close) or aborts its thread
+        ' (nginx: "unexpected FastCGI record", 502, and then and again no answer, 504): the host's fault, not the page's;
+        ' the request is sent again, twice at the most.
+        For attempt = 1 To 2
+            If r.StatusCode <> HttpStatusCode.BadGateway AndAlso r.StatusCode <> HttpStatusCode.GatewayTimeout Then Exit For
             Dim again As New HttpRequestMessage(req.Method, req.RequestUri)
             For Each h In req.Headers
                 again.Headers.TryAddWithoutValidation(h.Key, h.Value)
@@ -119,7 +121,7 @@ Partial Public Class Browser
                 Next
             End If
             r = m_client.SendAsync(again).Result
-        End If
+        Next
         LastHeaders = r.Headers
         Dim body = r.Content.ReadAsStringAsync().Result
         If CInt(r.StatusCode) >= 500 Then Throw New HttpRequestException(CInt(r.StatusCode) & ": " & body)
