@@ -102,7 +102,15 @@ Public Class WebBook
                 fe.SetAttribute("std", f.stdName)
                 fe.SetAttribute("nn", IIf(f.NotNull, 1, 0))
                 If f.opCondSpec <> "" Then fe.SetAttribute("op", f.opCondSpec)
+                ' The field's cell as the pickers read it (ts/t/f): its sheet's place, and its range (one cell).
+                fe.SetAttribute("sh", SheetNos().ToList().IndexOf(t.Sheet) + 1)
+                fe.SetAttribute("r1", f.r) : fe.SetAttribute("r2", f.r) : fe.SetAttribute("c1", f.c) : fe.SetAttribute("c2", f.c)
             Next
+        Next
+        ' The tables again under ts, where the pickers (popupList, popupTree) look for them.
+        Dim ts As XmlElement = root.AppendChild(d.CreateElement("ts"))
+        For Each t As XmlElement In root.SelectNodes("t")
+            ts.AppendChild(t.CloneNode(True))
         Next
         EsMsChart.AddCharts(root, tmp, HttpContext.Current.Server.MapPath("~/chart/"))
         Return root

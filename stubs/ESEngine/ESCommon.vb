@@ -412,7 +412,7 @@ Namespace ESCommon
     End Class
 
     ''' <summary>IDBAccessor over one open SQLite connection; values go in as parameters.</summary>
-    Friend Class SqliteAccessor
+    Partial Friend Class SqliteAccessor
         Implements IDBAccessor
 
         Private m_conn As SqliteConnection

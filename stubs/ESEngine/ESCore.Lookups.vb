@@ -148,7 +148,7 @@ Namespace ESCore
     End Class
 
     ''' <summary>A standard tree (es_std with stdType 2).</summary>
-    Public Class _ESStdTree
+    Partial Public Class _ESStdTree
         Inherits StdBase
 
         Public style As CESEnum_TreeStyle

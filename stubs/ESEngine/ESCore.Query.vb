@@ -115,15 +115,15 @@ Namespace ESCore
     End Structure
 
     Partial Public Class ESStdList
-        ''' <summary>The fields of the list that a filter may test: its key (1) and its value (2), both text.</summary>
+        ''' <summary>The fields of the list that a filter may test: its key (1) and its value (2), both text, and its group (3) when its items have one.</summary>
         Public ReadOnly Property CountListFld As Integer
             Get
-                Return 2
+                Return If(hasGrp, 3, 2)
             End Get
         End Property
 
         Public Function ListFld(ByVal i As Integer) As CESType_ListFld
-            Return New CESType_ListFld With {.FldId = i, .dispName = If(i = 1, "k", "v"), .BaseType = CInt(CESEnum_BaseType.ESBT_STRING)}
+            Return New CESType_ListFld With {.FldId = i, .dispName = ListCols(i - 1), .BaseType = CInt(CESEnum_BaseType.ESBT_STRING)}.Named(i)
         End Function
     End Class
 

@@ -35,6 +35,9 @@ Namespace ESCore
         TabStyle_Simple = 4
         ' Columns across: each record is a column.
         TabStyle_Hor = 4
+        ' As the list picker names them: a cross table, and one whose fields run along a row or a column (HeadMark).
+        tsGrid = 3
+        tsSImpRowCol = 4
     End Enum
 
     Public Enum CESEnum_StdType
@@ -44,6 +47,9 @@ Namespace ESCore
         CES_Dynamic = 4
         ' A standard named by its id (as a dynamic field's rule gives it).
         StdType_Txt = 0
+        ' As the list picker names them: a user's list, and a dynamic field whose standard a rule gives.
+        stUserList = 1
+        stUserDynamic = 4
     End Enum
 
     Public Enum CESEnum_GetRight

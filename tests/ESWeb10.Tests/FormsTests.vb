@@ -146,6 +146,22 @@ Public Class FormsTests
     End Sub
 
     <Fact>
+    Public Sub PopupList_ShowsAFieldsList_FilteredByAGroup()
+        m_app.Store("UPDATE es_stdval SET fk = 'Trip' WHERE stdName = 'Kinds' AND k IN ('K1', 'K3')")
+        Dim b = Admin()
+        Dim k = Regex.Match(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim url = "Appfunc/popupList.aspx?k=" & k & "&name=Kinds&id=6&t=1&r=2&c=2&f=f6_1"
+        Dim list = b.Get(url)
+        Assert.Matches("(?s)>Travel<.*>Meals<.*>Hotel<", list)
+        Assert.Contains("\""fmColInGrid\"":2", list)
+        Dim node = Regex.Match(list, "__doPostBack\(&#39;tv&#39;,&#39;([^&]+)&#39;\)[^>]*>Trip<").Groups(1).Value
+        Dim trips = b.PostBack(url, New Dictionary(Of String, String) From {{"__EVENTTARGET", "tv"}, {"__EVENTARGUMENT", node}})
+        Assert.Matches("(?s)>Travel<.*>Hotel<", trips)
+        Assert.DoesNotContain(">Meals<", trips)
+        m_app.Store("UPDATE es_stdval SET fk = '' WHERE stdName = 'Kinds'")
+    End Sub
+
+    <Fact>
     Public Sub GetRows_AnswersTheRowsOfASheetOfAnOpenCase()
         Dim b = Admin()
         Dim title = NewTitle()
