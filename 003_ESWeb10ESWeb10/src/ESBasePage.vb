@@ -51,4 +51,9 @@ Public MustInherit Class ESBasePage
             thisConn = Session("conn")
         End If
     End Sub
+
+    ''' <summary>Keeps the open book in the session (EsWebCore.SaveBookToSession).</summary>
+    Protected Shared Sub SaveBookToSession(ByVal page As Page, ByVal book As BaseBook)
+        EsWebCore.SaveBookToSession(page, book)
+    End Sub
 End Class

@@ -81,4 +81,19 @@ Public Class FormsCallsTests
         Assert.Contains("获取动态数据规范出错", answer)
         Assert.DoesNotContain("""sn""", answer)
     End Sub
+
+    <Fact>
+    Public Sub ExpandForm_AddsRowsToTheRepeatingTable_AndFillsThem()
+        Dim b = Admin()
+        Dim k = Regex.Match(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim rows = Function(n As Integer) Regex.Matches(b.Get("RequestUrl/ESTable_getRowsV1.aspx?k=" & k & "&sheetNo=1&begin=1&n=" & n), "fid='5'").Count
+        Assert.Equal(3, rows(4))
+        Dim ok = b.Post("RequestUrl/expendForm.aspx?k=" & k, New Dictionary(Of String, String) From {
+            {"cs", "1"}, {"cr", "2"}, {"cc", "1"}, {"num", "2"}, {"fillnum", "1"}, {"flds", ""},
+            {"data", "[{""t"":1,""r"":6,""c"":1,""v"":""Parking"",""txt"":""Parking""}]"}}, xhId:="7")
+        Assert.Contains("isOk\"":true", ok)
+        Assert.Equal("7", b.LastHeaders.GetValues("xh-id").First())
+        Assert.Equal(5, rows(6))
+        Assert.Contains("v='Parking' fid='5'", b.Get("RequestUrl/ESTable_getRowsV1.aspx?k=" & k & "&sheetNo=1&begin=6&n=1"))
+    End Sub
 End Class
