@@ -102,6 +102,7 @@ Public Class WebBook
                 fe.SetAttribute("std", f.stdName)
                 fe.SetAttribute("nn", IIf(f.NotNull, 1, 0))
                 If f.opCondSpec <> "" Then fe.SetAttribute("op", f.opCondSpec)
+                If f.Formula <> "" Then fe.SetAttribute("fx", f.Formula)
             Next
         Next
         EsMsChart.AddCharts(root, tmp, HttpContext.Current.Server.MapPath("~/chart/"))

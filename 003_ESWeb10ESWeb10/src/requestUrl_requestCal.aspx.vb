@@ -316,7 +316,7 @@ l_return:
                 End If
             End If
         End If
-        strResult = ESCommon.JsonTools.toJson(hash, False)
+        strResult = JsonTools.toJson(hash, False)
         Response.AppendHeader("xh-id", mainfunc.getXHID(Request.Headers))
         Response.Write(strResult)
         Response.Flush()

@@ -12,6 +12,8 @@ INSERT OR REPLACE INTO es_rtfld (rtId, id, tabId, name, baseType, r, c, stdName,
   ('EXP', 4, 1, 'Date', 6, 5, 2, '', 0),
   ('EXP', 5, 2, 'Item', 2, 2, 1, '', 0), ('EXP', 6, 2, 'Kind', 4, 2, 2, 'Kinds', 0), ('EXP', 7, 2, 'Amount', 1, 2, 3, '', 0),
   ('EXP', 8, 2, 'Detail', 2, 2, 4, '', 0);
+INSERT OR REPLACE INTO es_rtfld (rtId, id, tabId, name, baseType, r, c, stdName, required, formula) VALUES
+  ('EXP', 9, 1, 'Total', 1, 6, 2, '', 0, 'SUM(F7)');
 -- The item's detail is a dynamic field: a travel item's is picked from the Regions tree (standard 3), a meal's from the
 -- Depts list (1), any other's is typed.
 INSERT OR REPLACE INTO es_rtdyn (rtId, fldId, opCond) VALUES ('EXP', 8, 'case F6 when ''Travel'' then 3 when ''Meals'' then 1 end');

@@ -80,7 +80,7 @@ Namespace ESCore
                     Dim x As New ESxlField With {.Id = CLng(f("id")), .TabId = t.Id, .Name = f("name"), .BaseType = CInt(f("baseType")),
                                  .r = CInt(f("r")), .c = CInt(f("c")), .stdName = f("stdName"), .stdType = CInt(f("std")), .NotNull = CLng(f("required")) <> 0,
                                  .ScopeOfFpMatch = CInt(f("fpScope")), .RtfIdForFpMatch = CInt(f("fpFld")), .opCondSpec = f("opCond")}
-                    x.ReadLink(f, t.Sheet)
+                    x.ReadLink(f, t.Sheet) : x.Formula = f("formula")
                     t.Fields.Add(x)
                 Next
                 m_items.Add(t)

@@ -194,3 +194,6 @@ CREATE TABLE es_view (id INTEGER PRIMARY KEY, name TEXT NOT NULL, rtId TEXT NOT 
 -- A dynamic field's rule (ESRuleAgent): an SQL expression over the fields F<id> of the cell's row, whose value is the id
 -- of the standard (es_std) that fills the field there (none: 0 or null).
 CREATE TABLE es_rtdyn (rtId TEXT NOT NULL, fldId INTEGER NOT NULL, opCond TEXT NOT NULL, PRIMARY KEY (rtId, fldId));
+-- A field's formula (the template cell's): an arithmetic expression over fields F<id> (a field of the same repeating
+-- table takes the cell's row, another its first cell) and SUM(F<id>) (the total of the field's cells); '' for none.
+ALTER TABLE es_rtfld ADD COLUMN formula TEXT NOT NULL DEFAULT '';

@@ -96,4 +96,16 @@ Public Class FormsCallsTests
         Assert.Equal(5, rows(6))
         Assert.Contains("v='Parking' fid='5'", b.Get("RequestUrl/ESTable_getRowsV1.aspx?k=" & k & "&sheetNo=1&begin=6&n=1"))
     End Sub
+
+    <Fact>
+    Public Sub RequestCal_TotalsTheAmounts_IntoTheFormulaCell()
+        Dim b = Admin()
+        Dim k = Regex.Match(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim res = b.Post("RequestUrl/requestCal.aspx?k=" & k, New Dictionary(Of String, String) From {
+            {"t", "1"}, {"r", "3"}, {"c", "3"}, {"auto", "1"}, {"data", "[{""t"":1,""r"":2,""c"":3,""v"":""9""},{""t"":1,""r"":3,""c"":3,""v"":""3.5""}]"}}, xhId:="8")
+        Assert.Contains("""isOk"":true", res)
+        Assert.Contains("""v"":""12.5""", res)
+        Assert.Equal("8", b.LastHeaders.GetValues("xh-id").First())
+        Assert.Contains("v='12.5' fid='9'", b.Get("RequestUrl/ESTable_getRowsV1.aspx?k=" & k & "&sheetNo=0&begin=6&n=1"))
+    End Sub
 End Class

@@ -50,36 +50,6 @@ Namespace inc
             Next
         End Sub
 
-        ''' <summary>The formula cells of the book ("t_r_c" → the cells it reads); the template model holds no formulas yet.</summary>
-        Public ReadOnly mhFormulaCells As New Hashtable
-        ''' <summary>Finds the formula cells that the changed cells feed.</summary>
-        Public ReadOnly moCalculator As New BookCalculator
-
-        Public ReadOnly Property NeedCalFormulas As Boolean
-            Get
-                Return moCalculator.NeedCal.Count > 0
-            End Get
-        End Property
-
-        Public Sub CalFormulas()
-            Throw New NotSupportedException("The template model holds no formulas.")
-        End Sub
     End Class
 
-    ''' <summary>Which formula cells of a book need calculating after some of its cells changed.</summary>
-    Public Class BookCalculator
-        ''' <summary>The keys ("t_r_c") of the formula cells to calculate.</summary>
-        Public ReadOnly NeedCal As New List(Of String)
-
-        ''' <summary>Adds the formula cells (formulaCells: key → the keys of the cells it reads) that read one of cells ({t, r, c}).</summary>
-        Public Sub getNeedCalCellsByArrParam(ByVal cells As ArrayList, ByVal formulaCells As Hashtable)
-            If cells Is Nothing Then Return
-            For Each one As Hashtable In cells
-                Dim key As String = one("t") & "_" & one("r") & "_" & one("c")
-                For Each fc As DictionaryEntry In formulaCells
-                    If CType(fc.Value, IList).Contains(key) AndAlso Not NeedCal.Contains(fc.Key) Then NeedCal.Add(fc.Key)
-                Next
-            Next
-        End Sub
-    End Class
 End Namespace
