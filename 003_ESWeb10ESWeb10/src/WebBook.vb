@@ -105,6 +105,7 @@ Public Class WebBook
                 ' The field's cell as the pickers read it (ts/t/f): its sheet's place, and its range (one cell).
                 fe.SetAttribute("sh", SheetNos().ToList().IndexOf(t.Sheet) + 1)
                 fe.SetAttribute("r1", f.r) : fe.SetAttribute("r2", f.r) : fe.SetAttribute("c1", f.c) : fe.SetAttribute("c2", f.c)
+                If f.Formula <> "" Then fe.SetAttribute("fx", f.Formula)
             Next
         Next
         ' The tables again under ts, where the pickers (popupList, popupTree) look for them.
