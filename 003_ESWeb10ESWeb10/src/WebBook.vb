@@ -102,16 +102,31 @@ Public Class WebBook
                 fe.SetAttribute("std", f.stdName)
                 fe.SetAttribute("nn", IIf(f.NotNull, 1, 0))
                 If f.opCondSpec <> "" Then fe.SetAttribute("op", f.opCondSpec)
-                ' The field's cell as the pickers read it (ts/t/f): its sheet's place, and its range (one cell).
+                ' The field's cells as the pickers read them (ts/t/f): its sheet's place, and its range (BaseBook.moTsNode sets r2).
                 fe.SetAttribute("sh", SheetNos().ToList().IndexOf(t.Sheet) + 1)
                 fe.SetAttribute("r1", f.r) : fe.SetAttribute("r2", f.r) : fe.SetAttribute("c1", f.c) : fe.SetAttribute("c2", f.c)
                 If f.Formula <> "" Then fe.SetAttribute("fx", f.Formula)
             Next
         Next
-        ' The tables again under ts, where the pickers (popupList, popupTree) look for them.
+        ' The tables again under ts, their regions (BaseBook.moTsNode), where the pickers, expendForm and requestCal look
+        ' for them: each with its style (s), each field with the fill rules that a change to it applies (those that read it).
         Dim ts As XmlElement = root.AppendChild(d.CreateElement("ts"))
+        Dim rules As New ESRulesClass
+        rules.conn(m_thisConn.m_state)
+        rules.setFilter(New CESType_FilterRule With {.rtIds = tmp.rtId})
+        rules.GetAll(False)
         For Each t As XmlElement In root.SelectNodes("t")
-            ts.AppendChild(t.CloneNode(True))
+            Dim tc As XmlElement = ts.AppendChild(t.CloneNode(True))
+            tc.SetAttribute("s", t.GetAttribute("style"))
+            For i = 1 To rules.Count
+                For Each m As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(rules.Item(i).Spec, "\bF(\d+)\b")
+                    Dim f As XmlElement = tc.SelectSingleNode("f[@i='" & m.Groups(1).Value & "']")
+                    If f Is Nothing Then Continue For
+                    Dim list As String = f.GetAttribute("rules")
+                    PubWeb.f_appItemToList(rules.Item(i).RuleId, list, ",", True)
+                    f.SetAttribute("rules", list)
+                Next
+            Next
         Next
         EsMsChart.AddCharts(root, tmp, HttpContext.Current.Server.MapPath("~/chart/"))
         Return root

@@ -73,7 +73,7 @@ Public Class RequestUrl_preSaveByXl
         Dim oCols As New ESCore.CESType_FilterRule
         oCols.rtIds = Me.thisBookData.thisBook.RtId
         oCols.RuleType = ESCore.Enum_NodeTypeInfo.nodetype_rule
-        If Me.thisBookData.thisBook.wftId > 0 Then
+        If Val(Me.thisBookData.thisBook.wftId) > 0 Then
             oCols.wftId = Me.thisBookData.thisBook.wftId
         End If
         oCols.Op = IIf(Me.thisBookData.thisBook.IsNew = True, ESCore.Enum_esRuleOp.esroAdd, ESCore.Enum_esRuleOp.esroEidt)

@@ -28,3 +28,6 @@ INSERT OR REPLACE INTO es_stdval (stdName, k, v, fk) VALUES
 INSERT OR REPLACE INTO es_wft (rtId, id, name, nextIds) VALUES ('EXP', 1, 'Fill', '2'), ('EXP', 2, 'Approve', '');
 -- A saved view of the claims' items (Appfunc/view.aspx?repref=1), which everybody may see and export.
 INSERT OR REPLACE INTO es_view (id, name, rtId, tabId, userId, bExport) VALUES (1, 'Expense items', 'EXP', 2, 0, 1);
+-- A fill rule: the claim's region follows its department (Sales: Europe, Finance: Asia), when the department changes or
+-- the rule is applied.
+INSERT OR REPLACE INTO es_fillrule (rtId, id, fldId, spec) VALUES ('EXP', 1, 3, 'case F2 when ''Sales'' then ''Europe'' when ''Finance'' then ''Asia'' else F3 end');

@@ -197,3 +197,9 @@ CREATE TABLE es_rtdyn (rtId TEXT NOT NULL, fldId INTEGER NOT NULL, opCond TEXT N
 -- A field's formula (the template cell's): an arithmetic expression over fields F<id> (a field of the same repeating
 -- table takes the cell's row, another its first cell) and SUM(F<id>) (the total of the field's cells); '' for none.
 ALTER TABLE es_rtfld ADD COLUMN formula TEXT NOT NULL DEFAULT '';
+-- A template's fill rules (Rules.Rule_Apply): rule id fills field fldId with the value of spec, an SQL expression over
+-- the fields F<id> (a field of the target's repeating table at the target's row); a change to a field that spec reads
+-- applies it; op: the Excel client's save applies it to a new case (1), a changed one (2) or both (0); wftId: at that
+-- task only (0: any).
+CREATE TABLE es_fillrule (rtId TEXT NOT NULL, id INTEGER NOT NULL, fldId INTEGER NOT NULL, spec TEXT NOT NULL,
+  op INTEGER NOT NULL DEFAULT 0, wftId INTEGER NOT NULL DEFAULT 0, PRIMARY KEY (rtId, id));

@@ -151,7 +151,7 @@ Public Class FormsTests
         m_app.Store("UPDATE es_stdval SET fk = 'Trip' WHERE stdName = 'Kinds' AND k IN ('K1', 'K3')")
         Dim b = Admin()
         Dim k = Regex.Match(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
-        Dim url = "Appfunc/popupList.aspx?k=" & k & "&name=Kinds&id=6&t=1&r=2&c=2&f=f6_1"
+        Dim url = "Appfunc/popupList.aspx?k=" & k & "&name=Kinds&id=6&t=1&r=4&c=2&f=f6_3"
         Dim list = b.Get(url)
         Assert.Matches("(?s)>Travel<.*>Meals<.*>Hotel<", list)
         Assert.Contains("\""fmColInGrid\"":2", list)
@@ -284,5 +284,33 @@ Public Class FormsTests
         Assert.Contains("""v"":""12.5""", res)
         Assert.Equal("8", b.LastHeaders.GetValues("xh-id").First())
         Assert.Contains("v='12.5' fid='9'", b.Get("RequestUrl/ESTable_getRowsV1.aspx?k=" & k & "&sheetNo=0&begin=6&n=1"))
+    End Sub
+
+    <Fact>
+    Public Sub ApplyRules_FillsTheRegionThatTheDepartmentNames()
+        Dim b = Admin()
+        Dim k = Regex.Match(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim res = b.Post("RequestUrl/applyRules.aspx?k=" & k, New Dictionary(Of String, String) From {
+            {"rules", "1"}, {"t", "tabs0"}, {"r", "3"}, {"c", "2"}, {"input", ""}, {"data", "[{""t"":0,""r"":3,""c"":2,""v"":""Finance""}]"}}, xhId:="9")
+        Assert.Contains("""isOk"":true", res)
+        Assert.Contains("""v"":""Asia""", res)
+        Assert.Equal("9", b.LastHeaders.GetValues("xh-id").First())
+        Assert.Contains("v='Asia' fid='3'", b.Get("RequestUrl/ESTable_getRowsV1.aspx?k=" & k & "&sheetNo=0&begin=4&n=1"))
+        ' A change to the department through requestCal applies the rule that reads it.
+        res = b.Post("RequestUrl/requestCal.aspx?k=" & k, New Dictionary(Of String, String) From {
+            {"t", "0"}, {"r", "3"}, {"c", "2"}, {"auto", "2"}, {"data", "[{""t"":0,""r"":3,""c"":2,""v"":""Sales""}]"}}, xhId:="10")
+        Assert.Contains("""v"":""Europe""", res)
+    End Sub
+
+    <Fact>
+    Public Sub ApplyRules_WhoseSpecFails_SaysWhy()
+        m_app.Store("UPDATE es_fillrule SET spec = 'F2 +' WHERE rtId = 'EXP' AND id = 1")
+        Dim b = Admin()
+        Dim k = Regex.Match(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim res = b.Post("RequestUrl/applyRules.aspx?k=" & k, New Dictionary(Of String, String) From {
+            {"rules", "1"}, {"t", "tabs0"}, {"r", "3"}, {"c", "2"}, {"input", ""}, {"data", "[]"}}, xhId:="11")
+        Assert.Contains("""isOk"":false", res)
+        Assert.Contains("The rule cannot be applied", res)
+        Assert.DoesNotContain("""res""", res)
     End Sub
 End Class

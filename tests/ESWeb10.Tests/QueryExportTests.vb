@@ -332,4 +332,28 @@ Public Class QueryExportTests
         Dim page = New Browser(m_app).Get("Appfunc/dataQuery.aspx")
         Assert.DoesNotContain("-part01", page)
     End Sub
+
+    <Fact>
+    Public Sub NewCaseByXl_ThenPreSaveByXl_SavesTheWorkbookThroughItsRules()
+        Dim answer = m_b.Post("Appfunc/newCaseByXl.aspx?k=", New Dictionary(Of String, String) From {{"TmpID", "EXP"}}, xhId:="5")
+        Assert.Contains("""isOk"":true", answer)
+        Assert.Equal("5", m_b.LastHeaders.GetValues("xh-id").First())
+        Dim k = Regex.Match(answer, """k"":""(\w+)""").Groups(1).Value
+        Assert.Contains("<f i=""7"" name=""Amount""", Spec(answer, "BookXml", "YOUR_TPXML_KEY"))
+        Assert.Contains("<r n=""1""><f i=""1"" bt=""2"" v=""""", Spec(answer, "FsXml", "YOUR_TPXML_KEY"))
+        Dim url1 = Regex.Unescape(Regex.Match(answer, """url1"":""([^""]+)""").Groups(1).Value)
+        Assert.Equal("presave.aspx?repref=EXP&aepUrl=saveByXl.aspx&wiId=", url1)
+
+        ' The Excel client sends the filled workbook; the rule fills the region, and its save dialog stores the case.
+        Dim title = "Fair " & k
+        Dim rcXml = "<d><t i=""1""><r n=""1""><f i=""1"" bt=""2"" v=""" & title & """/><f i=""2"" bt=""4"" v=""Finance""/></r></t>" &
+            "<t i=""2""><r n=""1""><f i=""5"" bt=""2"" v=""Stand""/><f i=""7"" bt=""1"" v=""40""/></r></t></d>"
+        answer = m_b.Post("RequestUrl/preSaveByXl.aspx?k=" & k, New Dictionary(Of String, String) From {
+            {"data", New ESCal10.Calculator().EncryptMessage(rcXml, "YOUR_TPXML_KEY")}})
+        Assert.Contains("""isOk"":true", answer)
+        Assert.Contains("保存成功。", m_b.Get("Appfunc/preSave.aspx?k=" & k & "&repref=EXP&rcId=&wiId=&aepUrl=saveByXl.aspx"))
+        Dim rc = m_app.Store("SELECT rcId FROM es_casev WHERE fldId = 1 AND v = @p0", title)
+        Assert.Equal("Asia", CStr(m_app.Store("SELECT v FROM es_casev WHERE rcId = @p0 AND fldId = 3", rc)))
+        Assert.Equal("40", CStr(m_app.Store("SELECT v FROM es_casev WHERE rcId = @p0 AND fldId = 7", rc)))
+    End Sub
 End Class

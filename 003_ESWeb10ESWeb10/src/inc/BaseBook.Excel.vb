@@ -1,7 +1,7 @@
 Imports System.Xml
 
 Namespace inc
-    ' What the Excel client's pages (ImportExcel, newCaseByXl) read of an open workbook.
+    ' What the Excel client's pages (ImportExcel, newCaseByXl, preSaveByXl) read of an open workbook.
     Partial Public Class BaseBook
         ''' <summary>The template as it was when the book was opened (ImportExcel sets it for a book already open).</summary>
         Public moTpRootOld As XmlElement
@@ -12,6 +12,15 @@ Namespace inc
                 Return moArrV
             End Get
         End Property
+
+        ''' <summary>Fills the cells again from the local tables, which hold the book's data under its kk (WebBook.FillCells).</summary>
+        Public Sub showDataOnOpenCase_(ByVal p1 As Boolean)
+            Dim wb As New WebBook(m_thisConn, m_thisConn.localDba)
+            If Not wb.Tables.GetAll(BookProp.RtId, m_thisConn.localDBKey, False) Then Throw New Exception(wb.Tables.errDescription)
+            m_data.thisBook = BookProp
+            wb.FillCells(m_data)
+            moArrV = m_data.ArrV
+        End Sub
 
         ''' <summary>The workbook's data XML (RcXml) as text; the arguments choose parts that this model always writes whole.</summary>
         Public Function makeRcXml(ByVal p1 As Object, ByVal p2 As Boolean, ByVal p3 As Boolean, ByVal p4 As Boolean, ByVal p5 As Boolean,

@@ -4,29 +4,27 @@ Namespace inc
     ''' <summary>The open workbook's table regions, its repeating tables' growth, and its formula cells.</summary>
     Partial Public Class BaseBook
         ''' <summary>
-        ''' The template's table regions: &lt;ts&gt;&lt;t i s&gt;&lt;f sh r1 r2 c1 c2/&gt; (s: the table's style; sh: the 1-based
-        ''' place of its sheet in moArrV; r1..r2, c1..c2: the cells of its fields, a repeating table's rows as far as
-        ''' they go now).
+        ''' The template's table regions as WebBook writes them: &lt;ts&gt;&lt;t s&gt;&lt;f sh r1 r2 c1 c2 rules/&gt; (s: the table's style;
+        ''' a field's sheet place and cells, r2 a repeating table's last row as far as its rows go now; rules: the fill rules
+        ''' that a change to it applies).
         ''' </summary>
         Public ReadOnly Property moTsNode As XmlElement
             Get
-                Dim d As New XmlDocument
-                Dim ts As XmlElement = d.AppendChild(d.CreateElement("ts"))
-                For Each t As XmlElement In moTpRoot.SelectNodes("t")
-                    Dim flds As List(Of XmlElement) = t.SelectNodes("f").Cast(Of XmlElement).ToList
-                    If flds.Count = 0 Then Continue For
-                    Dim te As XmlElement = ts.AppendChild(d.CreateElement("t"))
-                    te.SetAttribute("i", t.GetAttribute("i"))
-                    te.SetAttribute("s", t.GetAttribute("style"))
-                    Dim fe As XmlElement = te.AppendChild(d.CreateElement("f"))
-                    Dim r1 As Integer = flds.Min(Function(f) CInt(f.GetAttribute("r")))
-                    fe.SetAttribute("sh", SheetIndex(t) + 1)
-                    fe.SetAttribute("r1", r1)
-                    fe.SetAttribute("r2", r1 + flds.Max(Function(f) FieldCells(t, f).Count) - 1)
-                    fe.SetAttribute("c1", flds.Min(Function(f) CInt(f.GetAttribute("c"))))
-                    fe.SetAttribute("c2", flds.Max(Function(f) CInt(f.GetAttribute("c"))))
+                Dim ts As XmlElement = moTpRoot.SelectSingleNode("ts")
+                For Each f As XmlElement In ts.SelectNodes("t[@s!='1']/f")
+                    f.SetAttribute("r2", CInt(f.GetAttribute("r1")) + FieldCells(f.ParentNode, f).Count - 1)
                 Next
                 Return ts
+            End Get
+        End Property
+
+        ''' <summary>The fill rules' input variables as the session keeps them (BookData.InputVars: &lt;allInputVars&gt;&lt;InputVars id&gt;&lt;InputVar name&gt;); Nothing: none.</summary>
+        Public ReadOnly Property moRulesInputsRoot As XmlElement
+            Get
+                If String.IsNullOrEmpty(m_data.InputVars) Then Return Nothing
+                Dim d As New XmlDocument
+                d.LoadXml(m_data.InputVars)
+                Return d.DocumentElement
             End Get
         End Property
 

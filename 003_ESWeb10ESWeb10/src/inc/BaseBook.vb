@@ -35,6 +35,8 @@ Namespace inc
             ep = m_data
             ep.thisBook = BookProp
             ep.ArrV = moArrV
+            ' The template with its regions as far as they go now (moTsNode).
+            If moTpRoot IsNot Nothing Then ep.TpXml = Text.Encoding.UTF8.GetBytes(moTsNode.ParentNode.OuterXml)
         End Sub
 
         ''' <summary>The 0-based place in moArrV of the sheet of table t.</summary>
@@ -61,7 +63,7 @@ Namespace inc
         End Function
 
         ''' <summary>The rows of table t as lists of its fields' cells; the rows of a repeating table that are all blank are Nothing.</summary>
-        Private Function TableRows(ByVal t As XmlElement) As List(Of List(Of Hashtable))
+        Friend Function TableRows(ByVal t As XmlElement) As List(Of List(Of Hashtable))
             Dim cols As New List(Of List(Of Hashtable))
             For Each f As XmlElement In t.SelectNodes("f")
                 cols.Add(FieldCells(t, f))
