@@ -334,7 +334,7 @@ Public Class QueryExportTests
     End Sub
 
     <Fact>
-    Public Sub NewCaseByXl_ThenPreSaveByXl_SavesTheWorkbookThroughItsRules()
+    Public Sub NewCaseByXl_ThenPreSaveByXl_SavesTheWorkbookThroughItsRules_AsANewCaseOrChanges()
         Dim answer = m_b.Post("Appfunc/newCaseByXl.aspx?k=", New Dictionary(Of String, String) From {{"TmpID", "EXP"}}, xhId:="5")
         Assert.Contains("""isOk"":true", answer)
         Assert.Equal("5", m_b.LastHeaders.GetValues("xh-id").First())
@@ -355,5 +355,14 @@ Public Class QueryExportTests
         Dim rc = m_app.Store("SELECT rcId FROM es_casev WHERE fldId = 1 AND v = @p0", title)
         Assert.Equal("Asia", CStr(m_app.Store("SELECT v FROM es_casev WHERE rcId = @p0 AND fldId = 3", rc)))
         Assert.Equal("40", CStr(m_app.Store("SELECT v FROM es_casev WHERE rcId = @p0 AND fldId = 7", rc)))
+
+        ' Changes to the case, from its book opened in the form.
+        k = Regex.Match(m_b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0&rcId=" & rc), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        rcXml = rcXml.Replace("Finance", "Sales").Replace("""40""", """50""")
+        Assert.Contains("""isOk"":true", m_b.Post("RequestUrl/preSaveByXl.aspx?k=" & k, New Dictionary(Of String, String) From {
+            {"data", New ESCal10.Calculator().EncryptMessage(rcXml, "YOUR_TPXML_KEY")}}))
+        Assert.Contains("保存成功。", m_b.Get("Appfunc/preSave.aspx?k=" & k & "&repref=EXP&rcId=" & rc & "&wiId=&aepUrl=saveByXl.aspx"))
+        Assert.Equal("Europe", CStr(m_app.Store("SELECT v FROM es_casev WHERE rcId = @p0 AND fldId = 3", rc)))
+        Assert.Equal("50", CStr(m_app.Store("SELECT v FROM es_casev WHERE rcId = @p0 AND fldId = 7", rc)))
     End Sub
 End Class
