@@ -40,6 +40,8 @@ http {
     root $root;
     index index.aspx;
     location ~ /(bin|App_Data)/ { deny all; }
+    # A page that the code names in another case than its file's (newCaseByXl's presave.aspx).
+    rewrite ^(.*)/presave\.aspx\$ \$1/preSave.aspx;
     location ~ \.(aspx|asax|axd)\$ {
       fastcgi_pass 127.0.0.1:$fcgi;
       include /etc/nginx/fastcgi_params;

@@ -351,7 +351,7 @@ Public Class QueryExportTests
         answer = m_b.Post("RequestUrl/preSaveByXl.aspx?k=" & k, New Dictionary(Of String, String) From {
             {"data", New ESCal10.Calculator().EncryptMessage(rcXml, "YOUR_TPXML_KEY")}})
         Assert.Contains("""isOk"":true", answer)
-        Assert.Contains("保存成功。", m_b.Get("Appfunc/preSave.aspx?k=" & k & "&repref=EXP&rcId=&wiId=&aepUrl=saveByXl.aspx"))
+        Assert.Contains("保存成功。", m_b.Get("Appfunc/" & url1.Replace("?", "?k=" & k & "&rcId=&")))
         Dim rc = m_app.Store("SELECT rcId FROM es_casev WHERE fldId = 1 AND v = @p0", title)
         Assert.Equal("Asia", CStr(m_app.Store("SELECT v FROM es_casev WHERE rcId = @p0 AND fldId = 3", rc)))
         Assert.Equal("40", CStr(m_app.Store("SELECT v FROM es_casev WHERE rcId = @p0 AND fldId = 7", rc)))
