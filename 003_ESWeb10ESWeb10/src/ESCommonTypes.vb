@@ -72,6 +72,8 @@ Public Structure connInfo
     <CLSCompliant(False)> Public m_login As ESCommon.CESType_LoginState
     <CLSCompliant(False)> Public localDba As ESCommon.IDBAccessor
     Public localDBKey As String
+    ''' <summary>The same local database through dhRichClient3, for the older tree picker (Scratch.aspx).</summary>
+    Public conn As dhRichClient3.cConnection
 End Structure
 
 ''' <summary>

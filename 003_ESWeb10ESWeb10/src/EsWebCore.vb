@@ -71,6 +71,8 @@ Public Class EsWebCore
         ' the local database still gets the path as passed.
         thisConn.m_state.workDir = If(path.EndsWith("\"), path.Substring(0, path.Length - 1), path)
         localDB.NewDB(thisConn, path)
+        thisConn.conn = New dhRichClient3.cConnection
+        thisConn.conn.OpenDB((New ESCommon.DBPubClass).LocalDBPath(thisConn.localDBKey))
 
         ' The login log entry needs the connection to be fully set up, so it is written after the
         ' local database is created.

@@ -1,4 +1,5 @@
 Imports System.Web.UI.WebControls
+Imports Xml = System.Xml
 
 Public Class Scratch
     Inherits ESBasePage
@@ -108,7 +109,7 @@ Public Class Scratch
             If ViewState("thisBookKey") = "" Then
                 oRtfTabs.GetAll(thisBook.RtId)
             Else
-                oRtfTabs.GetAll(thisBook.RtId, thisConn.conn)
+                oRtfTabs.GetAll(thisBook.RtId, thisConn.localDBKey)
             End If
             Dim dtree_type As Integer = 0
             For Each oRtfTab In oRtfTabs
@@ -118,7 +119,7 @@ Public Class Scratch
                 End If
             Next
             If oRtfFld.stdType = ESCore.CESEnum_StdType.ESS_TREEWEB_CTRL_TREE_ Then
-                ESVbPub.SetFldStdInfoOnDynamic(oRtfFld, msTreeName, ESCore.CESEnum_StdType.ESS_TREEWEB_CTRL_POPTREE_)
+                EsWebCore.SetFldStdInfoOnDynamic(oRtfFld, msTreeName, ESCore.CESEnum_StdType.ESS_TREEWEB_CTRL_POPTREE_)
             End If
             If Not oRtfFld Is Nothing Then
                 If oRtfFld.treeSeparateFill Then
@@ -382,7 +383,7 @@ Public Class Scratch
                 End If
             End If
             oRtParser = New ESCore.ESRuleAgent
-            oRtParser.connect(thisConn.m_state, thisConn.conn)
+            oRtParser.connect(thisConn.m_state, thisConn.localDBKey)
             oRtParser.initForApply(thisBook.RtId, thisConn.m_state.userId, _
                         thisBook.RcId, thisBook.kk, thisBook.wftName, _
                         oTabs.TabsProp, _

@@ -142,7 +142,7 @@ Namespace ESCommon
         Sub CloseConn()
     End Interface
 
-    Public Class DBPub
+    Partial Public Class DBPub
         Public Sub SetDbCol(ByRef col As CESType_dbCol, ByVal value As Object, ByVal name As String, ByVal dataType As CESEnum_DataType, ByVal p5 As Boolean, ByVal op As String, ByVal p7 As Boolean, ByVal p8 As Boolean)
             col.Name = name
             col.Value = value

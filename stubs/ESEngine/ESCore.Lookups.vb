@@ -22,6 +22,10 @@ Namespace ESCore
         TREESTYLE_NMFirstChild = 0
         TREESTYLE_Length = 1
         TREESTYLE_CNM = 2
+        ' As the older tree picker (Scratch) names them.
+        ESS_TREEWEB_CTRL_LOGIC_TREE_ = 0
+        ESS_TREEWEB_CTRL_LEVEL_TREE_ = 1
+        ESS_TREEWEB_CTRL_GROUP_TREE_ = 2
     End Enum
 
     Partial Public Structure CESType_StdDs

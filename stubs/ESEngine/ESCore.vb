@@ -38,6 +38,11 @@ Namespace ESCore
         ' As the list picker names them: a cross table, and one whose fields run along a row or a column (HeadMark).
         tsGrid = 3
         tsSImpRowCol = 4
+        ' As the older tree picker (Scratch) names them: fixed, rows downward, cross, columns across.
+        ESS_TAB_FIXED_TABLE_ = 1
+        ESS_TAB_INCREASE_ROW_ = 2
+        ESS_TAB_DECREASE_TABLE_ = 3
+        ESS_TAB_INCREASE_COL_ = 4
     End Enum
 
     Public Enum CESEnum_StdType
@@ -50,6 +55,9 @@ Namespace ESCore
         ' As the list picker names them: a user's list, and a dynamic field whose standard a rule gives.
         stUserList = 1
         stUserDynamic = 4
+        ' As the older tree picker (Scratch) names them: a dynamic field, and the tree that it takes.
+        ESS_TREEWEB_CTRL_TREE_ = 4
+        ESS_TREEWEB_CTRL_POPTREE_ = 2
     End Enum
 
     Public Enum CESEnum_GetRight

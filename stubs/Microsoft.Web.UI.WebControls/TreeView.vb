@@ -9,6 +9,9 @@ Public Class TreeNode
     Public Property Target As String = ""
     Public Property ImageUrl As String = ""
     Public Property ExpandedImageUrl As String = ""
+    ''' <summary>The node's kind (rendered as its class), and whether it shows a check box.</summary>
+    Public Property Type As String = ""
+    Public Property CheckBox As Boolean
     Public ReadOnly Property Nodes As New TreeNodeCollection
 End Class
 
@@ -65,7 +68,13 @@ Public Class TreeView
         writer.RenderBeginTag(HtmlTextWriterTag.Ul)
         For Each n In nodes
             If n.ID <> "" Then writer.AddAttribute(HtmlTextWriterAttribute.Id, n.ID)
+            If n.Type <> "" Then writer.AddAttribute(HtmlTextWriterAttribute.Class, n.Type)
             writer.RenderBeginTag(HtmlTextWriterTag.Li)
+            If n.CheckBox Then
+                writer.AddAttribute(HtmlTextWriterAttribute.Type, "checkbox")
+                writer.RenderBeginTag(HtmlTextWriterTag.Input)
+                writer.RenderEndTag()
+            End If
             Dim img = If(n.ImageUrl <> "", n.ImageUrl, ImageUrl)
             If img <> "" Then
                 writer.AddAttribute(HtmlTextWriterAttribute.Src, ResolveUrl(img))

@@ -471,5 +471,11 @@ Namespace Global.ESWeb10.Resources
                 Return ResourceManager.GetString("S02006")
             End Get
         End Property
+
+        Public Shared ReadOnly Property S00098 As String
+            Get
+                Return ResourceManager.GetString("S00098")
+            End Get
+        End Property
     End Class
 End Namespace
