@@ -11,7 +11,7 @@ Public Class FormsTests
         m_app.Store(File.ReadAllText(Path.Combine(app.Root, "templates", "expense.sql")))
     End Sub
 
-    Private Function Admin() As Browser
+    Friend Function Admin() As Browser
         Dim b As New Browser(m_app)
         b.SignIn("admin", "admin")
         b.Get("main/frameset.aspx")

@@ -1,0 +1,33 @@
+''' <summary>The older tree picker (Appfunc/Scratch.aspx) of a form's tree field: its tree goes through the session's
+''' local database on the connection that sign-in opened (dhRichClient3), and it takes the field's value.</summary>
+<Collection("web")>
+Public Class ScratchTests
+    Private ReadOnly m_forms As FormsTests
+
+    Public Sub New(app As WebApp)
+        m_forms = New FormsTests(app)
+    End Sub
+
+    ''' <summary>Scratch.aspx as popupTree.aspx is called, for the Region field (3) of a new expense form.</summary>
+    Private Function Scratch(treeName As String) As String
+        Dim b = m_forms.Admin()
+        Dim k = Regex.Match(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Return b.Get("Appfunc/Scratch.aspx?k=" & k & "&treeName=" & treeName & "&id=3&value=Spain&r=4&c=2&f=f3")
+    End Function
+
+    <Fact>
+    Public Sub Scratch_ShowsTheTreeOfAFormsField_AndTakesItsValue()
+        Dim tree = Scratch("Regions")
+        Assert.Contains("initTree(true,false,0,0,0,'3')", tree)
+        Assert.Matches("(?s)<li id=""R1"" class=""nonleaf""><span>Europe</span>.*<li id=""R12"" class=""leaf""><span>Spain</span>.*>Asia<", tree)
+        Assert.Matches("<input type=""text"" value=""Spain""[^>]* name=""TextBox1""", tree)
+    End Sub
+
+    <Fact>
+    Public Sub Scratch_UnknownTree_SaysSo_AndCloses()
+        Dim page = Scratch("NoSuchTree")
+        Assert.Contains("No such standard: NoSuchTree", page)
+        Assert.Contains("doCancel();", page)
+        Assert.DoesNotContain("<li ", page)
+    End Sub
+End Class
