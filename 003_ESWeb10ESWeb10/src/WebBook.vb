@@ -115,12 +115,13 @@ Public Class WebBook
         rules.conn(m_thisConn.m_state)
         rules.setFilter(New CESType_FilterRule With {.rtIds = tmp.rtId})
         rules.GetAll(False)
+        Dim agent As New ESRuleAgent
         For Each t As XmlElement In root.SelectNodes("t")
             Dim tc As XmlElement = ts.AppendChild(t.CloneNode(True))
             tc.SetAttribute("s", t.GetAttribute("style"))
             For i = 1 To rules.Count
-                For Each m As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(rules.Item(i).Spec, "\bF(\d+)\b")
-                    Dim f As XmlElement = tc.SelectSingleNode("f[@i='" & m.Groups(1).Value & "']")
+                For Each v As String In agent.getRepVar(rules.Item(i).Spec).Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries)
+                    Dim f As XmlElement = tc.SelectSingleNode("f[@i='" & v.Substring(1) & "']")
                     If f Is Nothing Then Continue For
                     Dim list As String = f.GetAttribute("rules")
                     PubWeb.f_appItemToList(rules.Item(i).RuleId, list, ",", True)
