@@ -8,12 +8,6 @@ Public Class AdminTests
         m_app = app
     End Sub
 
-    Private Function Admin() As Browser
-        Dim b As New Browser(m_app)
-        b.SignIn("admin", "admin")
-        Return b
-    End Function
-
     ''' <summary>Adds a row through SQL and gives back its id.</summary>
     Private Function Add(sql As String, ParamArray args() As Object) As String
         Return CStr(m_app.Store(sql & "; SELECT last_insert_rowid()", args))
@@ -50,7 +44,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub Departments_AddedUnderAParent_PickedFromARoot_AndOnlyEmptyOnesDeleted()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Dim top = Dept("Top", "0")
         Dim mid = Dept("Mid", top)
         Assert.Contains("ReturnDeptsSet(true)", b.PostBack("sys/sysDept.aspx?superDeptId=" & mid & "&superDeptName=Mid", New Dictionary(Of String, String) From {
@@ -73,7 +67,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub DeptAdmin_SavesTheTickedAdministrator()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Dim d = Dept("Adm", "0")
         Dim uid = User(New Browser(m_app), d)
         m_app.Store("INSERT INTO es_role (name) SELECT 'Dept Admin' WHERE NOT EXISTS (SELECT 1 FROM es_role WHERE name = 'Dept Admin')")
@@ -87,7 +81,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub Users_ListedByDepartment_AndUnlocked()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Dim d = Dept("Usr", "0")
         Dim uid = User(New Browser(m_app), d)
         Dim login = CStr(m_app.Store("SELECT login FROM es_user WHERE id = @p0", uid))
@@ -106,7 +100,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub RoleUsers_SavedWithOk()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Dim r = Role("Clerks")
         Dim u1 = User(New Browser(m_app), "0"), u2 = User(New Browser(m_app), "0")
         Assert.Contains("Clerks" & m_tag, b.Get("sys/ShowSelectRoles.aspx"))
@@ -121,21 +115,21 @@ Public Class AdminTests
     <Fact>
     Public Sub RolesSet_OpensEachRolesUsers()
         Dim r = Role("Listed")
-        Assert.Contains("sysRoleUser.aspx?roleId=" & r & "&amp;roleName=Listed" & m_tag & "&amp;builtIn=0", Admin().Get("sys/sysRolesSet.aspx"))
+        Assert.Contains("sysRoleUser.aspx?roleId=" & r & "&amp;roleName=Listed" & m_tag & "&amp;builtIn=0", m_app.Admin().Get("sys/sysRolesSet.aspx"))
     End Sub
 
     <Fact>
     Public Sub ShowTmpList_ListsTheFoldersTemplatesOnly()
         Dim cls = Add("INSERT INTO es_rtclass (name, fullName) VALUES (@p0, @p0)", "In" & m_tag)
         m_app.Store("INSERT INTO es_rt (id, name, menuPath) VALUES (@p0, @p0, @p2), (@p1, @p1, '')", "A" & m_tag, "B" & m_tag, "In" & m_tag)
-        Dim page = Admin().Get("sys/sysShowTmpList.aspx?n=T" & cls)
+        Dim page = m_app.Admin().Get("sys/sysShowTmpList.aspx?n=T" & cls)
         Assert.Contains("A" & m_tag, page)
         Assert.DoesNotContain("B" & m_tag, page)
     End Sub
 
     <Fact>
     Public Sub TemplateRights_SavedWithLinkSave_AndDesignersWithOk()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Dim rt = "T" & m_tag
         m_app.Store("INSERT INTO es_rtclass (name, fullName) VALUES (@p0, @p0); INSERT INTO es_rt (id, name, menuPath) VALUES (@p1, @p1, @p0)", "Cls" & m_tag, rt)
         Dim r = Role("Readers")
@@ -158,7 +152,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub OuterLinks_SavedWithTheirRoles_AndShownToThoseRolesOnly()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Dim r = Role("Linkers")
         Dim inRole As New Browser(m_app), other As New Browser(m_app)
         m_app.Store("INSERT INTO es_userrole (userId, roleId) VALUES (@p0, @p1)", User(inRole, "0"), r)

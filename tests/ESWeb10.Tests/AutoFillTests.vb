@@ -8,12 +8,6 @@ Public Class AutoFillTests
         m_app.Store("INSERT OR REPLACE INTO es_rt (id, name) VALUES ('rt901', 'Travel claim'), ('rt902', 'Purchase order')")
     End Sub
 
-    Private Function Admin() As Browser
-        Dim b As New Browser(m_app)
-        b.SignIn("admin", "admin")
-        Return b
-    End Function
-
     ''' <summary>Posts to setESAFPlan.aspx as the editor's script does; returns its JSON.</summary>
     Private Shared Function Plan(b As Browser, op As String, fields As Dictionary(Of String, String)) As String
         Return b.Post("Sa/setESAFPlan.aspx?op=" & op, fields, xhId:=op)
@@ -33,7 +27,7 @@ Public Class AutoFillTests
 
     <Fact>
     Public Sub AutoTasks_ListsThePlans_AndDeletesOne()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Dim a = NewName(), c = NewName()
         Assert.Contains("""isOk"":true", SavePlan(b, a, "rt901,rt902", "0|1||1|0|08:30|30|3"))
         Assert.Contains("""isOk"":true", SavePlan(b, c, "rt902", "2|1||32|1|08:00|2|4"))
@@ -54,7 +48,7 @@ Public Class AutoFillTests
 
     <Fact>
     Public Sub SetESAFPlan_MakesAndChangesAPlan_WithItsSchedule()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Assert.Contains("""desc"":""每2周的周一、周三 08:30""", Plan(b, "getDesc", New Dictionary(Of String, String) From {{"sch", "1|2|1,3|1|0|08:30|30|3"}}))
         Assert.Contains("value=""1|2|1,3|1|0|08:30|30|3""", b.Get("Sa/frmSchedule.aspx?v=" & Uri.EscapeDataString("1|2|1,3|1|0|08:30|30|3")))
 
@@ -67,7 +61,7 @@ Public Class AutoFillTests
 
     <Fact>
     Public Sub SetESAFPlan_RefusesATakenName()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Dim name = NewName()
         SavePlan(b, name, "rt901", "0|1||1|0|08:30|30|3")
         Assert.Contains("""errNum"":54709", SavePlan(b, name, "rt902", "0|1||1|0|09:30|30|3"))
@@ -77,7 +71,7 @@ Public Class AutoFillTests
 
     <Fact>
     Public Sub AutoFill_ShowsThePlan()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Dim name = NewName()
         SavePlan(b, name, "rt901,rt902", "1|1|5|1|1|07:15|45|3")
         Dim page = b.Get("Sa/frmAutoFill.aspx?id=" & PlanId(name))

@@ -90,7 +90,7 @@ INSERT OR REPLACE INTO es_rtfld (rtId, id, tabId, name, baseType, r, c, stdName,
             INSERT INTO es_wi (rtId, wftId, wftName, userId, state, rcId) SELECT 'FPT', 1, 'Sign', id, 1, last_insert_rowid() FROM es_user WHERE login = @p0;
             SELECT last_insert_rowid();", login))
         b.SignIn(login, "p1")
-        Return Regex.Match(b.Get(url), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Return Browser.BookKey(b.Get(url))
     End Function
 
     ''' <summary>What getDataForFpMatch answers for the field at row r, column 2 of the form's sheet, after the cells in data.</summary>

@@ -11,13 +11,6 @@ Public Class FormsTests
         m_app.Store(File.ReadAllText(Path.Combine(app.Root, "templates", "expense.sql")))
     End Sub
 
-    Friend Function Admin() As Browser
-        Dim b As New Browser(m_app)
-        b.SignIn("admin", "admin")
-        b.Get("main/frameset.aspx")
-        Return b
-    End Function
-
     ''' <summary>Fills the form at url with the given fields, presses Save and returns what the save dialog answers.</summary>
     Private Shared Function Save(b As Browser, url As String, fields As Dictionary(Of String, String)) As String
         fields("btnSave") = "保存"
@@ -37,7 +30,7 @@ Public Class FormsTests
 
     <Fact>
     Public Sub NewForm_ShowsBothSheets_AndSavesTheCase()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         b.Get("Appfunc/rcFrame.aspx?repref=EXP&flag=TRWC")
         Dim head = b.Get("Appfunc/rcHead.aspx")
         Assert.Contains("Expense claim", head)
@@ -63,7 +56,7 @@ Public Class FormsTests
 
     <Fact>
     Public Sub Save_RefusedByARule_SaysWhy()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Dim url = "Appfunc/main.aspx?repref=EXP&isReadOnly=0"
         Dim title = NewTitle()
         Dim answer = Save(b, url, New Dictionary(Of String, String) From {{"f1", title}, {"f5_1", "Taxi"}, {"f7_1", "0"}})
@@ -74,7 +67,7 @@ Public Class FormsTests
 
     <Fact>
     Public Sub ExistingCase_OpensToRead_AndToEdit()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Dim title = NewTitle()
         Save(b, "Appfunc/main.aspx?repref=EXP&isReadOnly=0", New Dictionary(Of String, String) From {{"f1", title}, {"f5_1", "Taxi"}, {"f7_1", "5"}})
         Dim rcId = CaseOf(title)
@@ -93,7 +86,7 @@ Public Class FormsTests
 
     <Fact>
     Public Sub WorkItem_GoesToTheNextStep_AndBack()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Dim title = NewTitle()
         Save(b, "Appfunc/main.aspx?repref=EXP&isReadOnly=0", New Dictionary(Of String, String) From {{"f1", title}})
         Dim rcId = CaseOf(title)
@@ -101,7 +94,7 @@ Public Class FormsTests
         Assert.NotNull(fill)
 
         ' The step's save dialog offers the next task; sent to admin, Fill is done and Approve is to do.
-        Dim b2 = Admin()
+        Dim b2 = m_app.Admin()
         Dim url = "Appfunc/main.aspx?repref=EXP&isReadOnly=0&wiId=" & fill
         Dim page = b2.PostBack(url, New Dictionary(Of String, String) From {{"f1", title}, {"btnSave", "保存"}})
         Dim dialogUrl = "Appfunc/" & Web.HttpUtility.HtmlDecode(Regex.Match(page, "src=""(preSave[^""]+)""").Groups(1).Value)
@@ -118,7 +111,7 @@ Public Class FormsTests
         Assert.NotNull(approve)
 
         ' Sent back: Approve is done and Fill is on the to-do list again.
-        Dim b3 = Admin()
+        Dim b3 = m_app.Admin()
         Dim back = Web.HttpUtility.HtmlDecode(Regex.Match(b3.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0&wiId=" & approve), "id=""lnkBack"" href=""([^""]+)""").Groups(1).Value)
         Assert.Contains("已退回。", b3.Get("Appfunc/" & back))
         Assert.Equal(2L, m_app.Store("SELECT state FROM es_wi WHERE id = @p0", approve))
@@ -127,7 +120,7 @@ Public Class FormsTests
 
     <Fact>
     Public Sub SelGrid_ListsTheUsersOfTheTasksRoles_PastARoleWithNone()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Dim login = b.NewAccount()
         Dim userId = CStr(m_app.Store("SELECT id FROM es_user WHERE login = @p0", login))
         m_app.Store("INSERT OR REPLACE INTO es_role (id, name) VALUES (951, 'Nobody'), (952, 'Approvers')")
@@ -138,9 +131,9 @@ Public Class FormsTests
 
     <Fact>
     Public Sub PopupTree_ShowsTheTreeOfAFormsField()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Dim form = b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0")
-        Dim k = Regex.Match(form, "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim k = Browser.BookKey(form)
         Dim tree = b.Get("Appfunc/popupTree.aspx?k=" & k & "&treeName=Regions&id=3&value=Spain&r=4&c=2&f=f3")
         Assert.Contains("initTree(true,false,0,0,0,'3')", tree)
         Assert.Matches("(?s)>Europe<.*>France<.*>Spain<.*>Asia<", tree)
@@ -149,8 +142,8 @@ Public Class FormsTests
     <Fact>
     Public Sub PopupList_ShowsAFieldsList_FilteredByAGroup()
         m_app.Store("UPDATE es_stdval SET fk = 'Trip' WHERE stdName = 'Kinds' AND k IN ('K1', 'K3')")
-        Dim b = Admin()
-        Dim k = Regex.Match(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim b = m_app.Admin()
+        Dim k = Browser.BookKey(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"))
         Dim url = "Appfunc/popupList.aspx?k=" & k & "&name=Kinds&id=6&t=1&r=4&c=2&f=f6_3"
         Dim list = b.Get(url)
         Assert.Matches("(?s)>Travel<.*>Meals<.*>Hotel<", list)
@@ -164,11 +157,11 @@ Public Class FormsTests
 
     <Fact>
     Public Sub GetRows_AnswersTheRowsOfASheetOfAnOpenCase()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Dim title = NewTitle()
         Save(b, "Appfunc/main.aspx?repref=EXP&isReadOnly=0", New Dictionary(Of String, String) From {{"f1", title}, {"f5_1", "Taxi"}, {"f7_1", "9"}})
         Dim form = b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0&rcId=" & CaseOf(title))
-        Dim k = Regex.Match(form, "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim k = Browser.BookKey(form)
         Dim claim = b.Get("RequestUrl/ESTable_getRowsV1.aspx?k=" & k & "&sheetNo=0&begin=1&n=3&header=1")
         Assert.Contains("""isOk"":true", claim)
         Assert.Contains("v='" & title & "' fid='1' s='0'", claim)
@@ -178,9 +171,9 @@ Public Class FormsTests
 
     <Fact>
     Public Sub Verify_NamesTheCellsThatAreWrong_ThenTheCheckedBookSaves()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Dim form = b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0")
-        Dim k = Regex.Match(form, "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim k = Browser.BookKey(form)
         Dim url = "RequestUrl/verify.aspx?k=" & k
         Dim bad = b.Post(url, New Dictionary(Of String, String) From {{"data", "[{""t"":1,""r"":2,""c"":1,""v"":""Taxi""},{""t"":1,""r"":2,""c"":3,""v"":""ten""}]"}}, xhId:="5")
         Assert.Contains("""isOk"":false", bad)
@@ -203,7 +196,7 @@ Public Class FormsTests
             "INSERT INTO es_case (rtId, userId, creTime, updTime) VALUES (@p0, 1, '', ''); INSERT INTO es_casev VALUES ((SELECT max(rcId) FROM es_case), 1, 1, 1, 'Taxi'), ((SELECT max(rcId) FROM es_case), 1, 1, 2, '12.5');" &
             "INSERT INTO es_case (rtId, userId, creTime, updTime) VALUES (@p0, 1, '', ''); INSERT INTO es_casev VALUES ((SELECT max(rcId) FROM es_case), 1, 1, 1, 'Hotel'), ((SELECT max(rcId) FROM es_case), 1, 1, 2, '80');" &
             "INSERT INTO es_view (name, rtId, tabId, bExport) VALUES ('Items', @p0, 1, 1)", rt)
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Dim url = "Appfunc/view.aspx?repref=" & CStr(m_app.Store("SELECT id FROM es_view WHERE rtId = @p0", rt))
         Dim page = b.Get(url)
         Assert.Contains(">Amount<", page)
@@ -217,7 +210,7 @@ Public Class FormsTests
 
     <Fact>
     Public Sub View_Unknown_SaysSo()
-        Dim page = Admin().Get("Appfunc/view.aspx?repref=999")
+        Dim page = m_app.Admin().Get("Appfunc/view.aspx?repref=999")
         Assert.Contains("No such view: 999", page)
         Assert.DoesNotContain("dbGrid1", page)
     End Sub
@@ -231,8 +224,8 @@ Public Class FormsTests
 
     <Fact>
     Public Sub DynamicField_TakesTheStandardThatItsRuleNamesForTheRow()
-        Dim b = Admin()
-        Dim k = Regex.Match(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim b = m_app.Admin()
+        Dim k = Browser.BookKey(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"))
         Dim travel = DynamicStd(b, k, 3, "Travel")
         Assert.Contains("""isOk"":true", travel)
         Assert.Contains("""sn"":""Regions,8""", travel)
@@ -251,8 +244,8 @@ Public Class FormsTests
     <Fact>
     Public Sub DynamicField_WhoseRuleFails_SaysWhy()
         m_app.Store("UPDATE es_rtdyn SET opCond = 'F6 +' WHERE rtId = 'EXP' AND fldId = 8")
-        Dim b = Admin()
-        Dim k = Regex.Match(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim b = m_app.Admin()
+        Dim k = Browser.BookKey(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"))
         Dim answer = DynamicStd(b, k, 2, "Travel")
         Assert.Contains("""isOk"":false", answer)
         Assert.Contains("获取动态数据规范出错", answer)
@@ -261,8 +254,8 @@ Public Class FormsTests
 
     <Fact>
     Public Sub ExpandForm_AddsRowsToTheRepeatingTable_AndFillsThem()
-        Dim b = Admin()
-        Dim k = Regex.Match(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim b = m_app.Admin()
+        Dim k = Browser.BookKey(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"))
         Dim rows = Function(n As Integer) Regex.Matches(b.Get("RequestUrl/ESTable_getRowsV1.aspx?k=" & k & "&sheetNo=1&begin=1&n=" & n), "fid='5'").Count
         Assert.Equal(3, rows(4))
         Dim ok = b.Post("RequestUrl/expendForm.aspx?k=" & k, New Dictionary(Of String, String) From {
@@ -276,8 +269,8 @@ Public Class FormsTests
 
     <Fact>
     Public Sub RequestCal_TotalsTheAmounts_IntoTheFormulaCell()
-        Dim b = Admin()
-        Dim k = Regex.Match(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim b = m_app.Admin()
+        Dim k = Browser.BookKey(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"))
         Dim res = b.Post("RequestUrl/requestCal.aspx?k=" & k, New Dictionary(Of String, String) From {
             {"t", "1"}, {"r", "3"}, {"c", "3"}, {"auto", "1"}, {"data", "[{""t"":1,""r"":2,""c"":3,""v"":""9""},{""t"":1,""r"":3,""c"":3,""v"":""3.5""}]"}}, xhId:="8")
         Assert.Contains("""isOk"":true", res)
@@ -288,8 +281,8 @@ Public Class FormsTests
 
     <Fact>
     Public Sub ApplyRules_FillsTheRegionThatTheDepartmentNames()
-        Dim b = Admin()
-        Dim k = Regex.Match(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim b = m_app.Admin()
+        Dim k = Browser.BookKey(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"))
         Dim res = b.Post("RequestUrl/applyRules.aspx?k=" & k, New Dictionary(Of String, String) From {
             {"rules", "1"}, {"t", "tabs0"}, {"r", "3"}, {"c", "2"}, {"input", ""}, {"data", "[{""t"":0,""r"":3,""c"":2,""v"":""Finance""}]"}}, xhId:="9")
         Assert.Contains("""isOk"":true", res)
@@ -305,8 +298,8 @@ Public Class FormsTests
     <Fact>
     Public Sub ApplyRules_WhoseSpecFails_SaysWhy()
         m_app.Store("UPDATE es_fillrule SET spec = 'F2 +' WHERE rtId = 'EXP' AND id = 1")
-        Dim b = Admin()
-        Dim k = Regex.Match(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim b = m_app.Admin()
+        Dim k = Browser.BookKey(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"))
         Dim res = b.Post("RequestUrl/applyRules.aspx?k=" & k, New Dictionary(Of String, String) From {
             {"rules", "1"}, {"t", "tabs0"}, {"r", "3"}, {"c", "2"}, {"input", ""}, {"data", "[]"}}, xhId:="11")
         Assert.Contains("""isOk"":false", res)

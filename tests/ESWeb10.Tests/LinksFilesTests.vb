@@ -44,7 +44,7 @@ Public Class LinksFilesTests
         Dim b As New Browser(m_app)
         b.SignIn("admin", "admin")
         form = b.Get("Appfunc/main.aspx?repref=LNK&aepUrl=rcFrame.aspx&isReadOnly=0")
-        k = Regex.Match(form, "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        k = Browser.BookKey(form)
         Assert.NotEqual("", k)
         Return b
     End Function

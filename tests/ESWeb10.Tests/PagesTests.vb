@@ -7,16 +7,9 @@ Public Class PagesTests
         m_app = app
     End Sub
 
-    Private Function Admin() As Browser
-        Dim b As New Browser(m_app)
-        b.SignIn("admin", "admin")
-        b.Get("main/frameset.aspx")
-        Return b
-    End Function
-
     <Fact>
     Public Sub FramesetPages_ShowTheUserAndTheMenusOfTheirRights()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Dim head = b.Get("main/head.aspx")
         Assert.Contains("Administrator@ [demo]", head)
         Assert.Contains("License：Unlimited", head)
@@ -34,20 +27,20 @@ Public Class PagesTests
     <Fact>
     Public Sub TreePage_ListsTheTemplateClasses()
         m_app.Store("INSERT OR REPLACE INTO es_rtclass (id, name, fullName) VALUES (901, 'Finance', 'Finance'), (902, 'Travel', 'Finance\Travel')")
-        Dim tree = Admin().Get("tree.aspx?sRtClass=Finance")
+        Dim tree = m_app.Admin().Get("tree.aspx?sRtClass=Finance")
         Assert.Contains(">Finance</a>", tree)
         Assert.Contains(">Travel</a>", tree)
     End Sub
 
     <Fact>
     Public Sub Framemain_DeepLinkOpensTheWorkItem()
-        Dim page = Admin().Get("main/Framemain.aspx?op=dowi&repref=3&rcId=4&wiId=5")
+        Dim page = m_app.Admin().Get("main/Framemain.aspx?op=dowi&repref=3&rcId=4&wiId=5")
         Assert.Contains("../Appfunc/main.aspx?repref=3&rcId=4&wiId=5&aepUrl=preMain.aspx&isReadOnly=0", page)
     End Sub
 
     <Fact>
     Public Sub GlobalInfo_SavesTheCompany()
-        Dim b = Admin()
+        Dim b = m_app.Admin()
         Dim name = "ACME " & Guid.NewGuid().ToString("N").Substring(0, 6)
         b.PostBack("sys/GlobalInfo.aspx", New Dictionary(Of String, String) From {
             {"txtName", name}, {"txtBankAccount", "12345"}, {"selDay", "5"}, {"selTime", "8"}, {"btnOk", "确定"}})
@@ -59,7 +52,7 @@ Public Class PagesTests
         Dim agentBrowser As New Browser(m_app)
         Dim agent = agentBrowser.NewAccount()
         Dim agentId = CStr(m_app.Store("SELECT id FROM es_user WHERE login = @p0", agent))
-        Admin().PostBack("Sa/AgentSet.aspx", New Dictionary(Of String, String) From {
+        m_app.Admin().PostBack("Sa/AgentSet.aspx", New Dictionary(Of String, String) From {
             {"hidIds", agentId}, {"hidNames", agent}, {"hidSphere", "all"}, {"hidAllTmpIds", ""},
             {"rdoDate", "rdoNoDate"}, {"txtBeginDate", "2026-01-01"}, {"btn_save", "保存"}})
 

@@ -22,9 +22,7 @@ Public Class QueryExportTests
             Dim rc = NewCase(m_rt)
             app.Store("INSERT INTO es_casev (rcId, tabId, rn, fldId, v) VALUES (@p0, 1, 1, 1, @p1), (@p0, 1, 1, 2, @p2)", rc, m_rt & "-part" & i.ToString("00"), 26 - i)
         Next
-        m_b = New Browser(app)
-        m_b.SignIn("admin", "admin")
-        m_b.Get("main/frameset.aspx")
+        m_b = app.Admin()
     End Sub
 
     Private Function NewCase(rt As String) As Long
@@ -304,7 +302,7 @@ Public Class QueryExportTests
     <Fact>
     Public Sub ImportExcel_OfAnOpenBook_AnswersItsTemplate_AndTheStoresNow()
         Dim form = m_b.Get("Appfunc/main.aspx?repref=EXP&aepUrl=rcFrame.aspx")
-        Dim k = Regex.Match(form, "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim k = Browser.BookKey(form)
         ' The template gains a field after the book was opened.
         m_app.Store("INSERT INTO es_rtfld (rtId, id, tabId, name, baseType, r, c, stdName, required) VALUES ('EXP', 90, 1, @p0, 2, 9, 2, '', 0)", m_rt)
         Try
@@ -357,7 +355,7 @@ Public Class QueryExportTests
         Assert.Equal("40", CStr(m_app.Store("SELECT v FROM es_casev WHERE rcId = @p0 AND fldId = 7", rc)))
 
         ' Changes to the case, from its book opened in the form.
-        k = Regex.Match(m_b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0&rcId=" & rc), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        k = Browser.BookKey(m_b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0&rcId=" & rc))
         rcXml = rcXml.Replace("Finance", "Sales").Replace("""40""", """50""")
         Assert.Contains("""isOk"":true", m_b.Post("RequestUrl/preSaveByXl.aspx?k=" & k, New Dictionary(Of String, String) From {
             {"data", New ESCal10.Calculator().EncryptMessage(rcXml, "YOUR_TPXML_KEY")}}))

@@ -2,16 +2,17 @@
 ''' local database on the connection that sign-in opened (dhRichClient3), and it takes the field's value.</summary>
 <Collection("web")>
 Public Class ScratchTests
-    Private ReadOnly m_forms As FormsTests
+    Private ReadOnly m_app As WebApp
 
     Public Sub New(app As WebApp)
-        m_forms = New FormsTests(app)
+        m_app = app
+        app.Store(IO.File.ReadAllText(IO.Path.Combine(app.Root, "templates", "expense.sql")))
     End Sub
 
     ''' <summary>Scratch.aspx as popupTree.aspx is called, for the Region field (3) of a new expense form.</summary>
     Private Function Scratch(treeName As String) As String
-        Dim b = m_forms.Admin()
-        Dim k = Regex.Match(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"), "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+        Dim b = m_app.Admin()
+        Dim k = Browser.BookKey(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"))
         Return b.Get("Appfunc/Scratch.aspx?k=" & k & "&treeName=" & treeName & "&id=3&value=Spain&r=4&c=2&f=f3")
     End Function
 

@@ -62,6 +62,14 @@ Public Class WebApp
         End Using
     End Function
 
+    ''' <summary>A browser signed in as the administrator, on the frameset.</summary>
+    Public Function Admin() As Browser
+        Dim b As New Browser(Me)
+        b.SignIn("admin", "admin")
+        b.Get("main/frameset.aspx")
+        Return b
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         If m_started Then RunScript("stop")
     End Sub
@@ -129,6 +137,11 @@ Partial Public Class Browser
     End Function
 
     Public LastHeaders As Net.Http.Headers.HttpResponseHeaders
+
+    ''' <summary>The key (kk) of the book that a form page holds.</summary>
+    Public Shared Function BookKey(form As String) As String
+        Return Regex.Match(form, "popupTree\.aspx\?k=(\w+)").Groups(1).Value
+    End Function
 
     Public Shared Function HiddenFields(html As String) As Dictionary(Of String, String)
         Dim f As New Dictionary(Of String, String)
