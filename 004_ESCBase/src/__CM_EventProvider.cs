@@ -957,11 +957,12 @@ namespace ESCBase
 
 
         /// <summary>
-        /// Suppresses the finalizer. The finalizer half of this partial class is not in the tree,
-        /// so no cleanup runs here.
+        /// Runs the finalization cleanup now, then suppresses the finalizer so the GC does not run
+        /// it a second time.
         /// </summary>
         public void Dispose()
         {
+            this.UnadviseAll();
             GC.SuppressFinalize(this);
         }
     }

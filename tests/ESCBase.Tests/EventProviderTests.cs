@@ -90,5 +90,20 @@ namespace ESCBase.Tests
             provider.add_NewCase(ha);
             Assert.Single(source.Sinks);
         }
+
+        [Fact]
+        public void DisposeUnadvisesEverySinkAndReleasesThePoint()
+        {
+            var source = new FakeSource();
+            var provider = new __CM_EventProvider(source);
+            provider.add_NewCase(c => { });
+            provider.add_connClosed(() => { });
+            provider.Dispose();
+            Assert.Equal(new[] { 1, 2 }, source.Unadvised);
+            Assert.Empty(source.Sinks);
+            provider.remove_connClosed(() => { });
+            provider.Dispose();
+            Assert.Equal(2, source.Unadvised.Count);
+        }
     }
 }
