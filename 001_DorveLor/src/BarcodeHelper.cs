@@ -395,7 +395,8 @@ namespace DorveLor
             writer.Options.Height = height;
             writer.Options.Width = width;
 
-            svgImage = writer.Write(content);
+            // QR content is carried as its UTF-8 bytes, as Encode does for the bitmap.
+            svgImage = writer.Write(codeType == CESEnum_CodeType.kQRCode ? GetEncodingString(content, "utf-8") : content);
             // The SVG is written as UTF-8, replacing any existing file.
             System.IO.File.WriteAllText(fileName, svgImage.Content, Encoding.UTF8);
         }

@@ -2,6 +2,7 @@ using System;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
+using System.Text.RegularExpressions;
 using DorveLor;
 using Xunit;
 using ZXing.Client.Result;
@@ -37,6 +38,23 @@ public class BarcodeHelperTests : IDisposable
         Assert.True(helper.EncodeAndSaveFile("DORVELOR-42", CodeType.kCode39, 300, 100, fileName: file));
         Assert.Contains("<svg", File.ReadAllText(file));
         Assert.Contains("<rect", File.ReadAllText(file));
+    }
+
+    [Fact]
+    public void EncodeAndSaveFile_SvgQr_KeepsNonLatinText()
+    {
+        string file = Path.Combine(dir, "qr.svg");
+        Assert.True(helper.EncodeAndSaveFile("中文", CodeType.kQRCode, 200, 200, fileName: file));
+        using (Bitmap bmp = new Bitmap(200, 200))
+        {
+            using (Graphics g = Graphics.FromImage(bmp))
+            {
+                g.Clear(Color.White);
+                foreach (Match m in Regex.Matches(File.ReadAllText(file), "<rect x=\"(\\d+)\" y=\"(\\d+)\" width=\"(\\d+)\" height=\"(\\d+)\""))
+                    g.FillRectangle(Brushes.Black, int.Parse(m.Groups[1].Value), int.Parse(m.Groups[2].Value), int.Parse(m.Groups[3].Value), int.Parse(m.Groups[4].Value));
+            }
+            Assert.Equal("中文", helper.Decode(bmp));
+        }
     }
 
     [Fact]
