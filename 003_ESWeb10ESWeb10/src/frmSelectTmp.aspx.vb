@@ -28,8 +28,8 @@ Public Class frmSelectTmp
         End If
         If Not mRm Is Nothing Then Page.DataBind()
 
-        ' The tree and the template table are built only on the first request; a postback does not
-        ' add them again here.
+        ' The tree and the template table are built on the first request; a folder clicked shows its table
+        ' (tvTreeView_SelectedNodeChanged).
         If Not IsPostBack Then
 
             If Not Request.QueryString("row") Is Nothing Then
@@ -68,6 +68,11 @@ Public Class frmSelectTmp
         End If
 
     End Sub
+    ''' <summary>A folder clicked: its templates (all under the root), ticked as picked so far.</summary>
+    Private Sub tvTreeView_SelectedNodeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tvTreeView.SelectedNodeChanged
+        showData(hidIds.Value, txtNames.Text, tvTreeView.SelectedNode.Text)
+    End Sub
+
     Private Sub showData(ByVal sTmpIds As String, ByVal sTmpNames As String, ByVal sTmp As String)
         Dim oTmps As ESTmps = New ESTmpsClass
         Dim oTmpFI As New CESType_FilterTmp

@@ -46,6 +46,9 @@ Partial Class sysDeptsSet
             Dim value As String = Mid(tvTreeView.Nodes(0).Value, 2)
             Dim text As String = tvTreeView.Nodes(0).Text
             frmGrd.Attributes.Add("src", "../sys/sysShowGrd.aspx?t=dept&rootDeptId=" & value & "&rootDeptName=" & Server.UrlEncode(text))
+        Else
+            ' No department yet: the grid of all, where the first one is added.
+            frmGrd.Attributes.Add("src", "../sys/sysShowGrd.aspx?t=dept")
         End If
     End Sub
 

@@ -4,7 +4,9 @@
 -- department and the kind of an item come from standard lists, the region from a tree; the title must be filled;
 -- a dynamic field (the item's detail); two pre-save rules; a process of two tasks (Fill, then Approve). The administrator (user 1) may fill it and read its cases.
 INSERT OR REPLACE INTO es_rt (id, name, menuPath) VALUES ('EXP', 'Expense claim', 'Finance');
-INSERT OR REPLACE INTO es_rtacl (rtId, userId, itmType) VALUES ('EXP', 1, 'TRWC');
+INSERT INTO es_rtclass (name, fullName) SELECT 'Finance', 'Finance' WHERE NOT EXISTS (SELECT 1 FROM es_rtclass WHERE fullName = 'Finance');
+DELETE FROM es_tmpacl WHERE rtId = 'EXP' AND authType = 1 AND userId = 1;
+INSERT INTO es_tmpacl (rtId, authType, userId, c, u, d, r, prt) VALUES ('EXP', 1, 1, 1, 1, 1, 1, 1);
 INSERT OR REPLACE INTO es_rtsheet (rtId, no, name) VALUES ('EXP', 1, 'Claim'), ('EXP', 2, 'Items');
 INSERT OR REPLACE INTO es_rttab (rtId, id, name, sheet, style) VALUES ('EXP', 1, 'Claim', 1, 1), ('EXP', 2, 'Items', 2, 2);
 INSERT OR REPLACE INTO es_rtfld (rtId, id, tabId, name, baseType, r, c, stdName, required) VALUES

@@ -137,7 +137,7 @@ Namespace ESCore
         Inherits EngineList(Of CESType_ESMenuItem)
 
         ''' <summary>
-        ''' The templates userId may use (es_rtacl). When replacerId works for userId, only those the agency covers:
+        ''' The templates userId may use (es_rtacl, from the rights on them in es_tmpacl). When replacerId works for userId, only those the agency covers:
         ''' all of them when its sphere is "1", else the ids in its template list.
         ''' </summary>
         Public Function GetAll(ByVal userId As Object, ByVal replacerId As Object, ByVal p3 As Boolean, ByVal p4 As Object) As Boolean

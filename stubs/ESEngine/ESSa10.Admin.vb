@@ -144,7 +144,10 @@ Namespace ESSa10
         Private Function Fill(ByVal where As String, ByVal ParamArray args As Object()) As Boolean
             m_items.Clear()
             If Not InSession() Then Return False
-            For Each r As DataRow In Store.Query("select * from es_dept where " & where & " order by superId, id", args).Rows
+            ' Each department after its superior: by depth below the top, then superior and id.
+            For Each r As DataRow In Store.Query("with recursive lv(deptId, n) as (select id, 0 from es_dept where superId not in (select id from es_dept) union all " &
+                                                 "select d.id, lv.n + 1 from es_dept d join lv on d.superId=lv.deptId) " &
+                                                 "select es_dept.* from es_dept join lv on lv.deptId=es_dept.id where " & where & " order by lv.n, superId, id", args).Rows
                 Dim d As New ESDept
                 d.conn(m_state)
                 d.Load(r)
@@ -184,7 +187,7 @@ Namespace ESSa10
             Dim fails As New List(Of String)
             For Each id As String In ids.Split(","c)
                 If Store.Scalar("select count(*) from es_user where id=@p0 and builtIn<>0", Val(id)) > 0 Then fails.Add(id) : Continue For
-                For Each t As String In {"es_userrole", "es_deptadmin", "es_rtacl", "es_tmpdesigner"}
+                For Each t As String In {"es_userrole", "es_deptadmin", "es_tmpacl", "es_tmpdesigner"}
                     Store.Exec("delete from " & t & " where userId=@p0", Val(id))
                 Next
                 Store.Exec("delete from es_user where id=@p0", Val(id))

@@ -63,11 +63,9 @@ CREATE TABLE es_agent (
 
 CREATE TABLE es_notice (id INTEGER PRIMARY KEY, rcId TEXT NOT NULL DEFAULT '', title TEXT NOT NULL, creTime TEXT NOT NULL, state INTEGER NOT NULL DEFAULT 1);
 
--- Templates, their folders (fullName: comma path), who may use them (itmType TRW, TW, TR, TRWC, Q or V),
--- and work items (state 1: to do, 2: done).
+-- Templates, their folders (fullName: comma path), and work items (state 1: to do, 2: done).
 CREATE TABLE es_rtclass (id INTEGER PRIMARY KEY, name TEXT NOT NULL, fullName TEXT NOT NULL);
 CREATE TABLE es_rt (id TEXT PRIMARY KEY, name TEXT NOT NULL, menuPath TEXT NOT NULL DEFAULT '', hasGrp INTEGER NOT NULL DEFAULT 0);
-CREATE TABLE es_rtacl (rtId TEXT NOT NULL, userId INTEGER NOT NULL, itmType TEXT NOT NULL, PRIMARY KEY (rtId, userId));
 CREATE TABLE es_wi (id INTEGER PRIMARY KEY, rtId TEXT NOT NULL, wftId INTEGER NOT NULL, wftName TEXT NOT NULL, userId INTEGER NOT NULL, state INTEGER NOT NULL);
 
 CREATE TABLE es_outerlink (
@@ -104,6 +102,11 @@ CREATE TABLE es_tmpacl (
   fillBySuper INTEGER NOT NULL DEFAULT 0, fldsEditable TEXT NOT NULL DEFAULT '', fldsHidden TEXT NOT NULL DEFAULT '',
   selfUpd INTEGER NOT NULL DEFAULT 0, byFlds TEXT NOT NULL DEFAULT '', expSpec TEXT NOT NULL DEFAULT '', expDesc TEXT NOT NULL DEFAULT ''
 );
+-- Who may use a template, from its rights (es_tmpacl): itmType T, then R (read), W (create or update), C (read and create).
+CREATE VIEW es_rtacl AS SELECT a.rtId, u.id AS userId, 'T' || CASE WHEN max(a.r)<>0 THEN 'R' ELSE '' END ||
+  CASE WHEN max(a.c)<>0 OR max(a.u)<>0 THEN 'W' ELSE '' END || CASE WHEN max(a.r)<>0 AND max(a.c)<>0 THEN 'C' ELSE '' END AS itmType
+  FROM es_tmpacl a JOIN es_user u ON (a.authType=1 AND a.userId=u.id) OR (a.authType=0 AND a.roleId IN (SELECT roleId FROM es_userrole WHERE userId=u.id)
+  AND (a.deptIds='' OR instr(',' || a.deptIds || ',', ',' || u.deptId || ',') > 0)) GROUP BY a.rtId, u.id HAVING itmType<>'T';
 CREATE TABLE es_tmpdesigner (rtId TEXT NOT NULL, userId INTEGER NOT NULL, r INTEGER NOT NULL, w INTEGER NOT NULL,
   map INTEGER NOT NULL, dgn INTEGER NOT NULL, PRIMARY KEY (rtId, userId));
 ALTER TABLE es_outerlink ADD COLUMN descr TEXT NOT NULL DEFAULT '';

@@ -47,6 +47,9 @@ Public Class AdminTests
         Dim b = m_app.Admin()
         Dim top = Dept("Top", "0")
         Dim mid = Dept("Mid", top)
+        Dim grid = b.Get("sys/sysShowGrd.aspx?t=dept&rootDeptId=" & mid & "&rootDeptName=Mid")
+        Assert.Contains("onclick=""addDept()""", grid)
+        Assert.Contains("id=""hidDeptId"" type=""hidden"" value=""" & mid & """", grid)
         Assert.Contains("ReturnDeptsSet(true)", b.PostBack("sys/sysDept.aspx?superDeptId=" & mid & "&superDeptName=Mid", New Dictionary(Of String, String) From {
             {"txtNo", "N" & m_tag}, {"txtName", "New" & m_tag}, {"hidSuperId", mid}, {"btnOk", "确定"}}))
         Dim added = CStr(m_app.Store("SELECT id FROM es_dept WHERE name = @p0 AND superId = @p1", "New" & m_tag, mid))
@@ -63,6 +66,18 @@ Public Class AdminTests
         Assert.Contains("已删除部门：" & added & "。", msg)
         Assert.Equal(0L, m_app.Store("SELECT count(*) FROM es_dept WHERE id = @p0", added))
         Assert.Equal(1L, m_app.Store("SELECT count(*) FROM es_dept WHERE id = @p0", top))
+    End Sub
+
+    <Fact>
+    Public Sub Departments_MovedUnderALaterOne_StayInTheTrees()
+        Dim b = m_app.Admin()
+        Dim moved = Dept("Moved", "0")
+        Dept("Child", moved)
+        Dim later = Dept("Later", "0")
+        Assert.Contains("ReturnDeptsSet(true)", b.PostBack("sys/sysDept.aspx?dept=Moved" & m_tag, New Dictionary(Of String, String) From {
+            {"txtNo", "Moved" & m_tag}, {"txtName", "Moved" & m_tag}, {"hidSuperId", later}, {"btnOk", "确定"}}))
+        Assert.Contains("Child" & m_tag, b.Get("sys/sysDeptsSet.aspx"))
+        Assert.Contains("Child" & m_tag, b.Get("sys/sysSelectDepts.aspx"))
     End Sub
 
     <Fact>
@@ -113,6 +128,20 @@ Public Class AdminTests
     End Sub
 
     <Fact>
+    Public Sub RoleUsers_ListedTicked_KeptByOk()
+        Dim b = m_app.Admin()
+        Dim r = Role("Kept")
+        m_app.Store("INSERT INTO es_userrole (userId, roleId) VALUES (@p0, @p2), (@p1, @p2)", User(New Browser(m_app), "0"), User(New Browser(m_app), "0"), r)
+        Dim url = "sys/sysRoleUser.aspx?roleId=" & r & "&roleName=Kept"
+        Dim page = b.Get(url)
+        ' The page's script ticks the members it lists, so OK unchanged posts them all.
+        Dim f = Boxes(page).ToDictionary(Function(n) n, Function(n) "on")
+        f("btnOk") = "确定"
+        Assert.Contains("AfterRoleUser", PostOn(b, url, page, f))
+        Assert.Equal(2L, m_app.Store("SELECT count(*) FROM es_userrole WHERE roleId = @p0", r))
+    End Sub
+
+    <Fact>
     Public Sub RolesSet_OpensEachRolesUsers()
         Dim r = Role("Listed")
         Assert.Contains("sysRoleUser.aspx?roleId=" & r & "&amp;roleName=Listed" & m_tag & "&amp;builtIn=0", m_app.Admin().Get("sys/sysRolesSet.aspx"))
@@ -128,6 +157,17 @@ Public Class AdminTests
     End Sub
 
     <Fact>
+    Public Sub SelectTmp_AFolderClicked_ListsItsTemplates()
+        Dim b = m_app.Admin()
+        m_app.Store("INSERT INTO es_rtclass (name, fullName) VALUES (@p0, @p0); INSERT INTO es_rt (id, name, menuPath) VALUES (@p1, @p1, @p0), (@p2, @p2, '')", "F" & m_tag, "A" & m_tag, "B" & m_tag)
+        Dim page = b.Get("sys/frmSelectTmp.aspx")
+        Dim arg = Regex.Match(page, "__doPostBack\(&#39;tvTreeView&#39;,&#39;([^&]+)&#39;\)"">F" & m_tag & "<").Groups(1).Value
+        page = PostOn(b, "sys/frmSelectTmp.aspx", page, New Dictionary(Of String, String) From {{"__EVENTTARGET", "tvTreeView"}, {"__EVENTARGUMENT", arg}})
+        Assert.Contains("A" & m_tag, page)
+        Assert.DoesNotContain("B" & m_tag, page)
+    End Sub
+
+    <Fact>
     Public Sub TemplateRights_SavedWithLinkSave_AndDesignersWithOk()
         Dim b = m_app.Admin()
         Dim rt = "T" & m_tag
@@ -137,6 +177,7 @@ Public Class AdminTests
         Assert.Contains(rt, b.Get("sys/frmSelectTmp.aspx"))
 
         Dim url = "sys/sysTmpAuth.aspx?rtId=" & rt & "&rtName=" & rt
+        Assert.Contains("onclick=""saveAcl(); return false;""", b.Get(url))
         Dim row = "角色|Readers" & m_tag & "|0|||True|True|True|False|True|False|False|False|0|False|False|False||||" & r & "|False||||0"
         b.PostBack(url, New Dictionary(Of String, String) From {{"__EVENTTARGET", "linkSave"}, {"hidData", row}})
         Assert.Equal("1,1,0,1", CStr(m_app.Store("SELECT c || ',' || u || ',' || d || ',' || r FROM es_tmpacl WHERE rtId = @p0 AND roleId = @p1", rt, r)))
@@ -151,6 +192,26 @@ Public Class AdminTests
     End Sub
 
     <Fact>
+    Public Sub TemplateRights_OfARole_GiveItsUsersTheMenu()
+        Dim rt = "M" & m_tag, r = Role("Fillers")
+        m_app.Store("INSERT INTO es_rt (id, name, menuPath) VALUES (@p0, @p0, '')", rt)
+        Dim u As New Browser(m_app)
+        m_app.Store("INSERT INTO es_userrole (userId, roleId) VALUES (@p0, @p1)", User(u, "0"), r)
+        Dim row = "角色|Fillers" & m_tag & "|0||全部部门|False|False|False|False|True|False|False|False|0|False|False|False||||" & r & "|False||||0"
+        m_app.Admin().PostBack("sys/sysTmpAuth.aspx?rtId=" & rt & "&rtName=" & rt, New Dictionary(Of String, String) From {{"__EVENTTARGET", "linkSave"}, {"hidData", row}})
+        u.Get("main/frameset.aspx")
+        Assert.Contains("rcFrame.aspx?repref=" & rt & "&amp;flag=TR""", u.Get("main/left_begin.aspx", m_app.BaseUrl & "main/frameset.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub ExpenseTemplate_InItsFolder_InTheAdministratorsMenu()
+        m_app.Store(IO.File.ReadAllText(IO.Path.Combine(m_app.Root, "templates", "expense.sql")))
+        Dim b = m_app.Admin()
+        Assert.Contains(">Finance<", b.Get("sys/sysTmpSet.aspx"))
+        Assert.Contains("rcFrame.aspx?repref=EXP&amp;flag=TRWC", b.Get("main/left_begin.aspx", m_app.BaseUrl & "main/frameset.aspx"))
+    End Sub
+
+    <Fact>
     Public Sub OuterLinks_SavedWithTheirRoles_AndShownToThoseRolesOnly()
         Dim b = m_app.Admin()
         Dim r = Role("Linkers")
@@ -160,11 +221,12 @@ Public Class AdminTests
         Dim name = "Link" & m_tag
         Dim url = "sys/DefinedUrl.aspx?sType=AddRs"
         Dim page = b.Get(url)
+        Assert.Contains("setRtClass(this.value)", page)
         Dim f As New Dictionary(Of String, String) From {
-            {"txtUrlName", name}, {"txtUrlPath", "example.com/" & m_tag}, {"cboIsView", "是"}, {"cboIsOpen", "否"},
+            {"txtRtClass", "Links" & m_tag}, {"hidRtClass", "Links" & m_tag}, {"txtUrlName", name}, {"txtUrlPath", "example.com/" & m_tag}, {"cboIsView", "是"}, {"cboIsOpen", "否"},
             {"hidRoleIds", r}, {"hidRoles", r & "|Linkers"}, {"hidDepts", "|"}, {"grd$ctl01$ctl00", "on"}, {"grd$ctl01$ctl01", "q=1"}, {"btnSave", "保存"}}
         Assert.Contains("保存成功。", PostOn(b, url, page, f))
-        Assert.Equal("q=1|1", CStr(m_app.Store("SELECT paras FROM es_outerlink WHERE name = @p0", name)))
+        Assert.Equal("q=1|1 Links" & m_tag, CStr(m_app.Store("SELECT paras || ' ' || classFullName FROM es_outerlink WHERE name = @p0", name)))
         Assert.Contains(name, b.Get("sys/DefinedUrlList.aspx"))
 
         For Each u In {inRole, other}

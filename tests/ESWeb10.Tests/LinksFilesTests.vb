@@ -16,7 +16,6 @@ Public Class LinksFilesTests
         ' 108 Tmpl (opens the case titled as Ref of the template named in its cell);
         ' sheet 2: rows of 106 Label and 107 Qty, and a chart of them.
         m_app.Store("INSERT OR REPLACE INTO es_rt (id, name, menuPath) VALUES ('LNK', 'Linked', 'Tests');
-            INSERT OR REPLACE INTO es_rtacl (rtId, userId, itmType) VALUES ('LNK', 1, 'TRWC');
             INSERT OR REPLACE INTO es_rtsheet (rtId, no, name) VALUES ('LNK', 1, 'Main');
             INSERT OR REPLACE INTO es_rttab (rtId, id, name, sheet, style) VALUES ('LNK', 101, 'Main', 1, 1);
             INSERT OR REPLACE INTO es_rtfld (rtId, id, tabId, name, baseType, r, c, stdName, linkType, linkPara, linkRtId, linkUrl, linkEditMode) VALUES
@@ -25,6 +24,7 @@ Public Class LinksFilesTests
               ('LNK', 104, 101, 'Site', 2, 5, 2, '', 2, 'q=101', '', @p0, 0), ('LNK', 105, 101, 'Region', 4, 6, 2, 'Regions', 0, '', '', '', 0),
               ('LNK', 108, 101, 'Tmpl', 2, 7, 2, '', 3, '101=102', '', '', 1);
             DELETE FROM es_tmpacl WHERE rtId = 'LNK';
+            INSERT INTO es_tmpacl (rtId, authType, userId, c, r) VALUES ('LNK', 1, 1, 1, 1);
             INSERT OR REPLACE INTO es_rtsheet (rtId, no, name) VALUES ('LNK', 2, 'Data');
             INSERT OR REPLACE INTO es_rttab (rtId, id, name, sheet, style) VALUES ('LNK', 102, 'Data', 2, 2);
             INSERT OR REPLACE INTO es_rtfld (rtId, id, tabId, name, baseType, r, c) VALUES ('LNK', 106, 102, 'Label', 2, 2, 1), ('LNK', 107, 102, 'Qty', 1, 2, 2);

@@ -262,7 +262,7 @@ Public Class QueryExportTests
         Dim other As New Browser(m_app)
         other.SignIn(other.NewAccount(), "p1")
         Assert.Contains("不能导出", other.Get("Appfunc/Export.aspx?t=" & m_rt))
-        m_app.Store("INSERT INTO es_rtacl (rtId, userId, itmType) SELECT @p0, id, 'TR' FROM es_user WHERE id = (SELECT max(id) FROM es_user)", m_rt)
+        m_app.Store("INSERT INTO es_tmpacl (rtId, authType, userId, r) SELECT @p0, 1, id, 1 FROM es_user WHERE id = (SELECT max(id) FROM es_user)", m_rt)
         Assert.Contains("hidRtId", other.Get("Appfunc/Export.aspx?t=" & m_rt))
     End Sub
 

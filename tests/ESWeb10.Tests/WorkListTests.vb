@@ -17,7 +17,7 @@ Public Class WorkListTests
         m_bId = SignIn(m_b)
         app.Store("INSERT INTO es_rt (id, name, menuPath) VALUES (@p0, 'Expense ' || @p0, 'Finance')", m_rt)
         app.Store("INSERT INTO es_rtprop (rtId, canDownLoad) VALUES (@p0, 1)", m_rt)
-        app.Store("INSERT INTO es_rtacl (rtId, userId, itmType) VALUES (@p0, @p1, 'TRW'), (@p0, @p2, 'TRW')", m_rt, m_aId, m_bId)
+        app.Store("INSERT INTO es_tmpacl (rtId, authType, userId, r, u) VALUES (@p0, 1, @p1, 1, 1), (@p0, 1, @p2, 1, 1)", m_rt, m_aId, m_bId)
         app.Store("INSERT INTO es_proc (rtId, rcId, name, creBy, creDate) VALUES (@p0, 'rc-' || @p0, 'Claim ' || @p0, @p1, datetime('now', 'localtime'))", m_rt, m_aId)
         m_proc = app.Store("SELECT id FROM es_proc WHERE rtId = @p0", m_rt)
     End Sub

@@ -15,11 +15,13 @@ function ShowLinkAcl(roleIds, roleNames, deptIds, deptNames) {
 function ReturnSelectRoles(ids, names) { var d = ids == '' ? '' : new Array(ids.split(',').length).join('|'); ShowLinkAcl(ids, names, d, d); }
 function selRoles() { window.open('ShowSelectRoles.aspx?Ids=' + $('hidRoleIds').value + '&Nms=' + encodeURIComponent($('hidRoleNames').value), 'roles', 'width=420,height=320'); }
 function checkUrlData() { if ($('txtUrlName').value.trim() == '') { alert('请输入链接名称。'); return false; } return true; }
+// The template folder ("A,B" below A) under which the link shows in the menu; 清除 clears it.
+function setRtClass(v) { $('txtRtClass').value = v; $('hidRtClass').value = v; $('hidTmpClassId').value = ''; }
 function GoDefinedUrlList() { location.href = 'DefinedUrlList.aspx?sSendDgridCurPage=' + $('hidDridCurPage').value + '&sSendDgridSortExp=' + encodeURIComponent($('hidDridSortExp').value); }
 function IsAddNextRecord() { if (confirm('已保存。继续新建？')) location.href = 'DefinedUrl.aspx?sType=AddRs'; else GoDefinedUrlList(); }
 </script></head>
 <body><form id="Form1" runat="server">
-  <asp:TextBox ID="txtRtClass" runat="server" />
+  <asp:TextBox ID="txtRtClass" runat="server" onchange="setRtClass(this.value)" />
   <asp:TextBox ID="txtUrlName" runat="server" />
   <asp:TextBox ID="txtUrlPath" runat="server" />
   <es:DataGridEx ID="grd" runat="server" ></es:DataGridEx>
@@ -28,7 +30,7 @@ function IsAddNextRecord() { if (confirm('已保存。继续新建？')) locatio
   <asp:DropDownList ID="cboIsOpen" runat="server" />
   <div id="divRoles" runat="server"></div> <input type="button" id="btnRoles" value="角色..." onclick="selRoles()" />
   <asp:Button ID="btnSave" runat="server" Text="保存" />
-  <input type="button" id="cmdClear" runat="server" value="清除" />
+  <input type="button" id="cmdClear" runat="server" value="清除" onclick="setRtClass('')" />
   <input type="hidden" id="hidRtClass" runat="server" />
   <input type="hidden" id="hidsType" runat="server" />
   <input type="hidden" id="hidLinkid" runat="server" />

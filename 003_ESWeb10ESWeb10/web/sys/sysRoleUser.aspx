@@ -4,15 +4,16 @@
 <html><head><meta charset="utf-8" /><title>角色用户</title><link rel="stylesheet" href="../css/es.css" />
 <script>
 function $(id) { return document.getElementById(id); }
-// Picks users in sysSelectUsers, starting from the users listed; they come back listed and ticked.
+// Picks users in sysSelectUsers, starting from the users listed; they come back listed.
 function selUsers() {
   var r = $('grd') ? $('grd').rows : [], ids = [], nms = [];
   for (var i = 1; i < r.length; i++) { ids.push(r[i].cells[1].innerText.trim()); nms.push(r[i].cells[3].innerText.trim()); }
   window.open('sysSelectUsers.aspx?Ids=' + ids.join(',') + '&Names=' + encodeURIComponent(nms.join(',')), 'users', 'width=640,height=480');
 }
 function ReturnSelectUsers(ids, names) { $('hidAclUsers').value = ids == '' ? 'null' : ids; __doPostBack('refreshSelf', ''); }
+// The users listed (the role's, or those picked) are its members: they start ticked, and OK keeps the ticked ones.
 window.addEventListener('load', function () {
-  if ($('hidAclUsers').value == '' || !$('grd')) return;
+  if (!$('grd')) return;
   var r = $('grd').rows;
   for (var i = 1; i < r.length; i++) { var chk = r[i].cells[0].getElementsByTagName('input')[0]; if (chk) chk.checked = true; }
 });

@@ -40,12 +40,18 @@ function showProp() {
   var c = cur();
   location.href = 'sysDept.aspx?dept=' + encodeURIComponent(c[2].innerText) + '&isOuter=' + c[4].innerText;
 }
+// A new department under the one shown (none shown: a top one).
+function addDept() {
+  location.href = 'sysDept.aspx?superDeptId=' + $('hidDeptId').value + '&superDeptName=' + encodeURIComponent($('hidDeptName').value) + ($('hidIsOuter').value == '1' ? '&isOuter=1' : '');
+}
+later(function () { if (!isDept()) $('btnAddDept').style.display = 'none'; });
 function showAdmin() {
   var c = cur();
   location.href = 'sysDeptAdmin.aspx?deptId=' + c[5].innerText + '&deptName=' + encodeURIComponent(c[2].innerText);
 }
 </script></head>
 <body><form id="Form1" runat="server">
+  <input type="button" id="btnAddDept" value="新增" onclick="addDept()" />
   <input type="button" id="btnProp" runat="server" value="属性" onclick="showProp()" />
   <asp:Button ID="btnDelete" runat="server" Text="删除" OnClientClick="if ($('hidIsDel').value == '') $('hidSelIds').value = selIds();" />
   <input type="button" id="btnDeptAdmin" runat="server" value="管理员" onclick="showAdmin()" />

@@ -84,7 +84,7 @@ function saveAcl() {
   <input type="button" id="btnAcl" runat="server" value="字段权限" />
   <input type="button" id="btnSave" runat="server" value="保存" onclick="saveAcl()" />
   <input type="button" id="btnCancel" runat="server" value="取消" onclick="window.parent.closeAcl()" />
-  <asp:LinkButton ID="linkSave" runat="server" Text="保存" />
+  <asp:LinkButton ID="linkSave" runat="server" Text="保存" OnClientClick="saveAcl(); return false;" />
   <input type="hidden" id="hidRoleIds" runat="server" />
   <input type="hidden" id="hidRoleNames" runat="server" />
   <input type="hidden" id="hidData" runat="server" />
