@@ -13,7 +13,12 @@ run=${TMPDIR:-/tmp}/esweb-$port
 
 stop() {
   for p in nginx fastcgi; do
-    [ -f "$run/$p.pid" ] && kill "$(cat "$run/$p.pid")" 2>/dev/null || true
+    [ -f "$run/$p.pid" ] || continue
+    pid=$(cat "$run/$p.pid")
+    kill "$pid" 2>/dev/null || true
+    # Wait until it has ended (and freed its port): at most 20 s, then kill it.
+    for _ in $(seq 1 100); do kill -0 "$pid" 2>/dev/null || break; sleep 0.2; done
+    kill -9 "$pid" 2>/dev/null || true
     rm -f "$run/$p.pid"
   done
 }

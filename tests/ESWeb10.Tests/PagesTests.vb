@@ -102,4 +102,28 @@ Public Class PagesTests
         Assert.Contains("main/frameset.aspx", New Browser(m_app).SignIn(login, "p1"))
         Assert.Contains("main/frameset.aspx", New Browser(m_app).SignIn(b.NewAccount("p4"), "p4"))
     End Sub
+
+    <Fact>
+    Public Sub ImagesThatTheMenusAndTreesName_AreServed()
+        Dim b = m_app.Admin()
+        Dim pages = b.Get("main/left_begin.aspx", m_app.BaseUrl & "main/frameset.aspx") & b.Get("sys/sysDeptsSet.aspx") & b.Get("Sa/AgentSet.aspx")
+        Dim names = Regex.Matches(pages, "\.\./images/([\w.-]+)").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).Distinct().ToList()
+        Assert.Contains("dept.jpg", names)
+        Using c As New HttpClient
+            For Each n In names
+                Assert.StartsWith("image/", c.GetAsync(m_app.BaseUrl & "images/" & n).Result.Content.Headers.ContentType.MediaType)
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RunWebStop_ReturnsWhenWhatItStartedHasEnded_SoAStartRightAfterWorks()
+        Dim port = New Uri(m_app.BaseUrl).Port
+        m_app.RunScript("stop")
+        For Each p In {port, port + 1}
+            Assert.ThrowsAny(Of Net.Sockets.SocketException)(Sub() Call New Net.Sockets.TcpClient("127.0.0.1", p).Close())
+        Next
+        m_app.RunScript("")
+        Assert.Contains("txtUid", New Browser(m_app).Get("index.aspx"))
+    End Sub
 End Class

@@ -40,7 +40,7 @@ Public Class WebApp
         End Try
     End Function
 
-    Private Sub RunScript(arg As String)
+    Public Sub RunScript(arg As String)
         Dim psi As New ProcessStartInfo("bash", Path.Combine(Root, "run-web.sh") & " " & arg) With {.UseShellExecute = False}
         psi.EnvironmentVariables("WEB_PORT") = m_port
         Using p = Process.Start(psi)
