@@ -85,13 +85,14 @@ Partial Public Class getDataForFpMatch
                 Dim bkp As BookProp
                 bkp = thisBook.BookProp
                 ' With no workflow (wftId 0), the owner-act scope is widened to all. This also
-                ' changes the scope test just below.
+                ' changes the scope test just below and what GetFpTmp is handed.
                 If Val(bkp.wftId) = 0 Then   '模板功能
                     If field.ScopeOfFpMatch = ESCore.CESEnum_ScopeOfFpMatch.FpMatchOwnerAct Then
                         field.ScopeOfFpMatch = ESCore.CESEnum_ScopeOfFpMatch.FpMatchAll
                     End If
                 End If
                 Dim fld As ESCore.ESxlField = CType(CType(thisBook.EsTables.Item(field.Parent.LocalName), ESCore.ESxlTable).Fields.Item(field.LocalName), ESCore.ESxlField)
+                fld.ScopeOfFpMatch = field.ScopeOfFpMatch ' GetFpTmp reads the scope as widened above
                 Dim trgStrValue As String = ""
                 ' For this scope, matching is limited by the value of another cell. That cell is
                 ' found from the field named by RtfIdForFpMatch.

@@ -130,6 +130,15 @@ INSERT OR REPLACE INTO es_rtfld (rtId, id, tabId, name, baseType, r, c, stdName,
         Assert.Equal(otherId, Part(FpData(b, k, 6, Signer(other)), "users"))
     End Sub
 
+    ''' <summary>On a new form (no process step), the field that asks for the work item's user asks for all users.</summary>
+    <Fact>
+    Public Sub FingerprintField_OfTheWorkItemsUser_OnANewForm_AsksForAllUsers()
+        Dim other = CStr(m_app.Store("SELECT id FROM es_user WHERE login = @p0", UserWithFinger("fp-" & Guid.NewGuid().ToString("N"))))
+        Dim b As New Browser(m_app)
+        Dim k = OpenForm(b, UserWithFinger("fp-" & Guid.NewGuid().ToString("N")), False)
+        Assert.Contains(other, Part(FpData(b, k, 4), "users").Split(","c))
+    End Sub
+
     ''' <summary>On a new form (no process step), Signer names a user who has no template.</summary>
     <Fact>
     Public Sub FingerprintField_NamingAUserWithoutATemplate_AnswersAnError()
