@@ -5,6 +5,16 @@
 <script type="text/javascript">
 // Sign-in with a fingerprint: the page sets sFpTemplates and sFpUserIds, and the window matches a press against them.
 function OpenFpWindow() { window.open('ESWeb10/matchFp.aspx', 'matchFp', 'toolbar=0,location=0,status=0,menubar=0,scrollbars=0,resizable=0,width=360,height=240'); }
+// The code that the sign-in asks for (verifyCodeAtLogin): shown beside its box, a click shows another; checked before the page is sent.
+function newVfCode() { var s = document.getElementById('vfCode'); if (s) s.innerText = String(Math.floor(1000 + Math.random() * 9000)); }
+function onCheckVfCode() {
+  var ok = document.getElementById('txtVerifyCode').value == document.getElementById('vfCode').innerText;
+  if (!ok) { alert('验证码不正确。'); newVfCode(); }
+  return ok;
+}
+window.addEventListener('load', newVfCode);
+// Mono writes 登录's onclick with its post-back call's quotes unescaped, which cuts that onclick short: the form sent by 登录 checks the code.
+document.addEventListener('submit', function (e) { if (e.submitter && e.submitter.id == 'btnSubmit' && document.getElementById('vfCode') && !onCheckVfCode()) e.preventDefault(); });
 </script>
 </head>
 <body class="login">
@@ -21,7 +31,7 @@ function OpenFpWindow() { window.open('ESWeb10/matchFp.aspx', 'matchFp', 'toolba
     <tr><td>密码</td><td><asp:TextBox ID="txtPwd" runat="server" TextMode="Password" /></td></tr>
     <tr id="trChkWorkByReplacer" runat="server"><td></td><td><asp:CheckBox ID="chkWorkByReplacer" runat="server" Text="代理他人工作" /></td></tr>
   </table>
-  <asp:Panel ID="pnlVerifyCode" runat="server">验证码 <input type="text" id="txtVerifyCode" /></asp:Panel>
+  <asp:Panel ID="pnlVerifyCode" runat="server">验证码 <input type="text" id="txtVerifyCode" /> <b id="vfCode" onclick="newVfCode()"></b></asp:Panel>
   <asp:Panel ID="pnlUseOtpAuth" runat="server"><asp:CheckBox ID="chkOtpAuth" runat="server" Text="动态密码" /> <asp:TextBox ID="txtOtpAuth" runat="server" /></asp:Panel>
   <input type="text" id="txtUidMatchedByFp" runat="server" style="display:none" />
   <input type="submit" id="btnSubmit" runat="server" value="登录" />

@@ -18,6 +18,13 @@ Public Class SignInTests
     End Sub
 
     <Fact>
+    Public Sub SignInPage_HoldsTheVerifyCodeCheck_ThatItsButtonsCall()
+        Dim page = New Browser(m_app).Get("index.aspx")
+        Assert.Contains("function onCheckVfCode()", page)
+        Assert.Contains("e.submitter.id == 'btnSubmit'", page)
+    End Sub
+
+    <Fact>
     Public Sub PaidEdition_SignIn_OpensTheFramesetWithTheUser()
         Dim b As New Browser(m_app)
         Assert.Contains("window.top.location.href='main/frameset.aspx'", b.SignIn("admin", "admin"))
