@@ -146,6 +146,7 @@ Partial Public Class main_userreq
     ''' main_userreqN does, then shows the company's answer.
     ''' </summary>
     Private Sub btnSubmit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSubmit.Click
+        If Not IsValid Then Exit Sub
         If txtName.Text = "" Then doError(mRm.GetString("S00335")) : Exit Sub
         If txtLogin.Text = "" Then doError(mRm.GetString("S00336")) : Exit Sub
         Dim user As ESSa10.ESUser = New ESSa10.ESUserClass

@@ -143,7 +143,8 @@ Namespace ESSa10
 
         Private Function Fill(ByVal where As String, ByVal ParamArray args As Object()) As Boolean
             m_items.Clear()
-            If Not InSession() Then Return False
+            ' A connection before sign-in (no session id) reads them too: the account request picks its department.
+            If Not String.IsNullOrEmpty(m_state.sesId) AndAlso Not InSession() Then Return False
             For Each r As DataRow In Store.Query("select * from es_dept where " & where & " order by superId, id", args).Rows
                 Dim d As New ESDept
                 d.conn(m_state)

@@ -227,7 +227,7 @@ Namespace ESSa10
         End Function
 
         ''' <summary>
-        ''' A request for an account: adds the user that the fields describe, when the company allows requests.
+        ''' A request for an account: adds the user that the fields describe, in department p1 (none: 0), when the company allows requests.
         ''' Without automatic approval the new account stays locked until an administrator unlocks it.
         ''' </summary>
         Public Function Reg(ByVal p1 As String, ByVal p2 As String) As Boolean
@@ -236,8 +236,8 @@ Namespace ESSa10
             If home("regUserEnabled") = 0 Then Return Fail(24610, "Requests for new accounts are not accepted.")
             If String.IsNullOrEmpty(login) OrElse String.IsNullOrEmpty(Name) Then Return Fail(24614, "A new account needs a login and a name.")
             If Not checkUnique("") Then Return Fail(24615, "The login is taken: " & login)
-            Store.Exec("insert into es_user (login, name, firstName, lastName, email, mobilePhone, pwd, pwdChanged, locked) values (@p0,@p1,@p2,@p3,@p4,@p5,@p6,@p7,@p8)",
-                       login, Name, If(FirstName, ""), If(LastName, ""), If(Email, ""), If(MobilePhone, ""), Store.HashPwd(pwd), Store.Now(), If(home("autoRegUser") = 0, 1, 0))
+            Store.Exec("insert into es_user (login, name, firstName, lastName, email, mobilePhone, pwd, pwdChanged, locked, deptId) values (@p0,@p1,@p2,@p3,@p4,@p5,@p6,@p7,@p8,@p9)",
+                       login, Name, If(FirstName, ""), If(LastName, ""), If(Email, ""), If(MobilePhone, ""), Store.HashPwd(pwd), Store.Now(), If(home("autoRegUser") = 0, 1, 0), Val(p1))
             Return True
         End Function
     End Class

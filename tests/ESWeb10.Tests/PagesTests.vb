@@ -97,8 +97,13 @@ Public Class PagesTests
     Public Sub AccountRequests_MakeAccountsThatSignIn()
         Dim b As New Browser(m_app)
         Dim login = "r" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Assert.Contains("申请已提交。", b.PostBack("main/userreq.aspx", New Dictionary(Of String, String) From {
-            {"txtName", "Req " & login}, {"txtLogin", login}, {"txtPwd", "p1"}, {"btnSubmit", "提交"}}))
+        m_app.Store("INSERT OR REPLACE INTO es_dept (id, name, no, superId) VALUES (951, 'Sales', 'S951', 0)")
+        Dim f = New Dictionary(Of String, String) From {{"txtName", "Req " & login}, {"txtLogin", login}, {"txtPwd", "p1"}, {"btnSubmit", "提交"}}
+        Assert.DoesNotContain("申请已提交。", b.PostBack("main/userreq.aspx", f))
+        Assert.Contains(">Sales</a>", b.Get("sys/sysSelectDepts.aspx?noMulti=1"))
+        f("txtDept") = "Sales" : f("hidDeptId") = "951"
+        Assert.Contains("申请已提交。", b.PostBack("main/userreq.aspx", f))
+        Assert.Equal(951L, CLng(m_app.Store("SELECT deptId FROM es_user WHERE login = @p0", login)))
         Assert.Contains("main/frameset.aspx", New Browser(m_app).SignIn(login, "p1"))
         Assert.Contains("main/frameset.aspx", New Browser(m_app).SignIn(b.NewAccount("p4"), "p4"))
     End Sub
