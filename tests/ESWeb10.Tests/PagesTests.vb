@@ -53,8 +53,12 @@ Public Class PagesTests
         Dim agent = agentBrowser.NewAccount()
         Dim agentId = CStr(m_app.Store("SELECT id FROM es_user WHERE login = @p0", agent))
         m_app.Admin().PostBack("Sa/AgentSet.aspx", New Dictionary(Of String, String) From {
-            {"hidIds", agentId}, {"hidNames", agent}, {"hidSphere", "all"}, {"hidAllTmpIds", ""},
+            {"hidIds", agentId}, {"hidNames", agent}, {"hidSphere", "1"}, {"hidAllTmpIds", ""},
             {"rdoDate", "rdoNoDate"}, {"txtBeginDate", "2026-01-01"}, {"btn_save", "保存"}})
+        ' The list that the page's script reads its rows from (DelAgent, OpenSeleteTmps) and fills the saved fields again from.
+        Dim page = m_app.Admin().Get("Sa/AgentSet.aspx")
+        Assert.Contains("<tr id=""AG" & agentId & """", page)
+        Assert.Contains("function OpenSeleteTmps(", page)
 
         Assert.Contains("main/selectReplacer.aspx", agentBrowser.SignIn(agent, "p1", byReplacer:=True))
         Dim clientId = Regex.Match(agentBrowser.Get("main/selectReplacer.aspx"), "<option value=""(\d+)"">Administrator").Groups(1).Value
