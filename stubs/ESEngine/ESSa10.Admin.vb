@@ -143,7 +143,8 @@ Namespace ESSa10
 
         Private Function Fill(ByVal where As String, ByVal ParamArray args As Object()) As Boolean
             m_items.Clear()
-            If Not InSession() Then Return False
+            ' A connection before sign-in (no session id) reads them too: the account request picks its department.
+            If Not String.IsNullOrEmpty(m_state.sesId) AndAlso Not InSession() Then Return False
             ' Each department after its superior: by depth below the top, then superior and id.
             For Each r As DataRow In Store.Query("with recursive lv(deptId, n) as (select id, 0 from es_dept where superId not in (select id from es_dept) union all " &
                                                  "select d.id, lv.n + 1 from es_dept d join lv on d.superId=lv.deptId) " &

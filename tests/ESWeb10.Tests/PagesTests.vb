@@ -53,8 +53,12 @@ Public Class PagesTests
         Dim agent = agentBrowser.NewAccount()
         Dim agentId = CStr(m_app.Store("SELECT id FROM es_user WHERE login = @p0", agent))
         m_app.Admin().PostBack("Sa/AgentSet.aspx", New Dictionary(Of String, String) From {
-            {"hidIds", agentId}, {"hidNames", agent}, {"hidSphere", "all"}, {"hidAllTmpIds", ""},
+            {"hidIds", agentId}, {"hidNames", agent}, {"hidSphere", "1"}, {"hidAllTmpIds", ""},
             {"rdoDate", "rdoNoDate"}, {"txtBeginDate", "2026-01-01"}, {"btn_save", "保存"}})
+        ' The list that the page's script reads its rows from (DelAgent, OpenSeleteTmps) and fills the saved fields again from.
+        Dim page = m_app.Admin().Get("Sa/AgentSet.aspx")
+        Assert.Contains("<tr id=""AG" & agentId & """", page)
+        Assert.Contains("function OpenSeleteTmps(", page)
 
         Assert.Contains("main/selectReplacer.aspx", agentBrowser.SignIn(agent, "p1", byReplacer:=True))
         Dim clientId = Regex.Match(agentBrowser.Get("main/selectReplacer.aspx"), "<option value=""(\d+)"">Administrator").Groups(1).Value
@@ -97,9 +101,38 @@ Public Class PagesTests
     Public Sub AccountRequests_MakeAccountsThatSignIn()
         Dim b As New Browser(m_app)
         Dim login = "r" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Assert.Contains("申请已提交。", b.PostBack("main/userreq.aspx", New Dictionary(Of String, String) From {
-            {"txtName", "Req " & login}, {"txtLogin", login}, {"txtPwd", "p1"}, {"btnSubmit", "提交"}}))
+        m_app.Store("INSERT OR REPLACE INTO es_dept (id, name, no, superId) VALUES (951, 'Sales', 'S951', 0)")
+        Dim f = New Dictionary(Of String, String) From {{"txtName", "Req " & login}, {"txtLogin", login}, {"txtPwd", "p1"}, {"btnSubmit", "提交"}}
+        Assert.DoesNotContain("申请已提交。", b.PostBack("main/userreq.aspx", f))
+        Assert.Contains(">Sales</a>", b.Get("sys/sysSelectDepts.aspx?noMulti=1"))
+        f("txtDept") = "Sales" : f("hidDeptId") = "951"
+        Assert.Contains("申请已提交。", b.PostBack("main/userreq.aspx", f))
+        Assert.Equal(951L, CLng(m_app.Store("SELECT deptId FROM es_user WHERE login = @p0", login)))
         Assert.Contains("main/frameset.aspx", New Browser(m_app).SignIn(login, "p1"))
         Assert.Contains("main/frameset.aspx", New Browser(m_app).SignIn(b.NewAccount("p4"), "p4"))
+    End Sub
+
+    <Fact>
+    Public Sub ImagesThatTheMenusAndTreesName_AreServed()
+        Dim b = m_app.Admin()
+        Dim pages = b.Get("main/left_begin.aspx", m_app.BaseUrl & "main/frameset.aspx") & b.Get("sys/sysDeptsSet.aspx") & b.Get("Sa/AgentSet.aspx")
+        Dim names = Regex.Matches(pages, "\.\./images/([\w.-]+)").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).Distinct().ToList()
+        Assert.Contains("dept.jpg", names)
+        Using c As New HttpClient
+            For Each n In names
+                Assert.StartsWith("image/", c.GetAsync(m_app.BaseUrl & "images/" & n).Result.Content.Headers.ContentType.MediaType)
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RunWebStop_ReturnsWhenWhatItStartedHasEnded_SoAStartRightAfterWorks()
+        Dim port = New Uri(m_app.BaseUrl).Port
+        m_app.RunScript("stop")
+        For Each p In {port, port + 1}
+            Assert.ThrowsAny(Of Net.Sockets.SocketException)(Sub() Call New Net.Sockets.TcpClient("127.0.0.1", p).Close())
+        Next
+        m_app.RunScript("")
+        Assert.Contains("txtUid", New Browser(m_app).Get("index.aspx"))
     End Sub
 End Class
