@@ -7,7 +7,8 @@ Imports System.Web.UI.WebControls
 ''' also empties itself when bound with no data source (as Page.DataBind does on postback) but keeps its Items:
 ''' this grid keeps the rows it shows then. Mono also numbers the cells' buttons in the order their ids are first
 ''' asked for, which differs between a page and its postback, so a row's command would reach another column's
-''' button: here each cell's control is named after its column.
+''' button: here each cell's control is named after its column. Mono's grid makes its link buttons of its own
+''' type (DataGridColumn+ForeColorLinkButton), the pages test for .NET's name: here they are DataGridLinkButtons.
 ''' </summary>
 Public Class DataGridEx
     Inherits DataGrid
@@ -27,6 +28,13 @@ Public Class DataGridEx
 
     Protected Overrides Sub OnItemCreated(ByVal e As DataGridItemEventArgs)
         For c As Integer = 0 To e.Item.Cells.Count - 1
+            For i As Integer = 0 To e.Item.Cells(c).Controls.Count - 1
+                Dim b As LinkButton = TryCast(e.Item.Cells(c).Controls(i), LinkButton)
+                If b Is Nothing OrElse b.GetType().Name <> "ForeColorLinkButton" Then Continue For
+                e.Item.Cells(c).Controls.RemoveAt(i)
+                e.Item.Cells(c).Controls.AddAt(i, New DataGridLinkButton With {.Text = b.Text, .CommandName = b.CommandName,
+                    .CommandArgument = b.CommandArgument, .CausesValidation = b.CausesValidation, .ValidationGroup = b.ValidationGroup})
+            Next
             For Each k As Control In e.Item.Cells(c).Controls
                 If k.ID Is Nothing AndAlso Not TypeOf k Is LiteralControl Then k.ID = "c" & c
             Next
@@ -42,5 +50,27 @@ Public Class DataGridEx
             MyBase.LoadViewState(p.First)
             CType(ControlStyle, IStateManager).LoadViewState(p.Second)
         End If
+    End Sub
+End Class
+
+''' <summary>A link button of a grid's cell (a button column's or a sort heading's), in its cell's fore colour.</summary>
+Public Class DataGridLinkButton
+    Inherits LinkButton
+
+    ''' <summary>The id that the page's code gives the link (its attribute "id", e.g. delete-3), else its own.</summary>
+    Public Overrides ReadOnly Property ClientID As String
+        Get
+            Return If(Attributes("id"), MyBase.ClientID)
+        End Get
+    End Property
+
+    Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
+        Dim p As WebControl = TryCast(Parent, WebControl)
+        While ForeColor.IsEmpty AndAlso p IsNot Nothing
+            ForeColor = p.ForeColor
+            If TypeOf p Is Table Then Exit While
+            p = TryCast(p.Parent, WebControl)
+        End While
+        MyBase.Render(writer)
     End Sub
 End Class
