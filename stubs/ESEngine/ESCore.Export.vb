@@ -60,9 +60,11 @@ Namespace ESCore
             If rs Is Nothing Then Return False
             name &= If(fileType = 1, ".txt", ".xlsx")
             Dim rows As New List(Of Object())
-            rows.Add(Enumerable.Range(0, rs.FieldCount).Select(Function(i) CObj(rs.FieldName(i))).ToArray())
+            ' The view's own columns: those named with "_" (_rcId) the view does not show.
+            Dim cols As Integer() = Enumerable.Range(0, rs.FieldCount).Where(Function(i) Not rs.FieldName(i).StartsWith("_")).ToArray()
+            rows.Add(cols.Select(Function(i) CObj(rs.FieldName(i))).ToArray())
             While Not rs.EOF
-                rows.Add(Enumerable.Range(0, rs.FieldCount).Select(Function(i) rs.Fields(i)).ToArray())
+                rows.Add(cols.Select(Function(i) rs.Fields(i)).ToArray())
                 rs.moveNext()
             End While
             If fileType = 1 Then

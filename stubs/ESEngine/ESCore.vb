@@ -137,7 +137,7 @@ Namespace ESCore
         Inherits EngineList(Of CESType_ESMenuItem)
 
         ''' <summary>
-        ''' The templates userId may use (es_rtacl). When replacerId works for userId, only those the agency covers:
+        ''' The templates userId may use (es_rtacl), then the views. When replacerId works for userId, only those the agency covers:
         ''' all of them when its sphere is "1", else the ids in its template list.
         ''' </summary>
         Public Function GetAll(ByVal userId As Object, ByVal replacerId As Object, ByVal p3 As Boolean, ByVal p4 As Object) As Boolean
@@ -149,8 +149,10 @@ Namespace ESCore
                 If a Is Nothing Then Return Fail(24620, "This user has not made you the agent.")
                 If a("sphere") <> "1" Then only = CStr(a("tmpIds")).Split(","c)
             End If
-            For Each r As DataRow In Store.Query("select t.id, t.name, t.menuPath, t.hasGrp, a.itmType from es_rt t join es_rtacl a on a.rtId=t.id where a.userId=@p0 order by t.menuPath, t.name", Val(userId)).Rows
-                If only IsNot Nothing AndAlso Array.IndexOf(only, CStr(r("id"))) < 0 Then Continue For
+            ' With them the saved views that the user may see (es_view: userId 0 for everybody), "V", in their template's folder.
+            For Each r As DataRow In Store.Query("select t.id, t.name, t.menuPath, t.hasGrp, a.itmType, t.id as rtId from es_rt t join es_rtacl a on a.rtId=t.id where a.userId=@p0" &
+                    " union all select cast(v.id as text), v.name, t.menuPath, 0, 'V', v.rtId from es_view v join es_rt t on t.id=v.rtId where v.userId in (0, @p0) order by 3, 2", Val(userId)).Rows
+                If only IsNot Nothing AndAlso Array.IndexOf(only, CStr(r("rtId"))) < 0 Then Continue For
                 Dim m As New CESType_ESMenuItem
                 m.Id = r("id")
                 m.Name = r("name")

@@ -7,6 +7,7 @@ function doExport() {
   var x = new XMLHttpRequest();
   x.open("POST", "../RequestUrl/getExportUrl.aspx", false);
   x.setRequestHeader("Content-Type", "application/x-www-form-urlencoded");
+  x.setRequestHeader("xh-id", "export");
   x.send("sTid=" + encodeURIComponent(document.getElementById("hidRtId").value) + "&sPath=" +
     encodeURIComponent(document.getElementById("txtPath").value) + "&urlInBw=" + encodeURIComponent(location.href));
   var r = eval("(" + x.responseText + ")");

@@ -8,6 +8,7 @@ function doExport() {
   var x = new XMLHttpRequest();
   x.open("POST", "../RequestUrl/getExportViewUrl.aspx?fileType=" + t + "&exportAll=" + document.getElementById("rdoAll").checked, false);
   x.setRequestHeader("Content-Type", "application/x-www-form-urlencoded");
+  x.setRequestHeader("xh-id", "export");
   x.send("sPath=" + encodeURIComponent(document.getElementById("txtPath").value));
   var r = eval("(" + x.responseText + ")");
   if (r.isOk) location.href = r.sRturl; else document.getElementById("message").innerText = r.errMsg || x.responseText;

@@ -4,7 +4,7 @@
 <html><head><meta charset="utf-8" /><title>视图</title><link rel="stylesheet" href="../css/es.css" /></head>
 <body><form id="Form1" runat="server">
   <asp:LinkButton ID="btnGotoCond" runat="server" Text="条件" />
-  <span id="export" runat="server"><a href="javascript:void(0)" onclick="window.open('../RequestUrl/getExportViewUrl.aspx')">导出</a></span>
+  <span id="export" runat="server"><a href="javascript:void(0)" onclick="window.open('exportView.aspx', 'exportView', 'width=480,height=240')">导出</a></span>
   <asp:Label ID="lbl1" runat="server" />
   <es:DataGridEx ID="dbGrid1" runat="server" AutoGenerateColumns="true" AllowSorting="true" CellPadding="3" OnSortCommand="dataGridSort" />
   <div class="pager">共 <asp:Label ID="lblRecordNum" runat="server" /> 条
