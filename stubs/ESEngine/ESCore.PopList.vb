@@ -80,7 +80,8 @@ Namespace ESCore
             Return New Recordset(Store.Query("select distinct fk from es_stdval where stdName=@p0 and fk<>'' order by fk", Name))
         End Function
 
-        ''' <summary>" and col op @pN ..." of a filter's cond elements (f or the list column rtfId; op or op1; v or v1).</summary>
+        ''' <summary>" and col op @pN ..." of a filter's cond elements (f or the list column rtfId; op or op1; v or v1, and v2
+        ''' for between).</summary>
         Private Function Conds(ByVal xml As String, ByVal args As List(Of Object)) As String
             If String.IsNullOrEmpty(xml) Then Return ""
             Dim doc As New Xml.XmlDocument With {.XmlResolver = Nothing}
@@ -93,10 +94,18 @@ Namespace ESCore
                     col = If(i >= 1 AndAlso i <= ListCols.Length, ListCols(i - 1), "")
                     op = c.GetAttribute("op1") : v = c.GetAttribute("v1")
                 End If
-                If Array.IndexOf(ListCols, col) < 0 OrElse Array.IndexOf({"=", "<>", ">", ">=", "<", "<=", "like"}, op) < 0 Then
+                If Array.IndexOf(ListCols, col) < 0 OrElse Array.IndexOf({"=", "<>", ">", ">=", "<", "<=", "like", "between", "is null", "is not null"}, op) < 0 Then
                     Fail(24692, "No such condition on the list: " & c.OuterXml) : Return ""
                 End If
-                args.Add(v) : sql &= " and " & col & " " & op & " @p" & (args.Count - 1)
+                Select Case op
+                    Case "is null", "is not null" ' 为空, 不为空: the store keeps an empty value as ''
+                        sql &= " and ifnull(" & col & ", '') " & If(op = "is null", "=", "<>") & " ''"
+                    Case "between"
+                        args.Add(v) : args.Add(c.GetAttribute("v2"))
+                        sql &= " and " & col & " between @p" & (args.Count - 2) & " and @p" & (args.Count - 1)
+                    Case Else ' like (包含): the value anywhere in the column
+                        args.Add(If(op = "like", "%" & v & "%", v)) : sql &= " and " & col & " " & op & " @p" & (args.Count - 1)
+                End Select
             Next
             Return sql
         End Function

@@ -17,6 +17,15 @@
     if (opener && f) opener.document.getElementsByName(f)[0].value = picked.join(',');
     window.close();
   }
+  // Search: the filter page (dataFilter.aspx) keeps the conditions over the list's columns; once it closes, Search
+  // posts back and applies them.
+  var filterClosed = false;
+  function openFilter() {
+    if (filterClosed) { filterClosed = false; return true; }
+    var w = window.open('dataFilter.aspx?tbName=' + encodeURIComponent(new URLSearchParams(location.search).get('name')), 'dataFilter', 'width=640,height=360');
+    var t = setInterval(function () { if (w.closed) { clearInterval(t); filterClosed = true; document.getElementById('btnSearch').click(); } }, 300);
+    return false;
+  }
 </script></head>
 <body>
 <form id="frmDataList" runat="server">
@@ -28,7 +37,7 @@
       <asp:UpdatePanel ID="UpdatePanel1" runat="server"><ContentTemplate>
         <input type="button" id="btnOk" runat="server" value="OK" onclick="pick()" />
         <input type="button" id="btnCancel" runat="server" value="Cancel" onclick="window.close()" />
-        <asp:Button ID="btnSearch" runat="server" Text="Search" />
+        <asp:Button ID="btnSearch" runat="server" Text="Search" OnClientClick="return openFilter();" />
         <asp:Label ID="lblRecordNum" runat="server" />
         <asp:LinkButton ID="btnFirst" runat="server" Text="|&lt;" CommandArgument="first" OnCommand="PageChange" /><asp:Label ID="lblFirst" runat="server" Text="|&lt;" />
         <asp:LinkButton ID="btnPre" runat="server" Text="&lt;" CommandArgument="pre" OnCommand="PageChange" /><asp:Label ID="lblPre" runat="server" Text="&lt;" />
