@@ -66,6 +66,36 @@ Public Class QueryExportTests
     End Sub
 
     <Fact>
+    Public Sub RcFrame_FromTheMenu_ShowsTheRecords_AndNewOpensAForm()
+        Assert.Contains("rcFrame.aspx?repref=EXP&amp;flag=TRWC", m_b.Get("main/left_begin.aspx", m_app.BaseUrl & "main/frameset.aspx"))
+        m_b.Get("Appfunc/rcFrame.aspx?repref=EXP&flag=TRWC")
+        Dim head = m_b.Get("Appfunc/rcHead.aspx")
+        ' The header runs clkMenu(4) at load: the records; 新建 runs clkMenu(1): a new form.
+        Assert.Contains("clkMenu(4)</script>", head)
+        Assert.Contains("value=""新建"" onclick=""clkMenu(1)""", head)
+        Assert.Contains("(n == 1 ? 'main.aspx?repref=' + rep + '&aepUrl=rcFrame.aspx&isReadOnly=0' : 'dataQuery.aspx?repref=' + rep)", head)
+        m_b.Get("Appfunc/rcFrame.aspx?repref=EXP&flag=TR")
+        Assert.DoesNotContain("btnAdd", m_b.Get("Appfunc/rcHead.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub Query_RowsLinkEditToTheForm_AskBeforeDeleteWithdrawRedo_AndOfferTheHiddenCommands()
+        Dim ids = CaseInProcess(m_rt & "-asks")
+        Dim page = Query(m_rt)
+        Dim first = RowOf(page, m_rt & "-part01")
+        Dim rc = m_app.Store("SELECT min(rcId) FROM es_case WHERE rtId = @p0", m_rt)
+        Assert.Matches("href=""main\.aspx\?repref=" & m_rt & "&amp;rcId=" & rc & "&amp;flag=TR&amp;aepUrl=rcFrame\.aspx&amp;isReadOnly=0"" target=""_blank""[^>]*>修改<", first)
+        Assert.Matches("onclick=""javascript:return confirm\(&quot;[^&]+&quot;\)""[^>]*>删除<", first)
+        ' The lock cell is hidden for the page's script, which offers the chosen row's in the bar (rowCmds).
+        Assert.Matches("<td menuId=""lock""[^>]*display:none;""><a id=""lock-0""", first)
+        Assert.Contains("<span id=""rowCmds""></span>", page)
+        Assert.Matches("<tr class=""sel""", page)
+        Dim sent = RowOf(Click(page, PostBackOf & "[^>]*>下一页<"), m_rt & "-asks")
+        Assert.Matches("return confirm\(&quot;[^&]+&quot;\)""[^>]*>重做<", sent)
+        Assert.Matches("return confirm\(&quot;[^&]+&quot;\)""[^>]*>撤回<", sent)
+    End Sub
+
+    <Fact>
     Public Sub Query_HidesTheFieldsTheUserMayNotSee()
         m_app.Store("INSERT INTO es_tmpacl (rtId, userId, r, fldsHidden) VALUES (@p0, 1, 1, 'Qty')", m_rt)
         Dim page = Query(m_rt)
@@ -197,6 +227,46 @@ Public Class QueryExportTests
         Assert.True(again.IndexOf("<td>v</td>") < again.IndexOf("<td>k</td>"))
     End Sub
 
+    ''' <summary>Builds a filter of the Kinds list on dataFilter.aspx (fields opDll1 k, opDll2 v and their values) and
+    ''' applies it with popupList's Search, as the popup's script does when the filter window closes.</summary>
+    Private Function SearchKinds(conds As Dictionary(Of String, String)) As String
+        Dim url = "Appfunc/popupList.aspx?k=" & Browser.BookKey(m_b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0")) & "&name=Kinds&id=6&t=1&r=4&c=2&f=f6_3"
+        Dim list = m_b.Get(url)
+        Assert.Contains("onclick=""return openFilter();", list)
+        conds("__EVENTTARGET") = "btnOk"
+        conds("__EVENTARGUMENT") = ""
+        m_b.PostBack("Appfunc/dataFilter.aspx?tbName=Kinds", conds)
+        Dim f = Browser.HiddenFields(list)
+        f("btnSearch") = "Search"
+        Return m_b.Post(url, f)
+    End Function
+
+    <Fact>
+    Public Sub PopupList_Search_OpensTheFilter_AndContainsFindsTheTextAnywhere()
+        Dim found = SearchKinds(New Dictionary(Of String, String) From {{"opDll2", "like"}, {"ctl02", "ot"}})
+        Assert.Contains(">Hotel<", found)
+        Assert.DoesNotContain(">Travel<", found)
+    End Sub
+
+    <Fact>
+    Public Sub PopupList_Search_TakesBetween_AndNotEmpty()
+        Dim found = SearchKinds(New Dictionary(Of String, String) From {{"opDll1", "is not null"}, {"opDll2", "between"}, {"ctl02", "H"}, {"ctl03", "Mz"}})
+        Assert.Matches("(?s)>Meals<.*>Hotel<", found)
+        Assert.DoesNotContain(">Travel<", found)
+    End Sub
+
+    <Fact>
+    Public Sub ExportDialogs_SendTheXhIdThatTheirAnswerReads()
+        Assert.Contains("setRequestHeader(""xh-id""", m_b.Get("Appfunc/Export.aspx?t=EXP"))
+        Assert.Contains("setRequestHeader(""xh-id""", m_b.Get("Appfunc/exportView.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub View_IsInTheMenu_AndItsExportOpensTheExportDialog()
+        Assert.Contains("view.aspx?repref=1&amp;name=Expense+items", m_b.Get("main/left_begin.aspx", m_app.BaseUrl & "main/frameset.aspx"))
+        Assert.Contains("window.open('exportView.aspx'", m_b.Get("Appfunc/view.aspx?repref=1"))
+    End Sub
+
     ''' <summary>The texts of the workbook at url (its shared strings), fetched as a browser downloads it.</summary>
     Private Shared Function WorkbookTexts(url As String) As String
         Dim bytes = New Net.Http.HttpClient().GetByteArrayAsync(url).Result
@@ -238,7 +308,7 @@ Public Class QueryExportTests
         Assert.EndsWith(".txt", file)
         Dim lines = New Net.Http.HttpClient().GetStringAsync(file).Result.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
         Assert.Equal(21, lines.Length)
-        Assert.StartsWith("Part" & vbTab & "Qty", lines(0))
+        Assert.Equal("Part" & vbTab & "Qty", lines(0))
         Assert.StartsWith(m_rt & "-part25" & vbTab, lines(1))
     End Sub
 
