@@ -200,7 +200,7 @@ Public Class FormsTests
         Dim url = "Appfunc/view.aspx?repref=" & CStr(m_app.Store("SELECT id FROM es_view WHERE rtId = @p0", rt))
         Dim page = b.Get(url)
         Assert.Contains(">Amount<", page)
-        Assert.Contains("getExportViewUrl", page)
+        Assert.Contains("window.open('exportView.aspx'", page)
         Assert.Contains("共 <span id=""lblRecordNum"">2</span>", page)
         Assert.True(page.IndexOf(">Taxi<") < page.IndexOf(">Hotel<"))
         Dim sortLink = Regex.Match(page, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"" style=""[^""]*"">Item<").Groups(1).Value
