@@ -17,6 +17,8 @@ Public Class Appfunc_main
     Public a_sRptName As String = ""
     Private m_book As WebBook
     Private m_tables As ESxlTables
+    ''' <summary>The template as the session keeps it (WebBook.TpXml).</summary>
+    Private m_tp As XmlElement
 
     Private Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If Session("conn") Is Nothing Then
@@ -49,7 +51,8 @@ Public Class Appfunc_main
         End If
         Dim bd As BookData = books(ViewState("k"))
         If IsPostBack Then m_tables.GetAll(bd.thisBook.RtId, thisConn.localDBKey, True)
-        a_sRptName = New BaseBook(thisConn, bd).moTpRoot.GetAttribute("name")
+        m_tp = New BaseBook(thisConn, bd).moTpRoot
+        a_sRptName = m_tp.GetAttribute("name")
         ViewState("book") = bd.thisBook
     End Sub
 
@@ -85,6 +88,7 @@ Public Class Appfunc_main
                     Next
                 End If
                 sb.Append("</table>")
+                If t.style <> CESEnum_TabStyle.ESTS_1 AndAlso Not book.IsReadOnly Then sb.Append("<a class=""lnk"" href=""#"" onclick=""return esAddRows(this)"">加行</a>")
             Next
             sb.Append(EsMsChart.ChartImgs(Session, ViewState("k"), sh))
             sb.Append("</fieldset>")
@@ -95,7 +99,8 @@ Public Class Appfunc_main
 
     ''' <summary>
     ''' The input of field f: a list field picks among its standard list's items, a tree field opens popupTree.aspx
-    ''' beside its text box.
+    ''' beside its text box, a dynamic field the picker of the standard that its rule names for the row (esDyn).
+
     ''' </summary>
     Private Function Input(ByVal f As ESxlField, ByVal name As String, ByVal v As String, ByVal dis As String) As String
         Dim box As String = String.Format("<input type=""text"" name=""{0}"" value=""{1}""{2} />", name, HttpUtility.HtmlAttributeEncode(v), dis)
@@ -112,6 +117,8 @@ Public Class Appfunc_main
         ElseIf f.stdType = CESEnum_StdType.CES_Tree AndAlso dis = "" Then
             Dim url As String = String.Format("popupTree.aspx?k={0}&treeName={1}&id={2}&r={3}&c={4}&f={5}&value=", ViewState("k"), HttpUtility.UrlEncode(f.stdName), f.Id, f.r, f.c, name)
             Return box & String.Format("<input type=""button"" value=""..."" onclick=""window.open('{0}' + encodeURIComponent(this.previousSibling.value), 'popupTree', 'width=320,height=420')"" />", HttpUtility.JavaScriptStringEncode(url))
+        ElseIf f.opCondSpec <> "" AndAlso dis = "" Then
+            Return box & String.Format("<input type=""button"" value=""..."" onclick=""esDyn(this, {0})"" />", f.Id)
         End If
         Return box & LinkHtml(f)
     End Function
@@ -147,21 +154,23 @@ Public Class Appfunc_main
     End Function
 
 #Region "Links, attachments, printing and charts (issue 7): what the form's script links.js works with"
-    ''' <summary>Beside a link field's box, a link that follows it (openLink.aspx, in a new window).</summary>
+    ''' <summary>Beside a link field's box, a link that follows it (openLink.aspx, in a new window, the form's cells POSTed).</summary>
     Private Function LinkHtml(ByVal f As ESxlField) As String
         Return If(f.linkType = 0, "", String.Format("<a class=""lnk"" href=""#"" onclick=""return esLink(this, {0})"">链接</a>", f.Id))
     End Function
 
     ''' <summary>
     ''' The form's attachments (with delete links on a form that can be edited), the upload frame FileUploadStatus.aspx
-    ''' with the field that the file goes on, and the print button; data-cells maps each field to its cell [sheet, r, c].
+    ''' with the field that the file goes on, and the print button; data-cells maps each field to its cell [sheet, r, c] and
+    ''' what a change to it asks requestCal.aspx for (auto: 1 its formulas, 3 also its fill rules, those of ts/t/f/@rules).
     ''' </summary>
     Private Function ToolsHtml(ByVal book As BookProp) As String
         Dim cells As New List(Of String), fields As New Text.StringBuilder, sheets As New List(Of Integer)(m_book.SheetNos())
         For i As Integer = 1 To m_tables.Count
             Dim t As ESxlTable = m_tables.Item(i)
             For Each f As ESxlField In t.Fields
-                cells.Add(String.Format("""{0}"":[{1},{2},{3}]", f.Id, sheets.IndexOf(t.Sheet), f.r, f.c))
+                cells.Add(String.Format("""{0}"":[{1},{2},{3},{4}]", f.Id, sheets.IndexOf(t.Sheet), f.r, f.c, If(m_tp.SelectSingleNode("ts/t/f[@i='" & f.Id & "' and @rules]") Is Nothing, 1, 3)))
+
                 If t.style = CESEnum_TabStyle.ESTS_1 Then fields.AppendFormat("<option value=""{0}|{1}-{2}-{3}"">{4}</option>", f.Id, sheets.IndexOf(t.Sheet), f.r, f.c, HttpUtility.HtmlEncode(f.Name))
             Next
         Next

@@ -18,7 +18,13 @@ Public Class ExcelView
         tmp = CType(stdType, editStyle)
 
         Select Case stdType
+            ' The engine's standard lists and trees (es_std.stdType 1, 2), as a dynamic field's rule names them.
+            Case CESEnum_StdType.CES_List
+                tmp = editStyle.dropdown
+            Case CESEnum_StdType.CES_Tree
+                tmp = editStyle.tree
             Case 3
+
                 tmp = editStyle.dropdown
             Case 4
                 tmp = editStyle.tree

@@ -121,7 +121,7 @@ Public Class RequestUrl_expendForm
             Me.mbHasError = True
             Me.miErrNum = 239
             Me.msErrMsg = ex.Message
-
+            Call Me.makeResult()
             Return
         End Try
 

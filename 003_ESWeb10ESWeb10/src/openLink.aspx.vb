@@ -54,8 +54,8 @@ Partial Public Class openLink
                 Me.thisBookData = mhBookDatas(thisBookKey)
                 thisBook = thisBookData.thisBook
                 Me.moBaseBook = New BaseBook(thisConn, mhBookDatas(thisBookKey), False, Nothing, False)
-                If Request.QueryString("v") IsNot Nothing Then
-                    clnV = Request.QueryString("v")
+                If Request("v") IsNot Nothing Then
+                    clnV = Request("v")
                     If clnV.Length > 0 Then
                         Try
                             clnV = Server.UrlDecode(clnV)

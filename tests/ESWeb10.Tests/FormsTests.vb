@@ -42,6 +42,12 @@ Public Class FormsTests
         Assert.Contains("name=""f7_3""", form)
         Assert.Contains("<option>Sales</option>", form)
         Assert.Contains("popupTree.aspx?k=", form)
+        ' What its script (links.js) calls: requestCal with auto 3 for Department (a fill rule reads it), verify before Save,
+        ' expendForm from the items' add-rows link, the dynamic field Detail's picker.
+        Assert.Contains("&quot;2&quot;:[0,3,2,3],&quot;3&quot;:[0,4,2,3],&quot;4&quot;:[0,5,2,1]", form)
+        Assert.Contains("onclick=""return esVerify(this);", form)
+        Assert.Contains("</table><a class=""lnk"" href=""#"" onclick=""return esAddRows(this)"">", form)
+        Assert.Contains("name=""f8_1"" value="""" /><input type=""button"" value=""..."" onclick=""esDyn(this, 8)"" />", form)
 
         Dim title = NewTitle()
         Dim answer = Save(b, url, New Dictionary(Of String, String) From {
@@ -229,8 +235,11 @@ Public Class FormsTests
         Dim travel = DynamicStd(b, k, 3, "Travel")
         Assert.Contains("""isOk"":true", travel)
         Assert.Contains("""sn"":""Regions,8""", travel)
+        Assert.Contains("""s"":2", travel)
         Assert.Equal("7", b.LastHeaders.GetValues("xh-id").First())
-        Assert.Contains("""sn"":""Depts,8""", DynamicStd(b, k, 2, "Meals"))
+        Dim meals = DynamicStd(b, k, 2, "Meals")
+        Assert.Contains("""sn"":""Depts,8""", meals)
+        Assert.Contains("""s"":1", meals)
         Assert.Contains("""sn"":"",8""", DynamicStd(b, k, 2, "Hotel"))
     End Sub
 
@@ -265,7 +274,12 @@ Public Class FormsTests
         Assert.Equal("7", b.LastHeaders.GetValues("xh-id").First())
         Assert.Equal(5, rows(6))
         Assert.Contains("v='Parking' fid='5'", b.Get("RequestUrl/ESTable_getRowsV1.aspx?k=" & k & "&sheetNo=1&begin=6&n=1"))
+        ' A cell in no table: the failure is answered.
+        Dim bad = b.Post("RequestUrl/expendForm.aspx?k=" & k, New Dictionary(Of String, String) From {{"cs", "1"}, {"cr", "40"}, {"cc", "1"}, {"num", "1"}, {"data", ""}}, xhId:="8")
+        Assert.Contains("isOk\"":false", bad)
+        Assert.Contains("errNum\"":239", bad)
     End Sub
+
 
     <Fact>
     Public Sub RequestCal_TotalsTheAmounts_IntoTheFormulaCell()

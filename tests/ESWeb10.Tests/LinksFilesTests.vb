@@ -81,7 +81,18 @@ Public Class LinksFilesTests
     End Sub
 
     <Fact>
+    Public Sub Link_WithTheFormsCellsPosted_AsLongAsTheyAre()
+        Dim t = Title(), rcId = NewCase(t), k = ""
+        Dim b = OpenForm(k)
+        ' As the form's script sends them (encoded once more, as the page decodes v): a title longer than a query string may be.
+        Dim cells = "[{""t"":0,""r"":2,""c"":2,""v"":""" & New String("x"c, 3000) & """},{""t"":0,""r"":3,""c"":2,""v"":""" & t & """}]"
+        Dim page = b.Post("RequestUrl/openLink.aspx?k=" & k & "&fld=102&r=3&c=2", New Dictionary(Of String, String) From {{"v", Web.HttpUtility.UrlEncode(cells)}})
+        Assert.Contains("value=""" & t & """ disabled=""disabled""", page)
+    End Sub
+
+    <Fact>
     Public Sub Link_ToTheTemplateNamedInTheCell()
+
         Dim t = Title(), rcId = NewCase(t), k = ""
         Dim b = OpenForm(k)
         Dim url = "RequestUrl/openLink.aspx?k=" & k & "&fld=108&r=7&c=2&v="
@@ -188,7 +199,7 @@ Public Class LinksFilesTests
         OpenForm(k, form)
         Assert.Contains("name=""f102"" value="""" /><a class=""lnk"" href=""#"" onclick=""return esLink(this, 102)"">", form)
         Assert.DoesNotContain("esLink(this, 101)", form)
-        Assert.Contains("data-cells=""{&quot;101&quot;:[0,2,2]", form)
+        Assert.Contains("data-cells=""{&quot;101&quot;:[0,2,2,1]", form)
         Assert.Contains("<option value=""101|0-2-2"">Title</option>", form)
         Assert.Contains("src=""../RequestUrl/FileUploadStatus.aspx?k=" & k & """ onload=""esUpFrame(this)""", form)
         Assert.Contains("onclick=""esPrint()""", form)

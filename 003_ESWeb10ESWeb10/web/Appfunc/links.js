@@ -1,18 +1,37 @@
-// The form's links, attachments, printing and charts (issue 7): what main.aspx's esTools and its link fields call.
+// The form's script: what main.aspx's boxes, esTools, link fields, add-rows links and Save call (issues 7 and 18).
 var es7 = {
   tools: function () { return document.getElementById('esTools'); },
   k: function () { return es7.tools().getAttribute('data-k'); },
   n: 0,
   sheet: null,
-  // The form's cells as [{t,r,c,v}], read from its inputs f<field> and f<field>_<row> (data-cells: field → [t, r, c]).
+  map: function () { return JSON.parse(es7.tools().getAttribute('data-cells')); },
+  // The cell {t, r, c, f, q} of the box named f<field> or f<field>_<row> (data-cells: field → f = [t, r, c, auto]; q: t, r, c as parameters).
+  cell: function (name, map) {
+    var m = /^f(\d+)(?:_(\d+))?$/.exec(name || ''), f = m && (map || es7.map())[m[1]], r = f && f[1] + (m[2] ? m[2] - 1 : 0);
+    return f && { t: f[0], r: r, c: f[2], f: f, q: 't=' + f[0] + '&r=' + r + '&c=' + f[2] };
+  },
+  // The form's cells as [{t,r,c,v,txt}], read from its boxes.
   cells: function () {
-    var map = JSON.parse(es7.tools().getAttribute('data-cells')), els = document.forms[0].elements, out = [];
+    var map = es7.map(), els = document.forms[0].elements, out = [];
     for (var i = 0; i < els.length; i++) {
-      var m = /^f(\d+)(?:_(\d+))?$/.exec(els[i].name || ''), f = m && map[m[1]];
-      if (f) out.push({ t: f[0], r: f[1] + (m[2] ? m[2] - 1 : 0), c: f[2], v: els[i].value });
+      var x = es7.cell(els[i].name, map);
+      if (x) out.push({ t: x.t, r: x.r, c: x.c, v: els[i].value, txt: els[i].value });
     }
     return out;
   },
+  // The box of cell x ({t, r, c}), if the form has one.
+  box: function (x) {
+    var map = es7.map(), els = document.forms[0].elements;
+    for (var id in map) {
+      var f = map[id], b = f[0] == x.t && f[2] == x.c && x.r >= f[1] && (els[x.r == f[1] ? 'f' + id : ''] || els['f' + id + '_' + (x.r - f[1] + 1)]);
+      if (b) return b;
+    }
+  },
+  // POSTs body and the form's cells (data) to the page ../RequestUrl/<page>.aspx of the book.
+  call: function (page, body, done) {
+    es7.post('../RequestUrl/' + page + '.aspx?k=' + es7.k(), body + '&data=' + esEnc(JSON.stringify(es7.cells())), done);
+  },
+  say: function (msg) { alert(String(msg).replace(/<br\s*\/?>/g, '\n').replace(/&nbsp;/g, ' ')); },
   // POSTs body (urlencoded) to url with an xh-id header and hands done the JSON-like answer.
   post: function (url, body, done) {
     var x = new XMLHttpRequest();
@@ -22,20 +41,59 @@ var es7 = {
     // getChart and delFile answer their JSON escaped as the inside of a string literal ({\"isOk\":true}).
     x.onload = function () {
       var t = x.responseText, o;
-      try { o = new Function('return ' + (/^\{\\"/.test(t) ? JSON.parse('"' + t + '"') : t))(); } catch (e) { o = { isOk: false, errMsg: t }; }
-      done(o);
+      try { o = new Function('return ' + (/^\{\\"/.test(t) ? JSON.parse('"' + t + '"') : t))(); } catch (e) { }
+      done(o || { isOk: false, errMsg: t });
     };
     x.send(body);
   }
 };
 function esEnc(v) { return encodeURIComponent(v); }
 
-// A link field: openLink.aspx in a new window, with the link's cell and the form's cells (the page decodes v once more).
+// A link field: openLink.aspx in a new window, with the link's cell, and the form's cells POSTed as v (the page decodes v once more).
 function esLink(a, fid) {
-  var f = JSON.parse(es7.tools().getAttribute('data-cells'))[fid], m = /_(\d+)$/.exec(a.previousSibling.name || '');
-  var r = f[1] + (m ? m[1] - 1 : 0);
-  window.open('../RequestUrl/openLink.aspx?k=' + es7.k() + '&fld=' + fid + '&r=' + r + '&c=' + f[2] + '&v=' + esEnc(esEnc(JSON.stringify(es7.cells()))), '_blank');
+  var x = es7.cell(a.previousSibling.name), f = document.createElement('form'), v = document.createElement('input');
+  f.method = 'post'; f.target = '_blank'; f.action = '../RequestUrl/openLink.aspx?k=' + es7.k() + '&fld=' + fid + '&r=' + x.r + '&c=' + x.c;
+  v.type = 'hidden'; v.name = 'v'; v.value = esEnc(JSON.stringify(es7.cells()));
+  f.appendChild(v); document.body.appendChild(f); f.submit(); document.body.removeChild(f);
   return false;
+}
+
+// A changed box: requestCal.aspx works out the formulas (auto 1) and fill rules (2, where the field has any) over its cell;
+// the cells it answers go back into their boxes.
+document.addEventListener('change', function (e) {
+  var x = es7.cell(e.target.name);
+  if (x) es7.call('requestCal', x.q + '&auto=' + x.f[3], function (o) {
+    if (!o.isOk) return es7.say(o.errMsg);
+    for (var i = 0, b; i < (o.res || []).length; i++) if ((b = es7.box(o.res[i]))) b.value = o.res[i].v;
+  });
+});
+// Save: verify.aspx checks the cells first; what it reports is shown and the form is not sent.
+function esVerify(btn) {
+  if (es7.verified) return true;
+  es7.call('verify', '', function (o) { if (!o.isOk) return es7.say(o.errMsg); es7.verified = true; btn.click(); });
+  return false;
+}
+// A repeating table's add-rows link: expendForm.aspx adds a row to the book below the table's last, and the table a row of empty boxes.
+function esAddRows(a) {
+  var tab = a.previousElementSibling, last = tab.rows[tab.rows.length - 1], x = es7.cell(last.querySelector('[name]').name);
+  es7.call('expendForm', 'cs=' + x.t + '&cr=' + x.r + '&cc=' + x.c + '&num=1&fillnum=1&flds=', function (o) {
+    if (!o.isOk) return es7.say(o.errMsg);
+    var row = last.cloneNode(true), n = tab.rows.length, els = row.querySelectorAll('[name]');
+    row.cells[0].textContent = n;
+    for (var i = 0; i < els.length; i++) { els[i].name = els[i].name.replace(/_\d+$/, '_' + n); els[i].value = ''; }
+    last.parentNode.appendChild(row);
+  });
+  return false;
+}
+// A dynamic field's picker: ESTable_getStd_forDynamicV1.aspx answers the standard that its rule names for the row (sn: name,
+// field; s: 2 a tree), whose picker then opens; none: the value is typed.
+function esDyn(btn, fid) {
+  var box = btn.previousSibling, x = es7.cell(box.name);
+  es7.call('ESTable_getStd_forDynamicV1', 'fid=' + fid + '&' + x.q, function (o) {
+    var sn = o.isOk ? o.sn.split(',')[0] : '', p = '&k=' + es7.k() + '&id=' + fid + '&' + x.q + '&f=' + box.name + '&value=' + esEnc(box.value);
+    if (!o.isOk) es7.say(o.errMsg);
+    else if (sn) window.open(o.s == 2 ? 'popupTree.aspx?treeName=' + esEnc(sn) + p : 'popupList.aspx?name=' + esEnc(sn) + p, 'popup', 'width=420,height=420');
+  });
 }
 
 // The upload frame: its form takes the chosen operation and the chosen field's cell when it is sent.
@@ -92,7 +150,7 @@ document.addEventListener('focusin', function (e) { var s = e.target.closest && 
 function esChart(sel) {
   var img = sel.previousElementSibling.previousElementSibling, p = img.getAttribute('src').split('?')[0];
   if (!sel.value) return;
-  es7.post('../RequestUrl/getChart.aspx?k=' + es7.k(), 'p=' + esEnc(p) + '&t=' + esEnc(sel.value) + '&data=' + esEnc(JSON.stringify(es7.cells())), function (o) {
+  es7.call('getChart', 'p=' + esEnc(p) + '&t=' + esEnc(sel.value), function (o) {
     if (o.isOk) img.src = o.src + '?' + new Date().getTime(); else alert(o.errMsg);
   });
 }

@@ -19,7 +19,7 @@
 <form id="form1" runat="server">
   <h3><%= HttpUtility.HtmlEncode(a_sRptName) %></h3>
   <asp:Literal ID="litForm" runat="server" />
-  <asp:Button ID="btnSave" runat="server" Text="保存" />
+  <asp:Button ID="btnSave" runat="server" Text="保存" OnClientClick="return esVerify(this)" />
   <%= litSave %>
 </form>
 </body></html>
