@@ -99,8 +99,8 @@ Public Class Appfunc_main
 
     ''' <summary>
     ''' The input of field f: a list field picks among its standard list's items, a tree field opens popupTree.aspx
-    ''' beside its text box, a dynamic field the picker of the standard that its rule names for the row (esDyn).
-
+    ''' beside its text box, a dynamic field the picker of the standard that its rule names for the row (esDyn), a
+    ''' fingerprint field the match of a press (esFp).
     ''' </summary>
     Private Function Input(ByVal f As ESxlField, ByVal name As String, ByVal v As String, ByVal dis As String) As String
         Dim box As String = String.Format("<input type=""text"" name=""{0}"" value=""{1}""{2} />", name, HttpUtility.HtmlAttributeEncode(v), dis)
@@ -119,6 +119,8 @@ Public Class Appfunc_main
             Return box & String.Format("<input type=""button"" value=""..."" onclick=""window.open('{0}' + encodeURIComponent(this.previousSibling.value), 'popupTree', 'width=320,height=420')"" />", HttpUtility.JavaScriptStringEncode(url))
         ElseIf f.opCondSpec <> "" AndAlso dis = "" Then
             Return box & String.Format("<input type=""button"" value=""..."" onclick=""esDyn(this, {0})"" />", f.Id)
+        ElseIf f.FpSign AndAlso dis = "" Then
+            Return box & "<input type=""button"" value=""指纹"" onclick=""esFp(this)"" />"
         End If
         Return box & LinkHtml(f)
     End Function
@@ -170,7 +172,6 @@ Public Class Appfunc_main
             Dim t As ESxlTable = m_tables.Item(i)
             For Each f As ESxlField In t.Fields
                 cells.Add(String.Format("""{0}"":[{1},{2},{3},{4}]", f.Id, sheets.IndexOf(t.Sheet), f.r, f.c, If(m_tp.SelectSingleNode("ts/t/f[@i='" & f.Id & "' and @rules]") Is Nothing, 1, 3)))
-
                 If t.style = CESEnum_TabStyle.ESTS_1 Then fields.AppendFormat("<option value=""{0}|{1}-{2}-{3}"">{4}</option>", f.Id, sheets.IndexOf(t.Sheet), f.r, f.c, HttpUtility.HtmlEncode(f.Name))
             Next
         Next

@@ -24,7 +24,6 @@ Public Class ExcelView
             Case CESEnum_StdType.CES_Tree
                 tmp = editStyle.tree
             Case 3
-
                 tmp = editStyle.dropdown
             Case 4
                 tmp = editStyle.tree

@@ -79,7 +79,7 @@ Namespace ESCore
                 For Each f As DataRow In Store.Query("select f.*, ifnull(s.stdType, 0) as std, ifnull(d.opCond, '') as opCond from es_rtfld f left join es_std s on s.name=f.stdName left join es_rtdyn d on d.rtId=f.rtId and d.fldId=f.id where f.rtId=@p0 and f.tabId=@p1 order by f.r, f.c", rtId, t.Id).Rows
                     Dim x As New ESxlField With {.Id = CLng(f("id")), .TabId = t.Id, .Name = f("name"), .BaseType = CInt(f("baseType")),
                                  .r = CInt(f("r")), .c = CInt(f("c")), .stdName = f("stdName"), .stdType = CInt(f("std")), .NotNull = CLng(f("required")) <> 0,
-                                 .ScopeOfFpMatch = CInt(f("fpScope")), .RtfIdForFpMatch = CInt(f("fpFld")), .opCondSpec = f("opCond")}
+                                 .ScopeOfFpMatch = CInt(f("fpScope")), .RtfIdForFpMatch = CInt(f("fpFld")), .FpSign = CLng(f("fpSign")) <> 0, .opCondSpec = f("opCond")}
                     x.ReadLink(f, t.Sheet) : x.Formula = f("formula")
                     t.Fields.Add(x)
                 Next

@@ -19,6 +19,8 @@ Namespace ESCore
         Public ScopeOfFpMatch As CESEnum_ScopeOfFpMatch
         ''' <summary>For FpMatchSpecValue: the id of the field whose cell names the user.</summary>
         Public RtfIdForFpMatch As Integer
+        ''' <summary>The field asks for a fingerprint (es_rtfld.fpSign).</summary>
+        Public FpSign As Boolean
     End Class
 
     Partial Public Class ESM

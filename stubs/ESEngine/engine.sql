@@ -183,10 +183,11 @@ CREATE TABLE es_casepic (rcId TEXT NOT NULL, no TEXT, state INTEGER, name TEXT, 
 -- the first column: the categories, each further column a series), drawn as chartType (Excel's chart type numbers).
 CREATE TABLE es_rtchart (rtId TEXT NOT NULL, id INTEGER NOT NULL, sheet INTEGER NOT NULL, name TEXT NOT NULL DEFAULT '',
   chartType INTEGER NOT NULL DEFAULT 51, r1 INTEGER NOT NULL, c1 INTEGER NOT NULL, r2 INTEGER NOT NULL, c2 INTEGER NOT NULL, PRIMARY KEY (rtId, id));
--- A field that asks for a fingerprint: whose (fpScope, as ESCore.CESEnum_ScopeOfFpMatch: 0 the work item's user, 1 all
--- users, 2 the user that field fpFld's cell names).
+-- A field that asks for a fingerprint (fpSign 1: the form offers 指纹 beside its box): whose (fpScope, as
+-- ESCore.CESEnum_ScopeOfFpMatch: 0 the work item's user, 1 all users, 2 the user that field fpFld's cell names).
 ALTER TABLE es_rtfld ADD COLUMN fpScope INTEGER NOT NULL DEFAULT 0;
 ALTER TABLE es_rtfld ADD COLUMN fpFld INTEGER NOT NULL DEFAULT 0;
+ALTER TABLE es_rtfld ADD COLUMN fpSign INTEGER NOT NULL DEFAULT 0;
 -- Saved query views (Appfunc/view.aspx): the rows of one table of a template across its saved cases, seen by userId
 -- (0: everybody); bExport: the view offers an export.
 CREATE TABLE es_view (id INTEGER PRIMARY KEY, name TEXT NOT NULL, rtId TEXT NOT NULL, tabId INTEGER NOT NULL,

@@ -78,19 +78,20 @@ Public Class FingerprintTests
 INSERT OR REPLACE INTO es_rt (id, name, menuPath) VALUES ('FPT', 'Signed form', 'Test');
 INSERT OR REPLACE INTO es_rtsheet (rtId, no, name) VALUES ('FPT', 1, 'Form');
 INSERT OR REPLACE INTO es_rttab (rtId, id, name, sheet, style) VALUES ('FPT', 1, 'Form', 1, 1);
-INSERT OR REPLACE INTO es_rtfld (rtId, id, tabId, name, baseType, r, c, stdName, fpScope, fpFld) VALUES
-  ('FPT', 1, 1, 'Signer', 2, 2, 2, '', 0, 0), ('FPT', 2, 1, 'Region', 4, 3, 2, 'Regions', 0, 0),
-  ('FPT', 3, 1, 'Owner', 2, 4, 2, '', 0, 0), ('FPT', 4, 1, 'Anyone', 2, 5, 2, '', 1, 0), ('FPT', 5, 1, 'Named', 2, 6, 2, '', 2, 1);"
+INSERT OR REPLACE INTO es_rtfld (rtId, id, tabId, name, baseType, r, c, stdName, fpScope, fpFld, fpSign) VALUES
+  ('FPT', 1, 1, 'Signer', 2, 2, 2, '', 0, 0, 0), ('FPT', 2, 1, 'Region', 4, 3, 2, 'Regions', 0, 0, 0),
+  ('FPT', 3, 1, 'Owner', 2, 4, 2, '', 0, 0, 1), ('FPT', 4, 1, 'Anyone', 2, 5, 2, '', 1, 0, 1), ('FPT', 5, 1, 'Named', 2, 6, 2, '', 2, 1, 1);"
 
-    ''' <summary>Signs in as login and opens the signed form, as a work item on its to-do list or new; gives the form's key.</summary>
-    Private Function OpenForm(b As Browser, login As String, workItem As Boolean) As String
+    ''' <summary>Signs in as login and opens the signed form, as a work item on its to-do list or new; gives the form's key (form: the page).</summary>
+    Private Function OpenForm(b As Browser, login As String, workItem As Boolean, Optional ByRef form As String = Nothing) As String
         m_app.Store(File.ReadAllText(Path.Combine(m_app.Root, "templates", "expense.sql")) & SignedForm)
         Dim url = "Appfunc/main.aspx?repref=FPT&isReadOnly=0"
         If workItem Then url &= "&wiId=" & CStr(m_app.Store("INSERT INTO es_case (rtId, userId, creTime, updTime) SELECT 'FPT', id, '', '' FROM es_user WHERE login = @p0;
             INSERT INTO es_wi (rtId, wftId, wftName, userId, state, rcId) SELECT 'FPT', 1, 'Sign', id, 1, last_insert_rowid() FROM es_user WHERE login = @p0;
             SELECT last_insert_rowid();", login))
         b.SignIn(login, "p1")
-        Return Browser.BookKey(b.Get(url))
+        form = b.Get(url)
+        Return Browser.BookKey(form)
     End Function
 
     ''' <summary>What getDataForFpMatch answers for the field at row r, column 2 of the form's sheet, after the cells in data.</summary>
@@ -128,6 +129,15 @@ INSERT OR REPLACE INTO es_rtfld (rtId, id, tabId, name, baseType, r, c, stdName,
         Assert.Contains(otherId, all)
 
         Assert.Equal(otherId, Part(FpData(b, k, 6, Signer(other)), "users"))
+    End Sub
+
+    ''' <summary>The form offers the match (links.js esFp) beside the fields that ask for a fingerprint only.</summary>
+    <Fact>
+    Public Sub FingerprintField_OffersTheMatchBesideItsBox()
+        Dim form = ""
+        OpenForm(New Browser(m_app), UserWithFinger("fp-" & Guid.NewGuid().ToString("N")), False, form)
+        Assert.Contains("name=""f3"" value="""" /><input type=""button"" value=""指纹"" onclick=""esFp(this)"" />", form)
+        Assert.Equal(3, Regex.Matches(form, "esFp\(this\)").Count)
     End Sub
 
     ''' <summary>On a new form (no process step), Signer names a user who has no template.</summary>

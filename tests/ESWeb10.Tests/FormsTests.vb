@@ -280,7 +280,6 @@ Public Class FormsTests
         Assert.Contains("errNum\"":239", bad)
     End Sub
 
-
     <Fact>
     Public Sub RequestCal_TotalsTheAmounts_IntoTheFormulaCell()
         Dim b = m_app.Admin()

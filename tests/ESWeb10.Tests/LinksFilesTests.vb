@@ -92,7 +92,6 @@ Public Class LinksFilesTests
 
     <Fact>
     Public Sub Link_ToTheTemplateNamedInTheCell()
-
         Dim t = Title(), rcId = NewCase(t), k = ""
         Dim b = OpenForm(k)
         Dim url = "RequestUrl/openLink.aspx?k=" & k & "&fld=108&r=7&c=2&v="

@@ -95,6 +95,16 @@ function esDyn(btn, fid) {
     else if (sn) window.open(o.s == 2 ? 'popupTree.aspx?treeName=' + esEnc(sn) + p : 'popupList.aspx?name=' + esEnc(sn) + p, 'popup', 'width=420,height=420');
   });
 }
+// A fingerprint field: getDataForFpMatch.aspx answers the users whose fingerprint it asks for and their templates; the match
+// window (ESWeb10/matchFp.aspx) matches a press against them and hands the matched user's id to esFpMatched, into the box.
+function esFp(btn) {
+  var box = btn.previousSibling;
+  es7.call('getDataForFpMatch', es7.cell(box.name).q, function (o) {
+    if (!o.isOk) return es7.say(o.errMsg);
+    window.sFpTemplates = o.fpData.fpTmps; window.sFpUserIds = o.fpData.users; window.esFpMatched = function (id) { box.value = id; };
+    window.open('../ESWeb10/matchFp.aspx', 'matchFp', 'width=360,height=240');
+  });
+}
 
 // The upload frame: its form takes the chosen operation and the chosen field's cell when it is sent.
 function esUpFrame(fr) {
