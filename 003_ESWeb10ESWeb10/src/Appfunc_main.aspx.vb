@@ -145,6 +145,9 @@ Public Class Appfunc_main
             errDebug(Me, -2, bb.ErrDescription, True)
             Exit Sub
         End If
+        ' The book's cells again as the form shows them from here on: the filled rows and blank ones under them.
+        Dim bd As BookData = CType(Session("bookDatas"), Hashtable)(book.kk)
+        m_book.FillCells(bd) : bb.moArrV = bd.ArrV
         EsWebCore.SaveBookToSession(Me, bb)
         litSave = "<iframe name=""preSave"" id=""preSave"" src=""" & HttpUtility.HtmlAttributeEncode(PreSaveUrl(book)) & """></iframe>"
     End Sub

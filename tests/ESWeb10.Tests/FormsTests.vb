@@ -72,6 +72,17 @@ Public Class FormsTests
     End Sub
 
     <Fact>
+    Public Sub Save_TheRowsThatTheFormShowsAfterwards_AreTheBooksToo()
+        Dim b = m_app.Admin()
+        Dim form = b.PostBack("Appfunc/main.aspx?repref=EXP&isReadOnly=0", New Dictionary(Of String, String) From {{"f1", NewTitle()}, {"f5_1", "Taxi"}, {"f7_1", "0"}, {"btnSave", "保存"}})
+        Assert.Contains("name=""f7_4""", form)
+        ' The fourth row's amount, typed after Save (as when the save is refused): the Total takes it.
+        Dim res = b.Post("RequestUrl/requestCal.aspx?k=" & Browser.BookKey(form), New Dictionary(Of String, String) From {
+            {"t", "1"}, {"r", "5"}, {"c", "3"}, {"auto", "1"}, {"data", "[{""t"":1,""r"":5,""c"":3,""v"":""4""}]"}}, xhId:="3")
+        Assert.Contains("""v"":""4""", res)
+    End Sub
+
+    <Fact>
     Public Sub ExistingCase_OpensToRead_AndToEdit()
         Dim b = m_app.Admin()
         Dim title = NewTitle()
