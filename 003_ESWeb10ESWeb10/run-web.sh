@@ -40,8 +40,10 @@ http {
     root $root;
     index index.aspx;
     location ~ /(bin|App_Data)/ { deny all; }
-    # A page that the code names in another case than its file's (newCaseByXl's presave.aspx).
+    # A page that the code names in another case than its file's (newCaseByXl's presave.aspx), and the folder main as the
+    # code names it after a save (../Main/todoViews.aspx).
     rewrite ^(.*)/presave\.aspx\$ \$1/preSave.aspx;
+    rewrite ^/Main/(.*)\$ /main/\$1;
     location ~ \.(aspx|asax|axd)\$ {
       fastcgi_pass 127.0.0.1:$fcgi;
       include /etc/nginx/fastcgi_params;

@@ -14,7 +14,12 @@ Public Class DataGridEx
 
     Public Overrides Sub DataBind()
         If DataSource Is Nothing AndAlso String.IsNullOrEmpty(DataSourceID) AndAlso Items.Count > 0 Then Return
+        ' Mono's HyperLinkColumn gives a row made as the selected one no link (the first row's 流程 after a postback): the
+        ' rows are made unselected, and the selection is set again after.
+        Dim selected As Integer = SelectedIndex
+        SelectedIndex = -1
         MyBase.DataBind()
+        SelectedIndex = selected
     End Sub
 
     Protected Overrides Function SaveViewState() As Object

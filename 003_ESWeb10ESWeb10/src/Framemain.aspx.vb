@@ -35,9 +35,10 @@ Public Class main_Framemain
             End If
 
             Dim state As String
-            ' OuterLoginState is written only when a connection exists. Otherwise any earlier
+            ' OuterLoginState is written only when a connection exists and the page is entered with an op (from outside);
+            ' the frameset's own main frame (no op) leaves it, so a save there goes back to its list. Otherwise any earlier
             ' value stays.
-            If Not Session("conn") Is Nothing Then
+            If Not Session("conn") Is Nothing AndAlso sOp <> "" Then
                 state = "1"
                 Session("OuterLoginState") = state
             End If

@@ -25,6 +25,13 @@ Public Class WebBook
 
     ''' <summary>Reads the book's template and its tables, and puts its case (none: an empty form) into the local tables.</summary>
     Public Function Open(ByVal book As BookProp) As Boolean
+        ' A work item or a case opened without its template (the work lists) names its own.
+        If book.RtId = "" AndAlso (book.WiId <> "" OrElse book.RcId <> "") Then
+            Dim wi As New ESWorkItem, rc As New ESRepCase
+            wi.connect(m_thisConn.m_state) : rc.connect(m_thisConn.m_state)
+            If If(book.WiId <> "", Not wi.GetOne(book.WiId, Nothing), Not rc.GetOne(book.RcId)) Then Return Failed(wi.errNumber + rc.errNumber, wi.errDescription & rc.errDescription)
+            book.RtId = If(book.WiId <> "", wi.rtId, rc.rtId)
+        End If
         If Not m_tmp.GetOne(book.RtId) OrElse Not Tables.GetAll(book.RtId, m_thisConn.localDBKey, True) Then
             Return Failed(m_tmp.errNumber + Tables.errNumber, m_tmp.errDescription & Tables.errDescription)
         End If

@@ -25,7 +25,8 @@ INSERT OR REPLACE INTO es_stdval (stdName, k, v, fk) VALUES
   ('Depts', 'D1', 'Sales', ''), ('Depts', 'D2', 'Finance', ''),
   ('Kinds', 'K1', 'Travel', ''), ('Kinds', 'K2', 'Meals', ''), ('Kinds', 'K3', 'Hotel', ''),
   ('Regions', 'R1', 'Europe', ''), ('Regions', 'R11', 'France', 'R1'), ('Regions', 'R12', 'Spain', 'R1'), ('Regions', 'R2', 'Asia', '');
-INSERT OR REPLACE INTO es_wft (rtId, id, name, nextIds) VALUES ('EXP', 1, 'Fill', '2'), ('EXP', 2, 'Approve', '');
+-- A claim goes on to Approve, to a user of the company's own department (0: the users placed in no department, admin too).
+INSERT OR REPLACE INTO es_wft (rtId, id, name, nextIds, depts) VALUES ('EXP', 1, 'Fill', '2', ''), ('EXP', 2, 'Approve', '', '0');
 -- A saved view of the claims' items (Appfunc/view.aspx?repref=1), which everybody may see and export.
 INSERT OR REPLACE INTO es_view (id, name, rtId, tabId, userId, bExport) VALUES (1, 'Expense items', 'EXP', 2, 0, 1);
 -- A fill rule: the claim's region follows its department (Sales: Europe, Finance: Asia), when the department changes or

@@ -271,7 +271,10 @@ Namespace ESCore
                 e.SetAttribute("Roles", t("roles"))
                 e.SetAttribute("Depts", t("depts"))
                 e.SetAttribute("ExceptCom", "")
-                e.SetAttribute("AssignedUsers", "")
+                ' The task's users: those of its departments that hold one of its roles (either may be left empty, not both).
+                e.SetAttribute("AssignedUsers", Store.Scalar("select ifnull(group_concat(id), '') from (select id from es_user where (@p0<>'' or @p1<>'') and " &
+                    "(@p0='' or instr(',' || @p0 || ',', ',' || deptId || ',') > 0) and (@p1='' or id in (select userId from es_userrole where " &
+                    "instr(',' || @p1 || ',', ',' || roleId || ',') > 0)) order by id)", t("depts"), t("roles")))
             Next
             xml = d.OuterXml
             Return True

@@ -1,0 +1,27 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="ESWeb10.ESWeb10.Main_todoViews" %>
+<%@ Register TagPrefix="es" Namespace="ESWeb10.ESWeb10" Assembly="ESWeb10" %>
+<!DOCTYPE html>
+<html><head><meta charset="utf-8" /><title>待办工作</title><link rel="stylesheet" href="../css/es.css" /></head>
+<body><form id="form1" runat="server">
+  <asp:LinkButton ID="btnGotoCond" runat="server" Text="查询条件" /> <asp:LinkButton ID="btnBatchDowi" runat="server" Text="批量处理" />
+  <es:DataGridEx ID="dbGrid1" runat="server" AutoGenerateColumns="true" AllowSorting="true" OnSortCommand="dataGridSort" CellPadding="3">
+    <Columns>
+      <asp:TemplateColumn><ItemTemplate><input type="checkbox" id="chk" runat="server" /></ItemTemplate></asp:TemplateColumn>
+      <asp:ButtonColumn CommandName="Select" Text="明细" />
+      <asp:ButtonColumn CommandName="dowi" Text="处理" />
+      <asp:HyperLinkColumn Text="流程" DataNavigateUrlFormatString="../Appfunc/srcTree.aspx?wiId={0}" Target="_blank" />
+      <asp:ButtonColumn CommandName="undo" Text="撤回" />
+      <asp:ButtonColumn CommandName="open" Text="查看" />
+    </Columns>
+  </es:DataGridEx>
+  <asp:Panel ID="panelMain" runat="server" />
+  <div class="pager">共 <asp:Label ID="lblRecordNum" runat="server" /> 条
+    <asp:LinkButton ID="btnFirst" runat="server" CommandArgument="first" OnCommand="PageChange" Text="首页" /><asp:Label ID="lblFirst" runat="server" Text="首页" />
+    <asp:LinkButton ID="btnPre" runat="server" CommandArgument="pre" OnCommand="PageChange" Text="上一页" /><asp:Label ID="lblPre" runat="server" Text="上一页" />
+    <asp:LinkButton ID="btnNext" runat="server" CommandArgument="next" OnCommand="PageChange" Text="下一页" /><asp:Label ID="lblNext" runat="server" Text="下一页" />
+    <asp:LinkButton ID="btnLast" runat="server" CommandArgument="last" OnCommand="PageChange" Text="末页" /><asp:Label ID="lblLast" runat="server" Text="末页" />
+    第 <asp:Label ID="lblCurPage" runat="server" /> / <asp:Label ID="lblPageNum" runat="server" /> 页
+    <asp:TextBox ID="txtCurPage" runat="server" Columns="3" /><asp:Button ID="btnGo" runat="server" Text="转到" />
+  </div>
+  <input type="hidden" id="fresh" runat="server" />
+</form></body></html>
