@@ -282,7 +282,7 @@ Public Class ESVbPub
                     If isFstTab Then thisColIndex.canUnlock = fldId
                 Case "_lockdeletestate"
                     If isFstTab Then thisColIndex.lockDeleteState = fldId
-                Case "_rownum", "_credate", "_comdate", "_rn", "_cn"
+                Case "_rownum", "_credate", "_comdate", "_rn", "_cn", "_rtid"
                 Case "_count"
                     ' The total count is read from row 0 of this column.
                     recordNum = rs.Fields(fldId, 0)

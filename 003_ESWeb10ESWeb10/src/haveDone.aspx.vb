@@ -164,6 +164,12 @@ Partial Public Class Appfunc_haveDone
         ' then get nowrap in grid_itemDataBound.
         mbStyleWrap = (WebPubFunc.GetSettings("HeaderStyleWrap", 0) = 0)
         thisstyle = CType(Session("GridStyleStructure"), styleInfo)
+        ' The delete-process links that adjustMenu adds are made again (on the columns of the last render), so that the
+        ' one clicked gets its postback.
+        If Page.IsPostBack AndAlso ViewState("thisColIndex") IsNot Nothing Then
+            thisColIndex = ViewState("thisColIndex")
+            adjustMenu()
+        End If
 
         If (Not Page.IsPostBack) Then
             If Not mRm Is Nothing Then
@@ -433,7 +439,7 @@ Init_error:
 
                 If bCanDelProc Then
                     If bHasDeleteState Then
-                        Dim LinkButton As New LinkButton
+                        Dim LinkButton As New LinkButton With {.ID = "delProc"}
                         LinkButton.Attributes.Add("id", "delProc" & CType(item, DataGridItem).ItemIndex.ToString)
                         LinkButton.Text = mRm.GetString("S00307")
 
@@ -511,6 +517,8 @@ Init_error:
             dataTable = New DataTable
             For j = 0 To rs.FieldCount - 1
                 sField = rs.FieldName(CShort(j))
+                ' The template of a row (the open link's repref when the list is not one template's).
+                If sField.ToLower = "_rtid" Then ViewState("RepRefColIndex") = j
                 dataTable.Columns.Add(sField)
                 dataTable.Columns(dataTable.Columns.Count - 1).AllowDBNull = True
                 ' Only date columns are typed. grid_itemDataBound relies on the DateTime type to

@@ -110,8 +110,9 @@ Namespace ESCore
                                  Optional ByRef wftId As String = "", Optional ByRef wftName As String = "") As Boolean
             If Not InSession() Then Return False
             If wiId <> "" Then
-                Dim wi As DataRow = Store.Row("select wftId, wftName, rcId from es_wi where id=@p0 and rtId=@p1 and userId=@p2 and state=1", Val(wiId), rtId, UserId)
-                If wi Is Nothing Then Return Fail(24575, "The work item is not on your to-do list: " & wiId)
+                ' One of the user's work items: to do, or done (the done list opens it to read; its save is refused).
+                Dim wi As DataRow = Store.Row("select wftId, wftName, rcId from es_wi where id=@p0 and rtId=@p1 and userId=@p2 and state in (1, 2)", Val(wiId), rtId, UserId)
+                If wi Is Nothing Then Return Fail(24575, "The work item is not on your lists: " & wiId)
                 rcId = CStr(wi("rcId"))
                 wftId = CStr(wi("wftId"))
                 wftName = wi("wftName")

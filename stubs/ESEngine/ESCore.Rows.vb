@@ -17,7 +17,8 @@ Namespace ESCore
             tabs = New ESxlTables
             tabs.conn(m_state)
             If Not tabs.GetAll(rtId, "", False) Then Return Fail(tabs.errNumber - vbObjectError, tabs.errDescription)
-            If tId <> 0 AndAlso Store.Scalar("select count(*) from es_wft where rtId=@p0 and id=@p1", rtId, tId) = 0 Then
+            ' tId 0 or -1 (the group tree of all cases): no task.
+            If tId > 0 AndAlso Store.Scalar("select count(*) from es_wft where rtId=@p0 and id=@p1", rtId, tId) = 0 Then
                 Return Fail(24681, "No such task: " & tId)
             End If
             For i As Integer = 1 To tabs.Count

@@ -107,7 +107,7 @@ Namespace ESCore
         Friend Shared ReadOnly m_cols As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
             {"tName", "t.name"}, {"CreByName", "coalesce(c.name,'')"}, {"CreDate", "w.creDate"}, {"wiDesc", "w.wiDesc"},
             {"dlDate", "w.dlDate"}, {"ComDate", "w.comDate"}, {"ComByName_A", "coalesce(a.name,'')"}}
-        Friend Const SysCols As String = "w.id as _wiId, w.rcId as _rcId, w.state1 as _state1, w.isFirst as _first, w.dlDate as _dlDate, 0 as _lockState, 0 as _lockDeleteState, 1 as _del"
+        Friend Const SysCols As String = "w.id as _wiId, w.rcId as _rcId, w.rtId as _rtId, w.state1 as _state1, w.isFirst as _first, w.dlDate as _dlDate, 0 as _lockState, 0 as _lockDeleteState, 1 as _del"
 
         Public Sub connect(ByVal state As CESType_ConnState)
             conn(state)

@@ -9,4 +9,11 @@
       到 <asp:TextBox ID="txtEndDate" runat="server" /><asp:Image ID="imgEnd" runat="server" ImageUrl="../images/date.ico" /></td></tr>
   </table>
   <asp:Button ID="btnQry" runat="server" Text="查询" />
-</form></body></html>
+</form>
+<script type="text/javascript">
+  // 完成日期从 enables the date boxes (the page disables them while 全部 is chosen), 全部 disables them.
+  document.getElementById('rboAll').onclick = document.getElementById('rboCond').onclick = function () {
+    var on = document.getElementById('rboCond').checked;
+    document.getElementById('txtStartDate').disabled = document.getElementById('txtEndDate').disabled = !on;
+  };
+</script></body></html>

@@ -1,9 +1,11 @@
 <%@ Page ClassName="appfunc_havedone_lower" Language="C#" AutoEventWireup="false" Inherits="ESWeb10.ESWeb10.Appfunc_haveDone" %>
 <%@ Register TagPrefix="es" Namespace="ESWeb10.ESWeb10" Assembly="ESWeb10" %>
 <!DOCTYPE html>
-<html><head><meta charset="utf-8" /><title>已办工作</title><link rel="stylesheet" href="../css/es.css" /></head>
+<html><head><meta charset="utf-8" /><title>已办工作</title><link rel="stylesheet" href="../css/es.css" />
+<script type="text/javascript" src="rowCmds.js"></script></head>
 <body><form id="form1" runat="server">
   <asp:LinkButton ID="btnGotoCond" runat="server" Text="查询条件" />
+  <div id="rowCmds" class="pager"></div>
   <es:DataGridEx ID="dbGrid1" runat="server" AutoGenerateColumns="true" AllowSorting="true" OnSortCommand="dataGridSort" CellPadding="3">
     <Columns>
       <asp:ButtonColumn CommandName="Select" Text="明细" />
@@ -23,4 +25,6 @@
     第 <asp:Label ID="lblCurPage" runat="server" /> / <asp:Label ID="lblPageNum" runat="server" /> 页
     <asp:TextBox ID="txtCurPage" runat="server" Columns="3" /><asp:Button ID="btnGo" runat="server" Text="转到" />
   </div>
-</form></body></html>
+</form>
+<script type="text/javascript">esRowCmds('dbGrid1', 'rowCmds');</script>
+</body></html>
