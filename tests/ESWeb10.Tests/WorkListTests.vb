@@ -261,9 +261,9 @@ Public Class WorkListTests
     End Sub
     ''' <summary>
     ''' A case of templates/expense.sql (its title and department, and an item when given) with a work item of userId at
-    ''' task on it, to do (1) or done today (2).
+    ''' task on it, to do (1) or done today (2); returns the work item.
     ''' </summary>
-    Private Sub ExpCase(title As String, dept As String, userId As Long, state As Integer, Optional task As Integer = 1, Optional item As String = "")
+    Private Function ExpCase(title As String, dept As String, userId As Long, state As Integer, Optional task As Integer = 1, Optional item As String = "") As Long
         m_app.Store(IO.File.ReadAllText(IO.Path.Combine(m_app.Root, "templates", "expense.sql")))
         m_app.Store("INSERT INTO es_case (rtId, userId, creTime, updTime) VALUES ('EXP', @p0, datetime('now', 'localtime'), datetime('now', 'localtime'))", userId)
         Dim rc = m_app.Store("SELECT max(rcId) FROM es_case")
@@ -271,7 +271,8 @@ Public Class WorkListTests
         If item <> "" Then m_app.Store("INSERT INTO es_casev (rcId, tabId, rn, fldId, v) VALUES (@p0, 2, 1, 5, @p1), (@p0, 2, 1, 7, '10')", rc, item)
         m_app.Store("INSERT INTO es_wi (rtId, wftId, wftName, userId, state, rcId, creBy, creDate, comDate) VALUES ('EXP', @p0, 'Fill', @p1, @p2, " &
                     "cast(@p3 AS TEXT), @p1, datetime('now', 'localtime'), CASE WHEN @p2 = 2 THEN datetime('now', 'localtime') END)", task, userId, state, rc)
-    End Sub
+        Return m_app.Store("SELECT max(id) FROM es_wi")
+    End Function
 
     <Fact>
     Public Sub TaskList_ShowsTheTasksFormRows_WithBatchAndDetail()
@@ -333,6 +334,92 @@ Public Class WorkListTests
         Dim page = m_a.Get(nav)
         Assert.Contains("s " & m_rt, page)
         Assert.DoesNotContain("f " & m_rt, page)
+    End Sub
+
+    <Fact>
+    Public Sub TodoList_ProcessOpensTheWorkItemsForm_WithoutARepref()
+        m_app.Store("UPDATE es_wi SET wiDesc = @p1 WHERE id = @p0", ExpCase("dowi " & m_rt, "Sales", m_aId, 1), "desc " & m_rt)
+        Assert.Contains("name=""f1"" value=""dowi " & m_rt & """", Click(m_a, "main/todolist.aspx", "desc " & m_rt, "处理"))
+    End Sub
+
+    ''' <summary>A claim titled title with a work item of user a at Fill, opened as the to-do list does and saved: the dialog's address and page.</summary>
+    Private Function SaveDialog(title As String) As (url As String, page As String)
+        Dim wi = ExpCase(title, "Sales", m_aId, 1)
+        Dim page = m_a.PostBack("Appfunc/main.aspx?repref=&wiId=" & wi & "&aepUrl=../Main/todoViews.aspx&tid1=0&isReadOnly=0",
+                                New Dictionary(Of String, String) From {{"f1", title}, {"btnSave", "保存"}})
+        Dim url = "Appfunc/" & Web.HttpUtility.HtmlDecode(Regex.Match(page, "src=""(preSave[^""]+)""").Groups(1).Value)
+        Return (url, m_a.Get(url))
+    End Function
+
+    <Fact>
+    Public Sub SendOn_ThePickerListsTheUsersOfTheNextTasksDepartment()
+        Dim d = SaveDialog("pick " & m_rt)
+        Assert.Contains("&quot;&quot;,&quot;0&quot;,&quot;EXP&quot;", d.page)
+        Assert.Contains("<option value=""" & m_aId & """>", m_a.Get("Appfunc/SelGrid.aspx?p=Dept&u=0&s=&r=EXP"))
+    End Sub
+
+    <Fact>
+    Public Sub SendOn_FromTheTodoList_GoesBackToIt()
+        m_a.Get("main/Framemain.aspx") ' the frameset's main frame
+        Dim d = SaveDialog("back " & m_rt)
+        Dim f = Browser.HiddenFields(d.page)
+        f(Regex.Match(d.page, "name=""(GridUser\$\w+\$txtUser)""").Groups(1).Value) = CStr(m_aId)
+        f("hidMbHasNextTask") = "1"
+        f("__EVENTTARGET") = "btnSave"
+        Assert.Contains("parent.handleSaveResponse('../Main/todoViews.aspx?", m_a.Post(d.url, f))
+        Assert.Contains("<title>待办工作</title>", m_a.Get("Main/todoViews.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub HaveDone_OpenTakesTheRowsTemplate_AndRedoOpensTheForm()
+        m_app.Store("UPDATE es_wi SET wiDesc = @p1 WHERE id = @p0", ExpCase("redo " & m_rt, "Sales", m_aId, 2), "desc " & m_rt)
+        Dim open = Web.HttpUtility.HtmlDecode(Regex.Match(m_a.Get("Appfunc/havedone.aspx"), "href=""(main\.aspx\?repref=EXP[^""]+)""[^>]*>打开<").Groups(1).Value)
+        Assert.Contains("value=""redo " & m_rt & """ disabled", m_a.Get("Appfunc/" & open))
+        Assert.Contains("name=""f1"" value=""redo " & m_rt & """ />", Click(m_a, "Appfunc/havedone.aspx", "desc " & m_rt, "重做"))
+    End Sub
+
+    <Fact>
+    Public Sub HaveDone_OffersTheChosenRowsHiddenCommands()
+        Wi("cmds " & m_rt, m_aId, 2)
+        Assert.Contains("esRowCmds('dbGrid1', 'rowCmds')", m_a.Get("Appfunc/havedone.aspx"))
+        Assert.Contains("function esRowCmds(gridId, barId)", m_a.Get("Appfunc/rowCmds.js"))
+    End Sub
+
+    <Fact>
+    Public Sub HaveDone_DeletesTheProcess_ForAProcessAdministrator()
+        Wi("proc " & m_rt, m_aId, 2)
+        m_app.Store("UPDATE es_user SET isProcAdmin = 1 WHERE id = @p0", m_aId)
+        Dim b As New Browser(m_app)
+        b.SignIn(CStr(m_app.Store("SELECT login FROM es_user WHERE id = @p0", m_aId)), "p1")
+        b.Get("main/frameset.aspx")
+        Click(b, "Appfunc/havedone.aspx", "proc " & m_rt, "删除流程")
+        Assert.Null(m_app.Store("SELECT id FROM es_proc WHERE id = @p0", m_proc))
+    End Sub
+
+    <Fact>
+    Public Sub TodoList_KeepsTheFirstRowsProcessLink_AfterAPostBack()
+        Dim w = Wi("first-row " & m_rt, m_aId, 1)
+        Dim f = Browser.HiddenFields(m_a.Get("main/todolist.aspx"))
+        f("__EVENTTARGET") = "btnGo"
+        Assert.Contains("srcTree.aspx?wiId=" & w & """", m_a.Post("main/todolist.aspx", f))
+    End Sub
+
+    <Fact>
+    Public Sub DoWiCond_ItsDateChoiceEnablesTheDateBoxes()
+        Assert.Contains("document.getElementById('rboCond').onclick", m_a.Get("Appfunc/DoWiCond.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub GroupTree_OfAllTheTemplatesCases()
+        ExpCase("grp " & m_rt, "Finance", m_aId, 1)
+        Assert.Contains("Text=""Finance""", m_a.Get("Appfunc/GetTreeGrp.aspx?flag=0&rtId=EXP&url=x"))
+    End Sub
+
+    <Fact>
+    Public Sub ShowRt_TakesATemplate_AndDownloadsItsWorkbook()
+        Assert.Contains("function nodeClicked(a)", m_a.Get("Appfunc/ShowRt.aspx"))
+        Dim answer = m_a.Post("RequestUrl/getDloadRtUrl.aspx", New Dictionary(Of String, String) From {{"sTid", m_rt}}, xhId:="1")
+        Assert.Matches("""isOk"":true,""sRturl"":""\.\./chart/\w+\.xlsx""", answer)
     End Sub
 
     <Fact>
