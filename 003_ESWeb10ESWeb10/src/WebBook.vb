@@ -138,7 +138,7 @@ Public Class WebBook
         Dim rows As New List(Of Hashtable)
         Dim cols(0) As CESType_dbCol
         Call New DBPubClass().SetDbCol(cols(0), kk, "kk", CESEnum_DataType.ESDT_String, False, "=", False, False)
-        Dim rs As IRecordset = m_thisConn.localDba.ExecQuery("select * from T" & t.Id & " where kk=@kk order by rn", cols)
+        Dim rs As IRecordset = m_thisConn.localDba.ExecQuery("select * from " & t.LocalName & " where kk=@kk order by rn", cols)
         While Not rs.EOF
             Dim h As New Hashtable
             For Each f As ESxlField In t.Fields

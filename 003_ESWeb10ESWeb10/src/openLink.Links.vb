@@ -52,8 +52,8 @@ Partial Public Class openLink
                     db.SetDbCol(cols(0), kk, "kk", ESCommon.CESEnum_DataType.ESDT_String, False, "=", False, False)
                     db.SetDbCol(cols(1), rn, "rn", ESCommon.CESEnum_DataType.ESDT_int, False, "=", False, False)
                     db.SetDbCol(cols(2), CStr(v), "v", ESCommon.CESEnum_DataType.ESDT_String, False, "=", False, False)
-                    dba.ExecSql("insert into T" & t.Id & " (kk, rn) select @kk, @rn where not exists (select 1 from T" & t.Id & " where kk=@kk and rn=@rn)", cols)
-                    dba.ExecSql("update T" & t.Id & " set F" & f.Id & "=@v where kk=@kk and rn=@rn", cols)
+                    dba.ExecSql("insert into " & t.LocalName & " (kk, rn) select @kk, @rn where not exists (select 1 from " & t.LocalName & " where kk=@kk and rn=@rn)", cols)
+                    dba.ExecSql("update " & t.LocalName & " set F" & f.Id & "=@v where kk=@kk and rn=@rn", cols)
                     If t.style = CESEnum_TabStyle.ESTS_1 Then Exit For
                 Next
             Next

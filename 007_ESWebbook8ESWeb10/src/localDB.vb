@@ -79,7 +79,7 @@ Public Class localDB
                 If sn.FirstChild.ChildNodes.Count = 0 Then Exit Sub
                 RcXml2LocalDB_1(conn, t, CType(sn.FirstChild, Xml.XmlElement), kk)
             ElseIf t.style = CESEnum_TabStyle.ESTS_X Then
-                ' A cross table is written three times, into T<id>_1, T<id>_2 and T<id>_0, one per
+                ' A cross table is written three times, into the table's local name with _1, _2 and _0, one per
                 ' head mark.
                 RcXml2LocalDB_x(conn, t, sn, kk, 1) '分类部分
                 RcXml2LocalDB_x(conn, t, sn, kk, 2) '间接统计
@@ -187,7 +187,7 @@ Public Class localDB
                 v = e.GetAttribute("v")
                 di.SetDbCol(dbs(cId), v, "F" & r, dbType_(bt), False, "=", False, False)
             Next
-            tN = "T" & t.Id
+            tN = t.LocalName
 
             ReDim fn(1)
             di.SetDbCol(fn(1), kk, "kk", CESEnum_DataType.ESDT_String, False, "=", False, False)
@@ -210,7 +210,7 @@ Public Class localDB
         Dim tN As String
         Dim di As New DBPubClass
 
-        tN = "T" & t.Id
+        tN = t.LocalName
         ReDim fn(1)
         di.SetDbCol(fn(1), kk, "kk", CESEnum_DataType.ESDT_String, False, "=", False, False)
         '删除当前库当前案件数据
@@ -274,7 +274,7 @@ Public Class localDB
         Dim cNo As Integer, rnx As Integer
         Dim cu As Long, bt As CESEnum_BaseType
 
-        tN = "T" & t.Id
+        tN = t.LocalName
         tN = tN & "_" & headmark.ToString
 
         ReDim fn(1)

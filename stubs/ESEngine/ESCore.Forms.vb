@@ -54,10 +54,19 @@ Namespace ESCore
         Public Name As String = ""
         Public Sheet As Integer
 
-        ''' <summary>The local table's name: T and the table id.</summary>
-        Friend ReadOnly Property LocalName As String
+        ''' <summary>The local table's name: T, the table id and the template's (table ids are counted per template).</summary>
+        Public ReadOnly Property LocalName As String
             Get
-                Return "T" & Id
+                Return "T" & Id & "_" & Text.RegularExpressions.Regex.Replace(RtId, "\W", "_")
+            End Get
+        End Property
+
+        ''' <summary>Book kk's rows (@p0) of the local table, a number field's value a number, or none (null) when it holds none.</summary>
+        Friend ReadOnly Property LocalRows As String
+            Get
+                Return "(select rn" & String.Concat(Fields.Select(Function(f) ", " & If(f.BaseType = CESEnum_BaseType.ESBT_NUMBER,
+                    "case when typeof(F" & f.Id & ") in ('integer', 'real') then F" & f.Id & " end", "F" & f.Id) & " as F" & f.Id)) &
+                    " from " & LocalName & " where kk=@p0)"
             End Get
         End Property
     End Class
@@ -75,7 +84,7 @@ Namespace ESCore
                 SheetNames(CInt(r("no"))) = r("name")
             Next
             For Each r As DataRow In Store.Query("select * from es_rttab where rtId=@p0 order by id", rtId).Rows
-                Dim t As New ESxlTable With {.Id = CInt(r("id")), .Name = r("name"), .Sheet = CInt(r("sheet")), .style = CInt(r("style"))}
+                Dim t As New ESxlTable With {.Id = CInt(r("id")), .RtId = rtId, .Name = r("name"), .Sheet = CInt(r("sheet")), .style = CInt(r("style"))}
                 For Each f As DataRow In Store.Query("select f.*, ifnull(s.stdType, 0) as std, ifnull(d.opCond, '') as opCond from es_rtfld f left join es_std s on s.name=f.stdName left join es_rtdyn d on d.rtId=f.rtId and d.fldId=f.id where f.rtId=@p0 and f.tabId=@p1 order by f.r, f.c", rtId, t.Id).Rows
                     Dim x As New ESxlField With {.Id = CLng(f("id")), .TabId = t.Id, .Name = f("name"), .BaseType = CInt(f("baseType")),
                                  .r = CInt(f("r")), .c = CInt(f("c")), .stdName = f("stdName"), .stdType = CInt(f("std")), .NotNull = CLng(f("required")) <> 0,
@@ -166,13 +175,13 @@ Namespace ESCore
             Using c As SqliteConnection = Store.OpenLocal(m_localKey)
                 If Not tempWi Then
                     For Each rule As DataRow In Store.Query("select tabId, cond, msg from es_rule where rtId=@p0 order by id", rtId).Rows
-                        Dim sql As String = "select count(*) from T" & rule("tabId") & " where kk=@p0 and not coalesce((" & rule("cond") & "), 0)"
+                        Dim sql As String = "select count(*) from " & ts.Item("T" & CStr(rule("tabId"))).LocalRows & " where not coalesce((" & rule("cond") & "), 0)"
                         If CLng(Store.Command(c, sql, {kk}).ExecuteScalar()) > 0 Then Return Fail(24680, rule("msg"))
                     Next
                 End If
                 For i As Integer = 1 To ts.Count
                     Dim t As ESxlTable = ts.Item(i)
-                    Using r As SqliteDataReader = Store.Command(c, "select * from " & t.LocalName & " where kk=@p0 order by rn", {kk}).ExecuteReader()
+                    Using r As SqliteDataReader = Store.Command(c, "select * from " & t.LocalRows & " order by rn", {kk}).ExecuteReader()
                         Dim rn As Integer = 0
                         While r.Read()
                             rn += 1

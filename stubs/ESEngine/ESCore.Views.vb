@@ -30,8 +30,8 @@ Namespace ESCore
 
         ''' <summary>
         ''' One page (1-based, pageSize rows; 0: all) of the view's rows: a row of its table in each saved case of the
-        ''' template, a column per field (headed by its name), then _rcId; ordered by the column ordFld. recNum gets
-        ''' the number of all rows.
+        ''' template, a column per field (headed by its name), then _rcId; ordered by the column ordFld (a number field's as
+        ''' numbers). recNum gets the number of all rows.
         ''' </summary>
         Public Function GetData(ByVal viewId As String, ByVal pageSize As Integer, ByVal page As Integer, ByVal filter As String, ByVal grpFilter As String,
                                 ByVal p6 As Boolean, ByRef viewFrom As String, ByVal ordFld As String, ByVal ordBy As CESEnum_OrdType, ByRef recNum As Long,
@@ -42,10 +42,11 @@ Namespace ESCore
             ClearErr()
             Dim rtId As String = m_view("rtId"), tabId As Long = m_view("tabId")
             Dim sel As New List(Of String), order As String = ""
-            For Each f As DataRow In Store.Query("select id, name from es_rtfld where rtId=@p0 and tabId=@p1 order by id", rtId, tabId).Rows
+            For Each f As DataRow In Store.Query("select id, name, baseType from es_rtfld where rtId=@p0 and tabId=@p1 order by id", rtId, tabId).Rows
                 Dim expr As String = "(select v from es_casev v where v.rcId=r.rcId and v.tabId=r.tabId and v.rn=r.rn and v.fldId=" & CLng(f("id")) & ")"
                 sel.Add(expr & " as """ & CStr(f("name")).Replace("""", "") & """")
-                If ordFld = CStr(f("name")) Then order = expr & If(ordBy = CESEnum_OrdType.OrdType_Desc, " desc, ", " asc, ")
+                Dim key As String = If(CInt(f("baseType")) = CESEnum_BaseType.ESBT_NUMBER, "cast(" & expr & " as real)", expr)
+                If ordFld = CStr(f("name")) Then order = key & If(ordBy = CESEnum_OrdType.OrdType_Desc, " desc, ", " asc, ")
             Next
             Dim from As String = " from (select distinct v.rcId, v.tabId, v.rn from es_casev v join es_case c on c.rcId=v.rcId where c.rtId=@p0 and v.tabId=@p1) r"
             recNum = CLng(Store.Scalar("select count(*)" & from, rtId, tabId))

@@ -51,6 +51,7 @@ Public Class FormsTests
         Dim rcId = CaseOf(title)
         Assert.Equal(2L, m_app.Store("SELECT count(*) FROM es_casev WHERE rcId = @p0 AND fldId = 7", rcId))
         Assert.Equal("80", CStr(m_app.Store("SELECT v FROM es_casev WHERE rcId = @p0 AND fldId = 7 AND rn = 2", rcId)))
+        Assert.Equal(0L, m_app.Store("SELECT count(*) FROM es_casev WHERE rcId = @p0 AND fldId = 9", rcId)) ' the empty Total is none, not 0
         Assert.Contains("<option selected=""selected"">Sales</option>", b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=1&rcId=" & rcId))
     End Sub
 
@@ -63,6 +64,26 @@ Public Class FormsTests
         Assert.Contains("Each item needs an amount above 0.", answer)
         Assert.DoesNotContain("保存成功。", answer)
         Assert.Null(CaseOf(title))
+    End Sub
+
+    <Fact>
+    Public Sub Save_AnItemWithoutAnAmount_IsRefusedByTheRule()
+        Dim title = NewTitle()
+        Dim answer = Save(m_app.Admin(), "Appfunc/main.aspx?repref=EXP&isReadOnly=0", New Dictionary(Of String, String) From {{"f1", title}, {"f5_1", "Taxi"}, {"f7_1", ""}})
+        Assert.Contains("Each item needs an amount above 0.", answer)
+        Assert.Null(CaseOf(title))
+    End Sub
+
+    <Fact>
+    Public Sub TwoTemplatesWithTheSameTableIds_SaveInOneSession()
+        ' A second template whose tables are numbered 1 and 2 as the claim's are, with a field F4 in its table 2.
+        Dim rt = "O" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        m_app.Store("INSERT INTO es_rt (id, name) VALUES (@p0, 'Order'); INSERT INTO es_rttab (rtId, id, name, sheet, style) VALUES (@p0, 1, 'Head', 1, 1), (@p0, 2, 'Lines', 1, 2);" &
+            "INSERT INTO es_rtfld (rtId, id, tabId, name, baseType, r, c) VALUES (@p0, 1, 1, 'Customer', 2, 2, 2), (@p0, 4, 2, 'Qty', 1, 5, 2)", rt)
+        Dim b = m_app.Admin()
+        Assert.Contains("保存成功。", Save(b, "Appfunc/main.aspx?repref=EXP&isReadOnly=0", New Dictionary(Of String, String) From {{"f1", NewTitle()}, {"f5_1", "Taxi"}, {"f7_1", "9"}}))
+        Assert.Contains("保存成功。", Save(b, "Appfunc/main.aspx?repref=" & rt & "&isReadOnly=0", New Dictionary(Of String, String) From {{"f1", "Shop"}, {"f4_1", "3"}}))
+        Assert.Equal("3", CStr(m_app.Store("SELECT v FROM es_casev v JOIN es_case c ON c.rcId = v.rcId WHERE c.rtId = @p0 AND v.fldId = 4", rt)))
     End Sub
 
     <Fact>
@@ -193,8 +214,8 @@ Public Class FormsTests
         Dim rt = "V" & Guid.NewGuid().ToString("N").Substring(0, 8)
         m_app.Store("INSERT INTO es_rt (id, name) VALUES (@p0, 'Items'); INSERT INTO es_rttab (rtId, id, name, sheet, style) VALUES (@p0, 1, 'Items', 1, 2);" &
             "INSERT INTO es_rtfld (rtId, id, tabId, name, baseType, r, c) VALUES (@p0, 1, 1, 'Item', 2, 2, 1), (@p0, 2, 1, 'Amount', 1, 2, 2);" &
-            "INSERT INTO es_case (rtId, userId, creTime, updTime) VALUES (@p0, 1, '', ''); INSERT INTO es_casev VALUES ((SELECT max(rcId) FROM es_case), 1, 1, 1, 'Taxi'), ((SELECT max(rcId) FROM es_case), 1, 1, 2, '12.5');" &
-            "INSERT INTO es_case (rtId, userId, creTime, updTime) VALUES (@p0, 1, '', ''); INSERT INTO es_casev VALUES ((SELECT max(rcId) FROM es_case), 1, 1, 1, 'Hotel'), ((SELECT max(rcId) FROM es_case), 1, 1, 2, '80');" &
+            "INSERT INTO es_case (rtId, userId, creTime, updTime) VALUES (@p0, 1, '', ''); INSERT INTO es_casev VALUES ((SELECT max(rcId) FROM es_case), 1, 1, 1, 'Taxi'), ((SELECT max(rcId) FROM es_case), 1, 1, 2, '100');" &
+            "INSERT INTO es_case (rtId, userId, creTime, updTime) VALUES (@p0, 1, '', ''); INSERT INTO es_casev VALUES ((SELECT max(rcId) FROM es_case), 1, 1, 1, 'Hotel'), ((SELECT max(rcId) FROM es_case), 1, 1, 2, '25');" &
             "INSERT INTO es_view (name, rtId, tabId, bExport) VALUES ('Items', @p0, 1, 1)", rt)
         Dim b = m_app.Admin()
         Dim url = "Appfunc/view.aspx?repref=" & CStr(m_app.Store("SELECT id FROM es_view WHERE rtId = @p0", rt))
@@ -206,6 +227,10 @@ Public Class FormsTests
         Dim sortLink = Regex.Match(page, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"" style=""[^""]*"">Item<").Groups(1).Value
         Dim sorted = b.PostBack(url, New Dictionary(Of String, String) From {{"__EVENTTARGET", sortLink}, {"__EVENTARGUMENT", ""}})
         Assert.True(sorted.IndexOf(">Hotel<") > 0 AndAlso sorted.IndexOf(">Hotel<") < sorted.IndexOf(">Taxi<"))
+        ' Amounts sort as numbers: 25 before 100.
+        sortLink = Regex.Match(page, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"" style=""[^""]*"">Amount<").Groups(1).Value
+        sorted = b.PostBack(url, New Dictionary(Of String, String) From {{"__EVENTTARGET", sortLink}, {"__EVENTARGUMENT", ""}})
+        Assert.True(sorted.IndexOf(">25<") > 0 AndAlso sorted.IndexOf(">25<") < sorted.IndexOf(">100<"))
     End Sub
 
     <Fact>
