@@ -147,7 +147,7 @@ Public Class FileUpload
                 If bError Then
                 ElseIf File.Exists(sFilePath) Then
                     If ConfigurationManager.AppSettings.Item("LinkURLEncode") Is Nothing OrElse ConfigurationManager.AppSettings.Item("LinkURLEncode") = "1" Then
-                        sCellType += "feedback("""", """ & Server.UrlPathEncode(sNewFileName) & """, """ & msOpType & """,""" & sFileName & """);"
+                        sCellType += "feedback("""", """ & Uri.EscapeDataString(sNewFileName) & """, """ & msOpType & """,""" & sFileName & """);"
                     Else
                         sCellType += "feedback("""", """ & sNewFileName & """, """ & msOpType & """,""" & sFileName & """);"
                     End If

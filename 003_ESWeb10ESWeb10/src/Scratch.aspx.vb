@@ -59,7 +59,7 @@ Public Class Scratch
             End If
             If ViewState("thisBookKey") = "" Then
                 isAddReport = False
-                thisBook.RtId = Request.QueryString("rtId")
+                thisBook = New BookProp With {.RtId = Request.QueryString("rtId")}
             Else
                 thisBookData = mhBookDatas.Item(ViewState("thisBookKey"))
                 thisBook = thisBookData.thisBook

@@ -2,7 +2,8 @@
 ' printing: link fields (es_rtfld's link columns), the case that a link field leads to (ESM.GetLinkCaseRcId), a user's
 ' rights on a template (ESM.GetTmpAcl_withUser, es_tmpacl), a work item or a case by id (ESWorkItem, ESRepCase.GetOne),
 ' a case's print time (es_case.printTime), a template's charts (es_rtchart), and a case's attachments and pictures (es_caselink, es_casepic: what the
-' local tables case_link/case_pic of its workbook hold), on the engine stand-in's SQLite store.
+' local tables case_link/case_pic of its workbook hold; their files kept in the store's folder files/<rcId>), on the engine
+' stand-in's SQLite store.
 Imports ESCommon
 
 Namespace ESCore
@@ -70,7 +71,10 @@ Namespace ESCore
                                 "(a.authType=0 and a.roleId in (select roleId from es_userrole where userId=@p1)))", rtId, Val(userId)) > 0
         End Function
 
-        ''' <summary>Copies the attachments and pictures of the book kk (local case_link, case_pic) to case rcId, or back (toCase False).</summary>
+        ''' <summary>
+        ''' Copies the attachments and pictures of the book kk (local case_link, case_pic) to case rcId, or back (toCase False);
+        ''' their files go with them (KeepFile).
+        ''' </summary>
         Friend Sub CopyLinksAndPics(ByVal kk As String, ByVal rcId As String, ByVal toCase As Boolean)
             For Each tab As String In {"link", "pic"}
                 Dim cols As String = "no, state, name, type, path, rtfId, sh, r, c" & If(tab = "link", ", display, fileName", "")
@@ -85,12 +89,28 @@ Namespace ESCore
                             For i As Integer = 0 To n - 1
                                 args.Add(r(i))
                             Next
+                            If Not IsDBNull(r("path")) AndAlso CStr(r("path")) <> "" Then KeepFile(r("path"), rcId, toCase)
                             Dim marks = Enumerable.Range(0, n + 1).Select(Function(i) "@p" & i)
                             Store.Command(dst, "insert into " & If(toCase, "es_case" & tab & " (rcId, ", "case_" & tab & " (kk, ") & cols & ") values (" & String.Join(",", marks) & ")", args.ToArray()).ExecuteNonQuery()
                         End While
                     End Using
                 End Using
             Next
+        End Sub
+
+        ''' <summary>
+        ''' Keeps an attachment's or picture's file with case rcId, in the store's files/&lt;rcId&gt; (toCase); or puts it back where
+        ''' it was when it is gone from there (the web application empties its chart folder of old files).
+        ''' </summary>
+        Private Shared Sub KeepFile(ByVal file As String, ByVal rcId As String, ByVal toCase As Boolean)
+            Dim kept As String = IO.Path.Combine(Store.Folder(), "files", rcId, IO.Path.GetFileName(file))
+            If toCase AndAlso IO.File.Exists(file) Then
+                IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(kept))
+                IO.File.Copy(file, kept, True)
+            ElseIf Not toCase AndAlso Not IO.File.Exists(file) AndAlso IO.File.Exists(kept) Then
+                IO.File.Copy(kept, file)
+                IO.File.SetLastWriteTime(file, Now) ' new there, as the chart folder's old files are emptied
+            End If
         End Sub
     End Class
 

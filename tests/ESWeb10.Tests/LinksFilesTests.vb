@@ -142,7 +142,12 @@ Public Class LinksFilesTests
         Assert.Contains("保存成功。", b.Get("Appfunc/" & dialog))
         Assert.Equal("a.txt", CStr(m_app.Store("SELECT l.fileName FROM es_caselink l JOIN es_casev v ON v.rcId = l.rcId WHERE v.v = @p0 AND l.no = @p1", t, no)))
         Dim rcId = CStr(m_app.Store("SELECT rcId FROM es_casev WHERE fldId = 101 AND v = @p0", t))
+        ' A day on, downloadXl.aspx empties the chart folder of the file; the saved case keeps it and puts it back when it opens.
+        IO.File.SetLastWriteTime(file, Now.AddDays(-2))
+        b.Get("Appfunc/downloadXl.aspx")
+        Assert.False(IO.File.Exists(file))
         Assert.Contains("<a href=""../chart/" & no & "_a.txt"">a.txt</a>", b.Get("Appfunc/main.aspx?repref=LNK&isReadOnly=1&rcId=" & rcId))
+        Assert.Equal("hello", IO.File.ReadAllText(file))
 
         Dim del = b.Post("RequestUrl/FileUploadStatus.aspx?k=" & k, New Dictionary(Of String, String) From {
                          {"fileName", no & "_a.txt"}, {"OpType", "DeleteFile"}, {"ExtraParas", no & "|0-5-2"}}, xhId:="7")
@@ -150,6 +155,22 @@ Public Class LinksFilesTests
         Assert.False(IO.File.Exists(file))
         Assert.Contains("feedback(""上传文件失败"");", b.PostFile("RequestUrl/FileUploadStatus.aspx?k=" & k, "File1", "empty.png", "",
                         New Dictionary(Of String, String) From {{"OpType", "InsertImage"}, {"ExtraParas", no & "|0-5-2"}}))
+    End Sub
+
+    <Fact>
+    Public Sub Attachment_WhoseNameHoldsASpace_IsServed_AndDeleted()
+        Dim k = ""
+        Dim b = OpenForm(k)
+        Dim no = "n" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim answer = b.PostFile("RequestUrl/FileUploadStatus.aspx?k=" & k, "File1", "trip notes.txt", "hello",
+                                New Dictionary(Of String, String) From {{"OpType", "InsertFile"}, {"ExtraParas", no & "|0-5-2"}, {"hidFldId", "104"}})
+        Dim stored = Regex.Match(answer, "feedback\("""", ""([^""]+)""").Groups(1).Value
+        Assert.Equal(no & "_trip%20notes.txt", stored)
+        Assert.Equal("hello", b.Get("chart/" & stored))
+        ' 删除 posts the name that the form's script decoded.
+        b.Post("RequestUrl/FileUploadStatus.aspx?k=" & k, New Dictionary(Of String, String) From {
+               {"fileName", Uri.UnescapeDataString(stored)}, {"OpType", "DeleteFile"}, {"ExtraParas", no & "|0-5-2"}}, xhId:="7")
+        Assert.False(IO.File.Exists(Path.Combine(m_app.Root, "web", "chart", no & "_trip notes.txt")))
     End Sub
 
     <Fact>

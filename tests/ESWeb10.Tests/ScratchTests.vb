@@ -25,6 +25,12 @@ Public Class ScratchTests
     End Sub
 
     <Fact>
+    Public Sub Scratch_WithoutAnOpenBook_ShowsTheTemplateFieldsTree()
+        Dim tree = m_app.Admin().Get("Appfunc/Scratch.aspx?k=&rtId=EXP&treeName=Regions&id=3&value=Spain&r=4&c=2&f=f3")
+        Assert.Matches("(?s)<span>Europe</span>.*<span>Spain</span>.*<span>Asia</span>", tree)
+    End Sub
+
+    <Fact>
     Public Sub Scratch_UnknownTree_SaysSo_AndCloses()
         Dim page = Scratch("NoSuchTree")
         Assert.Contains("No such standard: NoSuchTree", page)
