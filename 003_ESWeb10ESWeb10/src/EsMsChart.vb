@@ -52,7 +52,10 @@ Public Module EsMsChart
         "<option value=""57"">折线图</option><option value=""503"">面积图</option><option value=""59"">堆积面积图</option><option value=""61"">饼图</option>" &
         "<option value=""509"">圆环图</option><option value=""65"">散点图</option></select>"
 
-    ''' <summary>The images of the charts of sheet number sh of the open book k, each drawn from the book's cells when it has no file yet.</summary>
+    ''' <summary>
+    ''' The images of the charts of sheet number sh of the open book k (each drawn from the book's cells when it has no file
+    ''' yet), each in a block of its own with its chart-type menu under it.
+    ''' </summary>
     Public Function ChartImgs(ByVal session As SessionState.HttpSessionState, ByVal k As String, ByVal sh As Integer) As String
         Dim bd As BookData = CType(session("bookDatas"), Hashtable)(k)
         Dim doc As New XmlDocument
@@ -60,8 +63,8 @@ Public Module EsMsChart
         Dim sb As New System.Text.StringBuilder
         For Each e As XmlElement In doc.DocumentElement.SelectNodes("charts/chart[@sh='" & sh & "']")
             If Not IO.File.Exists(e.GetAttribute("fileName")) Then ExprotOneChartImage(e, bd.ArrV, New ESFormat(doc.DocumentElement.SelectSingleNode("WebContent/sts")), doc.DocumentElement)
-            sb.AppendFormat("<img class=""chart"" alt=""{0}"" src=""../chart/{1}"" />", HttpUtility.HtmlAttributeEncode(e.GetAttribute("name")), IO.Path.GetFileName(e.GetAttribute("fileName")))
-            sb.Append(ChartMenu)
+            sb.AppendFormat("<div><img class=""chart"" alt=""{0}"" src=""../chart/{1}"" />", HttpUtility.HtmlAttributeEncode(e.GetAttribute("name")), IO.Path.GetFileName(e.GetAttribute("fileName")))
+            sb.Append(ChartMenu & "</div>")
         Next
         Return sb.ToString
     End Function

@@ -217,6 +217,15 @@ Public Class LinksFilesTests
     End Sub
 
     <Fact>
+    Public Sub Charts_EachStandAboveItsOwnTypeMenu()
+        m_app.Store("INSERT OR REPLACE INTO es_rtchart (rtId, id, sheet, name, chartType, r1, c1, r2, c2) VALUES ('LNK', 2, 2, 'Qty as pie', 5, 1, 1, 4, 2)")
+        Dim k = "", form = ""
+        OpenForm(k, form)
+        m_app.Store("DELETE FROM es_rtchart WHERE rtId = 'LNK' AND id = 2")
+        Assert.Equal(2, Regex.Matches(form, "<div><img class=""chart""[^>]+/><br /><select class=""chartType""[^>]*>.*?</select></div>").Count)
+    End Sub
+
+    <Fact>
     Public Sub AfterPrint_RecordsThePrintTime_AndRefusesAnUnknownCase()
         Dim k = ""
         Dim b = OpenForm(k)
