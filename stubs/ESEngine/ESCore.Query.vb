@@ -8,13 +8,13 @@ Namespace ESCore
     Partial Public Class ESxlTable
         ''' <summary>
         ''' The case columns of GetData's rows when no work items stand beside them (d: the rows, rcId ...): the case's
-        ''' last done work item (else its last one) and who did it, its lock, and what may be done with it.
+        ''' last done work item (else its last one) and who did it, its lock, and what may be done with it (g: the user's rights).
         ''' </summary>
         Friend Const CaseCols As String = "d.rcId as _rcId, ifnull(cast(x.wi as text), '') as _wiId, ifnull(w.userId, k.userId) as _lstFiller," &
-            " k.locked as _lockState, 0 as _lockDeleteState, 1 as _upd, 1 as _del, case when k.locked=0 then 1 else 0 end as _lock," &
+            " k.locked as _lockState, 0 as _lockDeleteState, ifnull(g.u, 0) as _upd, ifnull(g.d, 0) as _del, case when k.locked=0 then 1 else 0 end as _lock," &
             " case when k.locked<>0 then 1 else 0 end as _unlock, ifnull(w.isFirst, 0) as _first"
 
-        ''' <summary>The joins that CaseCols reads: the case (k), its work item's id (x.wi) and the work item (w).</summary>
+        ''' <summary>The joins that CaseCols reads: the case (k), its work item's id (x.wi) and the work item (w); the user's rights (g) follow them.</summary>
         Friend Const CaseJoins As String = " join es_case k on k.rcId=d.rcId" &
             " left join (select rcId, (select id from es_wi i where i.rcId=o.rcId order by i.state=2 desc, i.id desc limit 1) as wi from es_wi o group by rcId) x on x.rcId=cast(d.rcId as text)" &
             " left join es_wi w on w.id=x.wi"

@@ -95,7 +95,8 @@ Namespace ESCore
                 If wiId <> "" Then s &= " and w.id=@p" & args.Count : args.Add(Val(wiId))
                 s &= " join es_rt t on t.id=w.rtId left join es_user c on c.id=w.creBy left join es_user a on a.id=w.comBy and w.comBy<>w.userId"
             Else
-                s &= CaseJoins
+                s &= CaseJoins & " left join es_rtacl g on g.rtId=k.rtId and g.userId=@p" & args.Count
+                args.Add(Val(userId))
             End If
             s &= " where 1=1"
             If rcId <> "" Then s &= " and d.rcId=@p" & args.Count : args.Add(Val(rcId))

@@ -102,9 +102,11 @@ CREATE TABLE es_tmpacl (
   fillBySuper INTEGER NOT NULL DEFAULT 0, fldsEditable TEXT NOT NULL DEFAULT '', fldsHidden TEXT NOT NULL DEFAULT '',
   selfUpd INTEGER NOT NULL DEFAULT 0, byFlds TEXT NOT NULL DEFAULT '', expSpec TEXT NOT NULL DEFAULT '', expDesc TEXT NOT NULL DEFAULT ''
 );
--- Who may use a template, from its rights (es_tmpacl): itmType T, then R (read), W (create or update), C (read and create).
+-- Who may use a template, from its rights (es_tmpacl): itmType T, then R (read), W (create or update), C (read and create);
+-- u and d: whether the user may update and delete its cases.
 CREATE VIEW es_rtacl AS SELECT a.rtId, u.id AS userId, 'T' || CASE WHEN max(a.r)<>0 THEN 'R' ELSE '' END ||
-  CASE WHEN max(a.c)<>0 OR max(a.u)<>0 THEN 'W' ELSE '' END || CASE WHEN max(a.r)<>0 AND max(a.c)<>0 THEN 'C' ELSE '' END AS itmType
+  CASE WHEN max(a.c)<>0 OR max(a.u)<>0 THEN 'W' ELSE '' END || CASE WHEN max(a.r)<>0 AND max(a.c)<>0 THEN 'C' ELSE '' END AS itmType,
+  max(a.u) AS u, max(a.d) AS d
   FROM es_tmpacl a JOIN es_user u ON (a.authType=1 AND a.userId=u.id) OR (a.authType=0 AND a.roleId IN (SELECT roleId FROM es_userrole WHERE userId=u.id)
   AND (a.deptIds='' OR instr(',' || a.deptIds || ',', ',' || u.deptId || ',') > 0)) GROUP BY a.rtId, u.id HAVING itmType<>'T';
 CREATE TABLE es_tmpdesigner (rtId TEXT NOT NULL, userId INTEGER NOT NULL, r INTEGER NOT NULL, w INTEGER NOT NULL,

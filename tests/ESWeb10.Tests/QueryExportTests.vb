@@ -22,6 +22,7 @@ Public Class QueryExportTests
             Dim rc = NewCase(m_rt)
             app.Store("INSERT INTO es_casev (rcId, tabId, rn, fldId, v) VALUES (@p0, 1, 1, 1, @p1), (@p0, 1, 1, 2, @p2)", rc, m_rt & "-part" & i.ToString("00"), 26 - i)
         Next
+        app.Store("INSERT INTO es_tmpacl (rtId, authType, userId, r, u, d) VALUES (@p0, 1, 1, 1, 1, 1)", m_rt)
         m_b = app.Admin()
     End Sub
 
@@ -76,6 +77,16 @@ Public Class QueryExportTests
         Assert.Contains("(n == 1 ? 'main.aspx?repref=' + rep + '&aepUrl=rcFrame.aspx&isReadOnly=0' : 'dataQuery.aspx?repref=' + rep)", head)
         m_b.Get("Appfunc/rcFrame.aspx?repref=EXP&flag=TR")
         Assert.DoesNotContain("btnAdd", m_b.Get("Appfunc/rcHead.aspx"))
+        ' A user who may only read the template's cases is offered neither 修改 nor 删除.
+        Dim reader As New Browser(m_app)
+        Dim login = reader.NewAccount()
+        m_app.Store("INSERT INTO es_tmpacl (rtId, authType, userId, r) SELECT @p0, 1, id, 1 FROM es_user WHERE login = @p1", m_rt, login)
+        reader.SignIn(login, "p1")
+        reader.Get("Appfunc/rcFrame.aspx?repref=" & m_rt & "&flag=TR")
+        Dim rows = reader.Get("Appfunc/dataQuery.aspx")
+        Assert.Contains(m_rt & "-part01", rows)
+        Assert.DoesNotContain(">修改<", rows)
+        Assert.DoesNotContain(">删除<", rows)
     End Sub
 
     <Fact>
