@@ -14,7 +14,9 @@
   }
   function pick() {
     var f = new URLSearchParams(location.search).get('f');
-    if (opener && f) opener.document.getElementsByName(f)[0].value = picked.join(',');
+    // The picked value goes into the form's box, which then changes as a typed one does (the form's requestCal).
+    var b = opener && f && opener.document.getElementsByName(f)[0];
+    if (b) { b.value = picked.join(','); b.dispatchEvent(new opener.Event('change', { bubbles: true })); }
     window.close();
   }
   // Search: the filter page (dataFilter.aspx) keeps the conditions over the list's columns; once it closes, Search

@@ -16,7 +16,9 @@
   function nodeDblClicked(e) { nodeClicked(e); pick(); }
   function pick() {
     var f = new URLSearchParams(location.search).get('f');
-    if (opener && f) opener.document.getElementsByName(f)[0].value = document.getElementById('TextBox1').value;
+    // The picked value goes into the form's box, which then changes as a typed one does (the form's requestCal).
+    var b = opener && f && opener.document.getElementsByName(f)[0];
+    if (b) { b.value = document.getElementById('TextBox1').value; b.dispatchEvent(new opener.Event('change', { bubbles: true })); }
     window.close();
   }
 </script></head>
