@@ -190,27 +190,23 @@ Public Class QueryExportTests
 
     <Fact>
     Public Sub Query_DeletesAProcess_ForAProcessAdministrator()
-        m_app.Store("UPDATE es_user SET isProcAdmin = 1 WHERE id = 1")
-        Try
-            Dim ids = CaseInProcess(m_rt & "-proc")
-            Dim b As New Browser(m_app)
-            b.SignIn("admin", "admin")
-            b.Get("Appfunc/rcFrame.aspx?repref=" & m_rt & "&flag=TR")
-            Dim page = b.Get("Appfunc/dataQuery.aspx")
-            Dim f = Browser.HiddenFields(page)
-            f("__EVENTTARGET") = Regex.Match(page, PostBackOf & "[^>]*>下一页<").Groups(1).Value
-            f("__EVENTARGUMENT") = ""
-            page = b.Post("Appfunc/dataQuery.aspx", f)
-            Dim m = Regex.Match(RowOf(page, m_rt & "-proc"), "id=""delProc-\d+""[^>]*href=""javascript:" & PostBackOf)
-            Assert.True(m.Success)
-            f = Browser.HiddenFields(page)
-            f("__EVENTTARGET") = m.Groups(1).Value
-            f("__EVENTARGUMENT") = ""
-            b.Post("Appfunc/dataQuery.aspx", f)
-            Assert.Equal(0L, m_app.Store("SELECT count(*) FROM es_proc WHERE id = @p0", ids(2)))
-        Finally
-            m_app.Store("UPDATE es_user SET isProcAdmin = 0 WHERE id = 1")
-        End Try
+        ' admin is one from the first install (es_user.isProcAdmin).
+        Dim ids = CaseInProcess(m_rt & "-proc")
+        Dim b As New Browser(m_app)
+        b.SignIn("admin", "admin")
+        b.Get("Appfunc/rcFrame.aspx?repref=" & m_rt & "&flag=TR")
+        Dim page = b.Get("Appfunc/dataQuery.aspx")
+        Dim f = Browser.HiddenFields(page)
+        f("__EVENTTARGET") = Regex.Match(page, PostBackOf & "[^>]*>下一页<").Groups(1).Value
+        f("__EVENTARGUMENT") = ""
+        page = b.Post("Appfunc/dataQuery.aspx", f)
+        Dim m = Regex.Match(RowOf(page, m_rt & "-proc"), "id=""delProc-\d+""[^>]*href=""javascript:" & PostBackOf)
+        Assert.True(m.Success)
+        f = Browser.HiddenFields(page)
+        f("__EVENTTARGET") = m.Groups(1).Value
+        f("__EVENTARGUMENT") = ""
+        b.Post("Appfunc/dataQuery.aspx", f)
+        Assert.Equal(0L, m_app.Store("SELECT count(*) FROM es_proc WHERE id = @p0", ids(2)))
     End Sub
 
     <Fact>
