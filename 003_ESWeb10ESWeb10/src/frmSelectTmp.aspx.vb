@@ -68,9 +68,9 @@ Public Class frmSelectTmp
         End If
 
     End Sub
-    ''' <summary>A folder clicked: its templates (all under the root), ticked as picked so far.</summary>
+    ''' <summary>A folder clicked (on a postback; the first request's selected root raises it too): its templates (all under the root), ticked as picked so far.</summary>
     Private Sub tvTreeView_SelectedNodeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tvTreeView.SelectedNodeChanged
-        showData(hidIds.Value, txtNames.Text, tvTreeView.SelectedNode.Text)
+        If IsPostBack Then showData(hidIds.Value, txtNames.Text, tvTreeView.SelectedNode.Text)
     End Sub
 
     Private Sub showData(ByVal sTmpIds As String, ByVal sTmpNames As String, ByVal sTmp As String)

@@ -161,6 +161,7 @@ Public Class AdminTests
         Dim b = m_app.Admin()
         m_app.Store("INSERT INTO es_rtclass (name, fullName) VALUES (@p0, @p0); INSERT INTO es_rt (id, name, menuPath) VALUES (@p1, @p1, @p0), (@p2, @p2, '')", "F" & m_tag, "A" & m_tag, "B" & m_tag)
         Dim page = b.Get("sys/frmSelectTmp.aspx")
+        Assert.Equal(1, Regex.Matches(page, "id=""TbTmps""").Count)
         Dim arg = Regex.Match(page, "__doPostBack\(&#39;tvTreeView&#39;,&#39;([^&]+)&#39;\)"">F" & m_tag & "<").Groups(1).Value
         page = PostOn(b, "sys/frmSelectTmp.aspx", page, New Dictionary(Of String, String) From {{"__EVENTTARGET", "tvTreeView"}, {"__EVENTARGUMENT", arg}})
         Assert.Contains("A" & m_tag, page)
