@@ -99,8 +99,7 @@ Public Class QueryExportTests
         Assert.Matches("onclick=""javascript:return confirm\(&quot;[^&]+&quot;\)""[^>]*>删除<", first)
         ' The lock cell is hidden for the page's script, which offers the chosen row's in the bar (rowCmds).
         Assert.Matches("<td menuId=""lock""[^>]*display:none;""><a id=""lock-0""", first)
-        Assert.Contains("<span id=""rowCmds""></span>", page)
-        Assert.Matches("<tr class=""sel""", page)
+        Assert.Contains("esRowCmds('dbGrid0', 'rowCmds')", page)
         Dim sent = RowOf(Click(page, PostBackOf & "[^>]*>下一页<"), m_rt & "-asks")
         Assert.Matches("return confirm\(&quot;[^&]+&quot;\)""[^>]*>重做<", sent)
         Assert.Matches("return confirm\(&quot;[^&]+&quot;\)""[^>]*>撤回<", sent)

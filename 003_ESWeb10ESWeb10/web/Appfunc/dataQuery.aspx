@@ -2,31 +2,7 @@
 <%@ Register TagPrefix="es" Namespace="ESWeb10.ESWeb10" Assembly="ESWeb10" %>
 <!DOCTYPE html>
 <html><head><meta charset="utf-8" /><title>数据查询</title><link rel="stylesheet" href="../css/es.css" />
-<script type="text/javascript">
-// A row's lock or unlock (锁定/解锁) and delete-process (删除流程) cells are hidden: the bar above the grid offers those
-// of the chosen row (the selected one, or the row last clicked); a case's later rows share its first row's cells.
-var chosen = null, chosenBg = '', selBg = '';
-function chooseRow(tr) {
-  while (tr && !tr.querySelector('td[menuid]')) tr = tr.previousElementSibling;
-  if (!tr) return;
-  if (chosen) chosen.style.backgroundColor = chosenBg;
-  chosen = tr; chosenBg = tr.style.backgroundColor; tr.style.backgroundColor = selBg;
-  var bar = document.getElementById('rowCmds'); bar.innerHTML = '';
-  tr.querySelectorAll('td[menuid]').forEach(function (td) {
-    var a = td.querySelector('a');
-    if (td.style.display != 'none' || !a) return;
-    var b = document.createElement('input'); b.type = 'button'; b.value = a.textContent; b.onclick = function () { a.click(); };
-    bar.appendChild(b);
-  });
-}
-document.addEventListener('DOMContentLoaded', function () {
-  var g = document.getElementById('dbGrid0'), sel = g && g.querySelector('tr.sel');
-  if (!sel) return;
-  selBg = sel.style.backgroundColor;
-  chooseRow(sel);
-  g.addEventListener('click', function (e) { var tr = e.target.closest('tr'); if (tr && tr.rowIndex > 0) chooseRow(tr); });
-});
-</script></head>
+<script type="text/javascript" src="rowCmds.js"></script></head>
 <body><form id="Form1" runat="server">
   <asp:LinkButton ID="btnGotoCond" runat="server" Text="查询条件" />
   <span id="export" runat="server"><a href="#" onclick="window.open('Export.aspx');return false;">导出</a></span>
@@ -44,7 +20,6 @@ document.addEventListener('DOMContentLoaded', function () {
       <asp:ButtonColumn CommandName="update" Text="修改" />
       <asp:ButtonColumn CommandName="Delete" Text="删除" />
     </Columns>
-    <SelectedItemStyle CssClass="sel" />
   </es:DataGridEx>
   <asp:Panel ID="panelMain" runat="server" />
   <div class="pager">共 <asp:Label ID="lblRecordNum" runat="server" /> 条
@@ -55,4 +30,6 @@ document.addEventListener('DOMContentLoaded', function () {
     第 <asp:Label ID="lblCurPage" runat="server" /> / <asp:Label ID="lblPageNum" runat="server" /> 页
     <asp:TextBox ID="txtCurPage" runat="server" Columns="3" /><asp:Button ID="btnGo" runat="server" Text="转到" />
   </div>
-</form></body></html>
+</form>
+<script type="text/javascript">esRowCmds('dbGrid0', 'rowCmds');</script>
+</body></html>
