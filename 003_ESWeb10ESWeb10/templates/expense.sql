@@ -4,6 +4,8 @@
 -- department and the kind of an item come from standard lists, the region from a tree; the title must be filled;
 -- a dynamic field (the item's detail); two pre-save rules; a process of two tasks (Fill, then Approve). The administrator (user 1) may fill it and read its cases.
 INSERT OR REPLACE INTO es_rt (id, name, menuPath) VALUES ('EXP', 'Expense claim', 'Finance');
+-- Its workbook may be downloaded (Appfunc/downloadXl.aspx's 模板 lists it in Appfunc/ShowRt.aspx).
+INSERT OR REPLACE INTO es_rtprop (rtId, canDownLoad) VALUES ('EXP', 1);
 INSERT INTO es_rtclass (name, fullName) SELECT 'Finance', 'Finance' WHERE NOT EXISTS (SELECT 1 FROM es_rtclass WHERE fullName = 'Finance');
 DELETE FROM es_tmpacl WHERE rtId = 'EXP' AND authType = 1 AND userId = 1;
 INSERT INTO es_tmpacl (rtId, authType, userId, c, u, d, r, prt) VALUES ('EXP', 1, 1, 1, 1, 1, 1, 1);

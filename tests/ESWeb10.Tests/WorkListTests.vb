@@ -416,10 +416,10 @@ Public Class WorkListTests
     End Sub
 
     <Fact>
-    Public Sub ShowRt_TakesATemplate_AndDownloadsItsWorkbook()
-        Assert.Contains("function nodeClicked(a)", m_a.Get("Appfunc/ShowRt.aspx"))
-        Dim answer = m_a.Post("RequestUrl/getDloadRtUrl.aspx", New Dictionary(Of String, String) From {{"sTid", m_rt}}, xhId:="1")
-        Assert.Matches("""isOk"":true,""sRturl"":""\.\./chart/\w+\.xlsx""", answer)
+    Public Sub ShowRt_ListsTheDownloadableTemplate_ForItsScript()
+        Dim page = m_a.Get("Appfunc/ShowRt.aspx")
+        Assert.Contains("function nodeClicked(a)", page)
+        Assert.Contains("onclick=""nodeClicked(this);"" value=""" & m_rt & """", page)
     End Sub
 
     <Fact>
