@@ -31,9 +31,10 @@ Public Class QueryExportTests
         Return m_app.Store("SELECT max(rcId) FROM es_case")
     End Function
 
-    Private Function Query(rt As String) As String
-        m_b.Get("Appfunc/rcFrame.aspx?repref=" & rt & "&flag=TR")
-        Return m_b.Get("Appfunc/dataQuery.aspx")
+    Private Function Query(rt As String, Optional b As Browser = Nothing) As String
+        b = If(b, m_b)
+        b.Get("Appfunc/rcFrame.aspx?repref=" & rt & "&flag=TR")
+        Return b.Get("Appfunc/dataQuery.aspx")
     End Function
 
     ''' <summary>Posts the page back through the control whose postback link matches pattern.</summary>
@@ -82,8 +83,7 @@ Public Class QueryExportTests
         Dim login = reader.NewAccount()
         m_app.Store("INSERT INTO es_tmpacl (rtId, authType, userId, r) SELECT @p0, 1, id, 1 FROM es_user WHERE login = @p1", m_rt, login)
         reader.SignIn(login, "p1")
-        reader.Get("Appfunc/rcFrame.aspx?repref=" & m_rt & "&flag=TR")
-        Dim rows = reader.Get("Appfunc/dataQuery.aspx")
+        Dim rows = Query(m_rt, reader)
         Assert.Contains(m_rt & "-part01", rows)
         Assert.DoesNotContain(">修改<", rows)
         Assert.DoesNotContain(">删除<", rows)
@@ -191,20 +191,8 @@ Public Class QueryExportTests
     Public Sub Query_DeletesAProcess_ForAProcessAdministrator()
         ' admin is one from the first install (es_user.isProcAdmin).
         Dim ids = CaseInProcess(m_rt & "-proc")
-        Dim b As New Browser(m_app)
-        b.SignIn("admin", "admin")
-        b.Get("Appfunc/rcFrame.aspx?repref=" & m_rt & "&flag=TR")
-        Dim page = b.Get("Appfunc/dataQuery.aspx")
-        Dim f = Browser.HiddenFields(page)
-        f("__EVENTTARGET") = Regex.Match(page, PostBackOf & "[^>]*>下一页<").Groups(1).Value
-        f("__EVENTARGUMENT") = ""
-        page = b.Post("Appfunc/dataQuery.aspx", f)
-        Dim m = Regex.Match(RowOf(page, m_rt & "-proc"), "id=""delProc-\d+""[^>]*href=""javascript:" & PostBackOf)
-        Assert.True(m.Success)
-        f = Browser.HiddenFields(page)
-        f("__EVENTTARGET") = m.Groups(1).Value
-        f("__EVENTARGUMENT") = ""
-        b.Post("Appfunc/dataQuery.aspx", f)
+        Dim page = Click(Query(m_rt), PostBackOf & "[^>]*>下一页<")
+        Click(page, "id=""delProc-\d+""[^>]*href=""javascript:" & PostBackOf, RowOf(page, m_rt & "-proc"))
         Assert.Equal(0L, m_app.Store("SELECT count(*) FROM es_proc WHERE id = @p0", ids(2)))
     End Sub
 
