@@ -333,6 +333,15 @@ Public Class main_left_begin
                 oNode.ExpandedImageUrl = sImg
             End If
             nodes.Add(oNode)
+            ' A group marker (grpNode: a template, grpNode3: a view, grpNode1/grpNode2: a task's to-do/done list; its url
+            ' the template id or "<template>_<task>") becomes its node's source of children: the group tree that
+            ' GetTreeGrp answers, each group opening the node's list filtered by its values.
+            Dim oGrp As Xml.XmlElement = oMenu.SelectSingleNode("menu[starts-with(@text,'grpNode')]")
+            If Not oGrp Is Nothing Then
+                oNode.TreeNodeSrc = "../Appfunc/GetTreeGrp.aspx?flag=" & Val(Mid(oGrp.GetAttribute("text"), 8)) & _
+                    "&rtId=" & Server.UrlEncode(oGrp.GetAttribute("url")) & "&url=" & Server.UrlEncode(sUrl)
+                oMenu.RemoveChild(oGrp)
+            End If
             ' recurse.
             If oMenu.ChildNodes.Count > 0 Then
                 showTree(oNode.Nodes, oMenu)

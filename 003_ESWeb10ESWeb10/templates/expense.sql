@@ -3,7 +3,8 @@
 -- Template EXP "Expense claim": sheet 1 holds the claim (a one-row table), sheet 2 its items (a repeating table); the
 -- department and the kind of an item come from standard lists, the region from a tree; the title must be filled;
 -- a dynamic field (the item's detail); two pre-save rules; a process of two tasks (Fill, then Approve). The administrator (user 1) may fill it and read its cases.
-INSERT OR REPLACE INTO es_rt (id, name, menuPath) VALUES ('EXP', 'Expense claim', 'Finance');
+-- It is grouped (hasGrp): the left menu shows the claims' tree of Department and Region (Appfunc/GetTreeGrp.aspx).
+INSERT OR REPLACE INTO es_rt (id, name, menuPath, hasGrp) VALUES ('EXP', 'Expense claim', 'Finance', 1);
 -- Its workbook may be downloaded (Appfunc/downloadXl.aspx's 模板 lists it in Appfunc/ShowRt.aspx).
 INSERT OR REPLACE INTO es_rtprop (rtId, canDownLoad) VALUES ('EXP', 1);
 INSERT INTO es_rtclass (name, fullName) SELECT 'Finance', 'Finance' WHERE NOT EXISTS (SELECT 1 FROM es_rtclass WHERE fullName = 'Finance');

@@ -1,5 +1,6 @@
 ' Stand-in for the IE WebControls TreeView (Microsoft.Web.UI.WebControls): only the members that
-' 003's pages call. It renders the tree as nested lists of links that any browser shows.
+' 003's pages call. It renders the tree as nested lists of links that any browser shows; a node's source of children
+' (TreeNodeSrc, TREENODES XML) is fetched by a script on the client, as the real control's client does.
 Imports System.Collections.ObjectModel
 
 Public Class TreeNode
@@ -12,6 +13,8 @@ Public Class TreeNode
     ''' <summary>The node's kind (rendered as its class), and whether it shows a check box.</summary>
     Public Property Type As String = ""
     Public Property CheckBox As Boolean
+    ''' <summary>The URL of the TREENODES XML that gives the node's children (TREENODE: Text, NavigateUrl, Target; nested).</summary>
+    Public Property TreeNodeSrc As String = ""
     Public ReadOnly Property Nodes As New TreeNodeCollection
 End Class
 
@@ -40,6 +43,8 @@ Public Class TreeView
     Public Property ExpandedImageUrl As String = ""
     Public ReadOnly Property Nodes As New TreeNodeCollection
 
+    Private m_hasSrc As Boolean
+
     Public Event Expand(sender As Object, e As TreeViewClickEventArgs)
     Public Event SelectedIndexChange(sender As Object, e As TreeViewSelectEventArgs)
 
@@ -61,6 +66,19 @@ Public Class TreeView
 
     Protected Overrides Sub RenderContents(writer As HtmlTextWriter)
         RenderNodes(writer, Nodes)
+        ' Each node with a source (li[treenodesrc]) gets the TREENODE elements that it answers as nested lists of links,
+        ' opened where the node's own link opens.
+        If m_hasSrc Then writer.Write("<script>(function () {" &
+            "function add(li, x, t) { var ul = document.createElement('ul');" &
+            " for (var c = x.firstChild; c; c = c.nextSibling) { if (c.nodeName != 'TREENODE') continue;" &
+            " var n = document.createElement('li'), a = document.createElement('a'); a.href = c.getAttribute('NavigateUrl');" &
+            " a.target = c.getAttribute('Target') || t; a.appendChild(document.createTextNode(c.getAttribute('Text')));" &
+            " n.appendChild(a); ul.appendChild(n); add(n, c, t); }" &
+            " if (ul.firstChild) li.appendChild(ul); }" &
+            "var s = document.querySelectorAll('li[treenodesrc]');" &
+            "for (var i = 0; i < s.length; i++) (function (li) { var r = new XMLHttpRequest(); r.open('GET', li.getAttribute('treenodesrc'));" &
+            " r.onload = function () { add(li, new DOMParser().parseFromString(r.responseText, 'text/xml').documentElement, li.getElementsByTagName('a')[0].target); };" &
+            " r.send(); })(s[i]); })();</script>")
     End Sub
 
     Private Sub RenderNodes(writer As HtmlTextWriter, nodes As TreeNodeCollection)
@@ -69,6 +87,7 @@ Public Class TreeView
         For Each n In nodes
             If n.ID <> "" Then writer.AddAttribute(HtmlTextWriterAttribute.Id, n.ID)
             If n.Type <> "" Then writer.AddAttribute(HtmlTextWriterAttribute.Class, n.Type)
+            If n.TreeNodeSrc <> "" Then writer.AddAttribute("treenodesrc", n.TreeNodeSrc) : m_hasSrc = True
             writer.RenderBeginTag(HtmlTextWriterTag.Li)
             If n.CheckBox Then
                 writer.AddAttribute(HtmlTextWriterAttribute.Type, "checkbox")

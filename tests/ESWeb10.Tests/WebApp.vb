@@ -85,9 +85,10 @@ Partial Public Class Browser
     Private ReadOnly m_app As WebApp
     Private ReadOnly m_client As HttpClient
 
-    Public Sub New(app As WebApp)
+    Public Sub New(app As WebApp, Optional userAgent As String = Nothing)
         m_app = app
         m_client = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer, .AllowAutoRedirect = True})
+        If userAgent IsNot Nothing Then m_client.DefaultRequestHeaders.TryAddWithoutValidation("User-Agent", userAgent)
     End Sub
 
     Public Function [Get](url As String, Optional referer As String = Nothing) As String

@@ -325,13 +325,17 @@ Public Class WorkListTests
     End Sub
 
     <Fact>
-    Public Sub GroupTree_ListsTheTasksGroups_AndANodeFiltersTheList()
-        ExpCase("s " & m_rt, "Sales", m_aId, 1)
-        ExpCase("f " & m_rt, "Finance", m_aId, 1)
-        Dim tree = m_a.Get("Appfunc/GetTreeGrp.aspx?flag=1&rtId=EXP_1&url=" & Uri.EscapeDataString("../main/todolist.aspx?tid1=1&repref=EXP"))
+    Public Sub GroupTree_OfTheIEMenusTaskNode_ListsTheTasksGroups_AndANodeFiltersTheList()
+        Dim ie As New Browser(m_app, "Mozilla/4.0 (compatible; MSIE 8.0; Windows NT 6.1; Trident/4.0)")
+        Dim id = SignIn(ie)
+        ExpCase("s " & m_rt, "Sales", id, 1)
+        ExpCase("f " & m_rt, "Finance", id, 1)
+        Dim menu = ie.Get("main/left_begin.aspx", m_app.BaseUrl & "main/frameset.aspx")
+        Assert.DoesNotContain("grpNode", menu)
+        Dim tree = ie.Get(Web.HttpUtility.HtmlDecode(Regex.Match(menu, "treenodesrc=""\.\./([^""]+)""").Groups(1).Value))
         Assert.Contains("Text=""Finance""", tree)
         Dim nav = Web.HttpUtility.HtmlDecode(Regex.Match(tree, "Text=""Sales"" NavigateUrl=""\.\./([^""]+)""").Groups(1).Value)
-        Dim page = m_a.Get(nav)
+        Dim page = ie.Get(nav)
         Assert.Contains("s " & m_rt, page)
         Assert.DoesNotContain("f " & m_rt, page)
     End Sub
