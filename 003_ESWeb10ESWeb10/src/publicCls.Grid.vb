@@ -89,11 +89,15 @@ Partial Public Class publicCls
         page.Session("grpFilter") = root.OuterXml
     End Sub
 
-    ''' <summary>The common filter (getComFilter) as xml for the form tables: &lt;filter/&gt;, with start and end dates when set.</summary>
+    ''' <summary>
+    ''' The common filter (getComFilter) as xml for the form tables: &lt;filter/&gt;, with start and end dates when set, in
+    ''' the group that the list was opened on (Session("grpFilter")).
+    ''' </summary>
     Public Shared Function getComFilterXml(ByRef thisConn As connInfo, ByVal page As Page) As String
         Dim s As String = getComFilter(thisConn, page)
         If s = "no" Then Return s
         Dim doc As New XmlDocument, root As XmlElement = doc.CreateElement("filter")
+        If CStr(page.Session("grpFilter")) <> "" Then doc.LoadXml(page.Session("grpFilter")) : root = doc.DocumentElement
         Dim d As String() = s.Split(","c)
         If d.Length = 2 Then
             root.SetAttribute("start", d(0))

@@ -173,7 +173,8 @@ Namespace ESCore
 
         ''' <summary>
         ''' The group tree of this table: the distinct values of its list and tree fields (columns F&lt;id&gt;, in cell
-        ''' order) in the rows of the user's to-do work items at task taskId (withFlow not 0), or of all the template's cases.
+        ''' order) in the rows of the user's to-do (withFlow 1) or done (2) work items at task taskId, or of all the template's
+        ''' cases (0).
         ''' </summary>
         Public Function GetGrpTree(ByVal userId As String, ByVal withFlow As Integer, ByVal taskId As Long, ByRef rest As String, Optional ByVal p5 As Object = Nothing) As IRecordset
             If Not InSession() Then Return Nothing
@@ -181,7 +182,7 @@ Namespace ESCore
             Dim grp = Fields.Where(Function(f) f.stdName <> "").Select(Function(f) "coalesce(d.F" & f.Id & ",'') as F" & f.Id).ToList()
             If grp.Count = 0 Then Return New Recordset(New DataTable)
             Dim args As New List(Of Object), withWi As Boolean
-            Dim from As String = Source(userId, "", If(withFlow <> 0, CInt(taskId), 0), If(withFlow <> 0, CESEnum_wiState.es_wiTodo, CESEnum_wiState.wiState_ALL), "", args, withWi)
+            Dim from As String = Source(userId, "", If(withFlow <> 0, CInt(taskId), 0), CType(withFlow, CESEnum_wiState), "", args, withWi)
             Return New Recordset(Store.Query("select distinct " & String.Join(", ", grp) & from & " order by " & String.Join(", ", Enumerable.Range(1, grp.Count)), args.ToArray()))
         End Function
     End Class

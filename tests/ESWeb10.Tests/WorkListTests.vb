@@ -318,6 +318,7 @@ Public Class WorkListTests
         Dim page = m_a.Get("Appfunc/havedone.aspx?tid=1&repref=EXP")
         Assert.Contains("done " & m_rt, page)
         Assert.DoesNotContain("todo " & m_rt, page)
+        Assert.DoesNotContain("done " & m_rt, m_a.Get("Appfunc/havedone.aspx?tid=1&repref=EXP&fldId=F2_$&fldV=Finance_$"))
         Dim past = Date.Today.AddDays(-10).ToString("yyyy-MM-dd"), yesterday = Date.Today.AddDays(-1).ToString("yyyy-MM-dd")
         page = m_a.PostBack("Appfunc/DoWiCond.aspx", New Dictionary(Of String, String) From {
             {"cond", "rboCond"}, {"txtStartDate", past}, {"txtEndDate", yesterday}, {"btnQry", "查询"}})
