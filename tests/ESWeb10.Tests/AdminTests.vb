@@ -81,6 +81,13 @@ Public Class AdminTests
     End Sub
 
     <Fact>
+    Public Sub Departments_UpperPickerOfSysDept_OffersTheCompany_SoASecondTopOneCanBeMade()
+        Dim b = m_app.Admin()
+        Dim page = b.Get("sys/sysDept.aspx?superDeptId=" & Dept("Up", "0") & "&superDeptName=Up")
+        Assert.Contains("value=""T0""", b.Get("sys/" & Regex.Match(page, "sysSelectDepts\.aspx\?[^']*").Value))
+    End Sub
+
+    <Fact>
     Public Sub DeptAdmin_SavesTheTickedAdministrator()
         Dim b = m_app.Admin()
         Dim d = Dept("Adm", "0")

@@ -2,8 +2,8 @@
 <!DOCTYPE html>
 <html><head><meta charset="utf-8" /><title>部门</title><link rel="stylesheet" href="../css/es.css" />
 <script>
-// The upper department, picked in sysSelectDepts.
-function selectDept() { window.open('sysSelectDepts.aspx?noMulti=1&dept=' + document.getElementById('hidSuperId').value, 'depts', 'width=360,height=420'); }
+// The upper department, picked in sysSelectDepts from the company (department 0) down: the company makes a top one.
+function selectDept() { window.open('sysSelectDepts.aspx?noMulti=1&rootDeptId=0&dept=' + document.getElementById('hidSuperId').value, 'depts', 'width=360,height=420'); }
 function ReturnSelectDepts(ids, names) { if (ids == '') return; document.getElementById('hidSuperId').value = ids; document.getElementById('txtSuperDept').value = names; }
 </script></head>
 <body><form id="Form1" runat="server">
