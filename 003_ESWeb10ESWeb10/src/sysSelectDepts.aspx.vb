@@ -126,6 +126,7 @@ Public Class sysSelectDepts
                 Next
                 Dim rootNode As nodeValue = oNodes.Item(sTopKey)
                 nodes = rootNode.children
+                If nodes Is Nothing Then Exit Sub
                 Dim sNode As String
                 '生成树
                 For Each sNode In nodes

@@ -88,6 +88,17 @@ Public Class AdminTests
     End Sub
 
     <Fact>
+    Public Sub DeptPicker_WithNoDepartmentButTheCompany_ShowsAnEmptyTree()
+        ' The departments of other tests are outer ones for a moment: the inner list holds the company only.
+        m_app.Store("UPDATE es_dept SET isOuter = 2 WHERE isOuter = 0 AND id <> 0")
+        Try
+            Assert.DoesNotContain("tvTreeView_0", m_app.Admin().Get("sys/sysSelectDepts.aspx?noMulti=1"))
+        Finally
+            m_app.Store("UPDATE es_dept SET isOuter = 0 WHERE isOuter = 2")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DeptAdmin_SavesTheTickedAdministrator()
         Dim b = m_app.Admin()
         Dim d = Dept("Adm", "0")
