@@ -211,6 +211,11 @@ Public Class AdminTests
     End Sub
 
     <Fact>
+    Public Sub TmpSet_GivesItsFrameTheRoomOfThePage()
+        Assert.Matches("<iframe id=""frmGrd"" style=""width:100%;height:\d+vh", m_app.Admin().Get("sys/sysTmpSet.aspx"))
+    End Sub
+
+    <Fact>
     Public Sub TemplateRights_OfARole_GiveItsUsersTheMenu()
         Dim rt = "M" & m_tag, r = Role("Fillers")
         m_app.Store("INSERT INTO es_rt (id, name, menuPath) VALUES (@p0, @p0, '')", rt)

@@ -10,5 +10,5 @@ function nodeClicked(a) {
 </script></head>
 <body><form id="Form1" runat="server">
   <asp:TreeView ID="tvTreeView" runat="server" />
-  <iframe id="frmGrd" runat="server"></iframe>
+  <iframe id="frmGrd" runat="server" style="width:100%;height:95vh;border:0"></iframe>
 </form></body></html>
