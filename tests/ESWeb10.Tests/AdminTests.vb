@@ -81,6 +81,24 @@ Public Class AdminTests
     End Sub
 
     <Fact>
+    Public Sub Departments_UpperPickerOfSysDept_OffersTheCompany_SoASecondTopOneCanBeMade()
+        Dim b = m_app.Admin()
+        Dim page = b.Get("sys/sysDept.aspx?superDeptId=" & Dept("Up", "0") & "&superDeptName=Up")
+        Assert.Contains("value=""T0""", b.Get("sys/" & Regex.Match(page, "sysSelectDepts\.aspx\?[^']*").Value))
+    End Sub
+
+    <Fact>
+    Public Sub DeptPicker_WithNoDepartmentButTheCompany_ShowsAnEmptyTree()
+        ' The departments of other tests are outer ones for a moment: the inner list holds the company only.
+        m_app.Store("UPDATE es_dept SET isOuter = 2 WHERE isOuter = 0 AND id <> 0")
+        Try
+            Assert.DoesNotContain("tvTreeView_0", m_app.Admin().Get("sys/sysSelectDepts.aspx?noMulti=1"))
+        Finally
+            m_app.Store("UPDATE es_dept SET isOuter = 0 WHERE isOuter = 2")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DeptAdmin_SavesTheTickedAdministrator()
         Dim b = m_app.Admin()
         Dim d = Dept("Adm", "0")
@@ -190,6 +208,11 @@ Public Class AdminTests
         f("btnOk") = "确定"
         Assert.Contains("closeAcl", PostOn(b, url, page, f))
         Assert.Equal(1L, m_app.Store("SELECT count(*) FROM es_tmpdesigner WHERE rtId = @p0 AND userId = 1 AND dgn <> 0", rt))
+    End Sub
+
+    <Fact>
+    Public Sub TmpSet_GivesItsFrameTheRoomOfThePage()
+        Assert.Matches("<iframe id=""frmGrd"" style=""width:100%;height:\d+vh", m_app.Admin().Get("sys/sysTmpSet.aspx"))
     End Sub
 
     <Fact>
