@@ -236,6 +236,7 @@ Namespace ESCore
                 For Each s As Object() In sends
                     Store.Command(c, "insert into es_wi (rtId, wftId, wftName, userId, state, rcId, procId, prevWiId, creBy, creDate, isFirst) values (@p0,@p1,@p2,@p3,1,@p4,@p5,@p6,@p7,@p8,@p9)",
                                   {rtId, s(0), s(1), s(2), rcId, procId, Val(wiId), UserId, Store.Now(), If(s Is sends(0) AndAlso first IsNot Nothing, 2, 0)}).ExecuteNonQuery()
+                    SendMsg(c, s(2), rtId, s(1))
                 Next
                 For Each v In rows
                     Store.Command(c, "insert into es_casev (rcId, tabId, rn, fldId, v) values (@p0,@p1,@p2,@p3,@p4)", {Val(rcId), v(0), v(1), v(2), v(3)}).ExecuteNonQuery()
@@ -255,6 +256,12 @@ Namespace ESCore
             If Store.Scalar("select count(*) from es_wi where id=@p0 and state=1", Val(wiId)) > 0 Then Return True
             Return Fail(24575, "The work item has been done already: " & wiId)
         End Function
+
+        ''' <summary>Leaves user toId (when he is not the user) a message from the user that template rtId's task has come to him.</summary>
+        Private Sub SendMsg(ByVal c As SqliteConnection, ByVal toId As Object, ByVal rtId As String, ByVal task As Object)
+            Store.Command(c, "insert into es_msg (userId, fromName, body, sendTime) select @p0, u.name, r.name || ' - ' || @p3, @p4 from es_user u, es_rt r where u.id=@p1 and r.id=@p2 and @p0<>@p1",
+                          {toId, UserId, rtId, task, DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss.fff")}).ExecuteNonQuery()
+        End Sub
 
         ''' <summary>ok: work item wiId of case rcId may still be saved (it is to do).</summary>
         Public Function checkoutState(ByVal rcId As String, ByVal wiId As String, ByVal sesId As String, ByRef ok As Boolean) As Boolean
@@ -300,6 +307,7 @@ Namespace ESCore
                 Store.Command(c, "update es_wi set state=2, comDate=@p1, comBy=@p2 where id=@p0", {Val(wiId), Store.Now(), UserId}).ExecuteNonQuery()
                 Store.Command(c, "insert into es_wi (rtId, wftId, wftName, userId, state, rcId, procId, prevWiId, creBy, creDate, isFirst, state1) values (@p0,@p1,@p2,@p3,1,@p4,@p5,@p6,@p7,@p8,@p9,2)",
                               {rtId, prev("wftId"), prev("wftName"), prev("userId"), prev("rcId"), prev("procId"), prev("prevWiId"), UserId, Store.Now(), prev("isFirst")}).ExecuteNonQuery()
+                SendMsg(c, prev("userId"), rtId, prev("wftName"))
                 tr.Commit()
             End Using
             prompt = ""

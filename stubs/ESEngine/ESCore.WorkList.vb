@@ -91,7 +91,7 @@ Namespace ESCore
             text = ""
             If Not InSession() Then Return 0
             Dim l As New List(Of String)
-            For Each r As DataRow In Store.Query("select fromName, body from es_msg where userId=@p0 and sendTime>@p1 order by sendTime, id", Val(userId), since.ToString("yyyy-MM-dd HH:mm:ss")).Rows
+            For Each r As DataRow In Store.Query("select fromName, body from es_msg where userId=@p0 and sendTime>@p1 order by sendTime, id", Val(userId), since.ToString("yyyy-MM-dd HH:mm:ss.fff")).Rows
                 l.Add(r("fromName") & ": " & r("body"))
             Next
             text = String.Join(vbCrLf, l)
