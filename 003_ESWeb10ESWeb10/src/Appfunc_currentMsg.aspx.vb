@@ -24,6 +24,8 @@ Public Class Appfunc_currentMsg
                 ViewState("SearchMsgTime") = 900
             End If
         End If
+        ' The page comes back on its own once the time is past (DateDiff below must exceed it).
+        Response.AddHeader("Refresh", ViewState("SearchMsgTime") + 1)
 
         If DateDiff(DateInterval.Second, CDate(Session("lastTime")), Now) > ViewState("SearchMsgTime") Then
             getMsgNum()

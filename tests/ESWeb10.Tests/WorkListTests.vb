@@ -211,12 +211,13 @@ Public Class WorkListTests
     End Sub
 
     <Fact>
-    Public Sub CurrentMsg_PopsTheNewMessages()
-        m_a.Get("Appfunc/currentMsg.aspx")
+    Public Sub CurrentMsg_InTheFrameset_PopsTheMessageOfAStepSentOn()
+        Assert.Contains("src=""../Appfunc/currentMsg.aspx""", m_b.Get("main/frameset.aspx"))
+        m_b.Get("Appfunc/currentMsg.aspx")
+        SendOn("msg " & m_rt, m_bId)
         Threading.Thread.Sleep(11000)
-        m_app.Store("INSERT INTO es_msg (userId, fromName, body, sendTime) VALUES (@p0, 'Boss', 'See me', datetime('now', 'localtime'))", m_aId)
-        Dim page = m_a.Get("Appfunc/currentMsg.aspx")
-        Assert.Contains("popmsg(""您有1条新消息"",""Boss:&nbsp;See&nbsp;me"")", page)
+        Dim from = CStr(m_app.Store("SELECT name FROM es_user WHERE id = @p0", m_aId)).Replace(" ", "&nbsp;")
+        Assert.Contains("popmsg(""您有1条新消息"",""" & from & ":&nbsp;Expense&nbsp;claim&nbsp;-&nbsp;Approve"")", m_b.Get("Appfunc/currentMsg.aspx"))
     End Sub
 
     <Fact>
@@ -358,15 +359,20 @@ Public Class WorkListTests
         Assert.Contains("<option value=""" & m_aId & """>", m_a.Get("Appfunc/SelGrid.aspx?p=Dept&u=0&s=&r=EXP"))
     End Sub
 
+    ''' <summary>A claim's step of user a saved through SaveDialog and sent on to userId: the dialog's answer.</summary>
+    Private Function SendOn(title As String, userId As Long) As String
+        Dim d = SaveDialog(title)
+        Dim f = Browser.HiddenFields(d.page)
+        f(Regex.Match(d.page, "name=""(GridUser\$\w+\$txtUser)""").Groups(1).Value) = CStr(userId)
+        f("hidMbHasNextTask") = "1"
+        f("__EVENTTARGET") = "btnSave"
+        Return m_a.Post(d.url, f)
+    End Function
+
     <Fact>
     Public Sub SendOn_FromTheTodoList_GoesBackToIt()
         m_a.Get("main/Framemain.aspx") ' the frameset's main frame
-        Dim d = SaveDialog("back " & m_rt)
-        Dim f = Browser.HiddenFields(d.page)
-        f(Regex.Match(d.page, "name=""(GridUser\$\w+\$txtUser)""").Groups(1).Value) = CStr(m_aId)
-        f("hidMbHasNextTask") = "1"
-        f("__EVENTTARGET") = "btnSave"
-        Assert.Contains("parent.handleSaveResponse('../Main/todoViews.aspx?", m_a.Post(d.url, f))
+        Assert.Contains("parent.handleSaveResponse('../Main/todoViews.aspx?", SendOn("back " & m_rt, m_aId))
         Assert.Contains("<title>待办工作</title>", m_a.Get("Main/todoViews.aspx"))
     End Sub
 

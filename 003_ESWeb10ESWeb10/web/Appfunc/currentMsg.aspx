@@ -1,6 +1,6 @@
 <%@ Page Language="C#" AutoEventWireup="false" Inherits="ESWeb10.ESWeb10.Appfunc_currentMsg" %>
 <!DOCTYPE html>
-<html><head><meta charset="utf-8" /><title>消息</title>
+<html><head><meta charset="utf-8" /><title>消息</title><link rel="stylesheet" href="../css/es.css" />
 <script type="text/javascript">
 function popmsg(title, text) {
   var d = document.getElementById('msg');
