@@ -211,8 +211,10 @@ Public Class AdminTests
     End Sub
 
     <Fact>
-    Public Sub TmpSet_GivesItsFrameTheRoomOfThePage()
-        Assert.Matches("<iframe id=""frmGrd"" style=""width:100%;height:\d+vh", m_app.Admin().Get("sys/sysTmpSet.aspx"))
+    Public Sub TmpSet_GivesItsFramesTheRoomOfThePage()
+        Dim admin = m_app.Admin()
+        Assert.Matches("height:calc\(100vh[^>]*>[\s\S]*<iframe id=""frmGrd"" style=""flex:1", admin.Get("sys/sysTmpSet.aspx"))
+        Assert.Matches("height:calc\(100vh[^>]*>[\s\S]*<iframe id=""frmAcl"" name=""frmAcl"" src=""about:blank"" style=""flex:1", admin.Get("sys/sysShowTmpList.aspx?n=T-1"))
     End Sub
 
     <Fact>

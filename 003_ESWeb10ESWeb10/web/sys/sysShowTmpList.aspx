@@ -18,9 +18,9 @@ function openAcl(page) {
 // sysTmpAuth and sysTmpDesigner, opened in frmAcl, call this when they are done.
 function closeAcl() { document.getElementById('frmAcl').src = 'about:blank'; }
 </script></head>
-<body><form id="Form1" runat="server">
+<body><form id="Form1" runat="server" style="display:flex;flex-direction:column;align-items:flex-start;height:calc(100vh - 16px)">
   <div id="divTmps" runat="server"></div>
-  <input type="button" id="btnAuth" value="权限" onclick="openAcl('sysTmpAuth.aspx')" />
-  <input type="button" id="btnDesigner" value="设计者" onclick="openAcl('sysTmpDesigner.aspx')" />
-  <iframe id="frmAcl" name="frmAcl" src="about:blank" style="width:100%;height:420px;border:0"></iframe>
+  <div><input type="button" id="btnAuth" value="权限" onclick="openAcl('sysTmpAuth.aspx')" />
+  <input type="button" id="btnDesigner" value="设计者" onclick="openAcl('sysTmpDesigner.aspx')" /></div>
+  <iframe id="frmAcl" name="frmAcl" src="about:blank" style="flex:1;width:100%;border:0"></iframe>
 </form></body></html>

@@ -8,7 +8,7 @@ function nodeClicked(a) {
   document.getElementById('frmGrd').src = 'sysShowTmpList.aspx?n=' + encodeURIComponent(a.getAttribute('value') || '');
 }
 </script></head>
-<body><form id="Form1" runat="server">
+<body><form id="Form1" runat="server" style="display:flex;flex-direction:column;align-items:flex-start;height:calc(100vh - 16px)">
   <asp:TreeView ID="tvTreeView" runat="server" />
-  <iframe id="frmGrd" runat="server" style="width:100%;height:95vh;border:0"></iframe>
+  <iframe id="frmGrd" runat="server" style="flex:1;width:100%;border:0"></iframe>
 </form></body></html>
