@@ -40,7 +40,7 @@ Public Class Appfunc_main
             ViewState("k") = book.kk
             ViewState("aepUrl") = If(Request.QueryString("aepUrl"), "")
             btnSave.Visible = Not book.IsReadOnly
-            If book.WiId <> "" AndAlso Not book.IsReadOnly Then litSave = String.Format("<a id=""lnkBack"" href=""{0}&amp;submit=btnUntreadWi"">退回</a>", HttpUtility.HtmlAttributeEncode(PreSaveUrl(book)))
+            If book.WiId <> "" AndAlso Not book.IsReadOnly Then litSave = String.Format("<a id=""lnkBack"" href=""{0}&amp;submit=btnUntreadWi"" target=""preSave"">退回</a><iframe name=""preSave"" id=""preSave"" style=""display:none""></iframe>", HttpUtility.HtmlAttributeEncode(PreSaveUrl(book)))
         End If
         Dim books As Hashtable = Session("bookDatas")
         If books Is Nothing OrElse Not books.ContainsKey(ViewState("k")) Then
