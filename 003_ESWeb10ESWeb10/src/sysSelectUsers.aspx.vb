@@ -259,6 +259,7 @@ Public Class sysSelectUsers
             Next
 
             oValue = oNodes.Item(sTopKey)
+            If oValue.children Is Nothing Then Exit Sub
             For Each sChildKey In oValue.children
                 showTree(Me.tvTreeView.Nodes, oNodes, sChildKey)
             Next

@@ -88,11 +88,12 @@ Public Class AdminTests
     End Sub
 
     <Fact>
-    Public Sub DeptPicker_WithNoDepartmentButTheCompany_ShowsAnEmptyTree()
+    Public Sub DeptAndUserPickers_WithNoDepartmentButTheCompany_ShowAnEmptyTree()
         ' The departments of other tests are outer ones for a moment: the inner list holds the company only.
         m_app.Store("UPDATE es_dept SET isOuter = 2 WHERE isOuter = 0 AND id <> 0")
         Try
             Assert.DoesNotContain("tvTreeView_0", m_app.Admin().Get("sys/sysSelectDepts.aspx?noMulti=1"))
+            Assert.Contains("Administrator", m_app.Admin().Get("sys/sysSelectUsers.aspx"))
         Finally
             m_app.Store("UPDATE es_dept SET isOuter = 0 WHERE isOuter = 2")
         End Try

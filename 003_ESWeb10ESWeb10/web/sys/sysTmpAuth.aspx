@@ -12,8 +12,9 @@ function setCurruntRow(n) {
 function delItem() { var t = $('tbAcl'); if (t && curRow < t.rows.length) { t.deleteRow(curRow); setCurruntRow(Math.min(curRow, t.rows.length - 1)); } }
 // A new row of the rights table (26 fields, as the server writes them): read right only, all departments.
 function addRow(type, id, name) {
-  var t = $('tbAcl'), r = t.insertRow(-1), n = t.rows.length - 1;
+  var t = $('tbAcl'), n = t.rows.length;
   for (var i = 1; i < n; i++) { var c = t.rows[i].cells; if (c[25].innerText == type && c[20].innerText == id) return; }
+  var r = t.insertRow(-1);
   var v = [type == '0' ? '角色' : '用户', name, '0', '', '全部部门', 'False', 'False', 'False', 'False', 'True', 'False', 'False', 'False',
            '0', 'False', 'False', 'False', '', '', '', id, 'False', '', '', '', type];
   for (var i = 0; i < v.length; i++) {
