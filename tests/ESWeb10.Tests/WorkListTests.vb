@@ -214,6 +214,7 @@ Public Class WorkListTests
     Public Sub CurrentMsg_InTheFrameset_PopsTheMessageOfAStepSentOn()
         Assert.Contains("src=""../Appfunc/currentMsg.aspx""", m_b.Get("main/frameset.aspx"))
         m_b.Get("Appfunc/currentMsg.aspx")
+        Assert.Equal("11", m_b.LastHeaders.GetValues("Refresh").Single()) ' it comes back on its own past searchMsgTime (10)
         SendOn("msg " & m_rt, m_bId)
         Threading.Thread.Sleep(11000)
         Dim from = CStr(m_app.Store("SELECT name FROM es_user WHERE id = @p0", m_aId)).Replace(" ", "&nbsp;")
