@@ -262,15 +262,17 @@ namespace EsXlFunc
 
             // Open the HKEY_CLASSES_ROOT\CLSID\{...clsid....}\Programmable in the regsitry
             // for writing.  If the key does not exist, create it.
-            Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(GetSubKeyName(type, "Programmable"));
+            Microsoft.Win32.Registry.ClassesRoot.CreateSubKey(GetSubKeyName(type, "Programmable"))?.Dispose();
 
             // The key is opened with write access and used without a null check; registration
             // assumes the InprocServer32 key already exists under this CLSID, otherwise SetValue
             // throws.
-            Microsoft.Win32.RegistryKey key = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(GetSubKeyName(type, "InprocServer32"), true);
-            // Sets the default (unnamed) value so the class loads in-process through the runtime
-            // shim in the system directory.
-            key.SetValue("", System.Environment.SystemDirectory + @"\mscoree.dll", Microsoft.Win32.RegistryValueKind.String);
+            using (Microsoft.Win32.RegistryKey key = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(GetSubKeyName(type, "InprocServer32"), true))
+            {
+                // Sets the default (unnamed) value so the class loads in-process through the runtime
+                // shim in the system directory.
+                key.SetValue("", System.Environment.SystemDirectory + @"\mscoree.dll", Microsoft.Win32.RegistryValueKind.String);
+            }
         }
 
         [ComUnregisterFunction]
