@@ -216,6 +216,7 @@ Public Class AgentSet
 
             hidAllTmpIds.Value = sTmpIdsT
         Catch ex As Exception
+            Throw New Exception(ex.ToString)
         End Try
     End Sub
 
@@ -296,7 +297,7 @@ Public Class AgentSet
                 .AgentUsers = xmlDocEle.OuterXml
                 If .Save() = False Then
                     errWindow.errDebug(Me, .errNumber, .errDescription, True)
-
+                    Exit Sub
                 End If
             End With
             Response.Write("<Script type='text/javascript' language='javascript'>alert('" & mRm.GetString("S00554") & "')</script>")
