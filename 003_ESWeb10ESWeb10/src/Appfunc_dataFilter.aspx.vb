@@ -101,7 +101,7 @@ Public Class Appfunc_dataFilter
                 Else
                     Itemdata = CStr(1)
                 End If
-                Call setTabCondContent(dtName, DispName, "", "", "", liststd.ds.dtId, .FldId, 0, .BaseType, "")
+                Call setTabCondContent(dtName, DispName, "", "", "", liststd.ds.dtId, .FldId, 0, .BaseType, Itemdata)
             End With
         Next
     End Sub
