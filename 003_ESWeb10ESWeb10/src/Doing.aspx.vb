@@ -15,6 +15,8 @@ Partial Public Class Appfunc_Doing
     Private miOrdBy As Long = 0
     '用于记录每行的字节数，计算字段宽度
     Private varrayList As New ArrayList
+    '当前查询的记录总数
+    Private miRecordCount As Integer = 0
     Private thisstyle As inc.styleInfo
     ' 创建一个维护所有列的索引的结构
     Dim thisColIndex As colIndex
@@ -182,6 +184,7 @@ Partial Public Class Appfunc_Doing
             If iRecordcount = 0 Then
                 iRecordcount = rs.TotalCount
             End If
+            miRecordCount = iRecordcount
             showGrid(dbGrid1, rs)
             Exit Sub
         End If
@@ -221,9 +224,9 @@ Partial Public Class Appfunc_Doing
                 End If
             Next
             Dim iPageSize As Integer = thisstyle.pageSize
-            ' strfieldsize holds whatever GetHiddenCols left in it and is shown as the record
-            ' total; the same variable is reused for the width at 415.
-            lblRecordNum.Text = strfieldsize
+            ' The record total comes from the loader; strfieldsize is reused for the width at
+            ' 415.
+            lblRecordNum.Text = miRecordCount
             ' At least one page even with no rows, e.g. 45 records at page size 20 gives
             ' Ceiling(2.25) = 3 pages and 0 records gives 1.
             ViewState("PageCount") = Math.Max(1, Math.Ceiling(CDbl(lblRecordNum.Text) / iPageSize))
@@ -463,12 +466,14 @@ Partial Public Class Appfunc_Doing
             Exit Sub
         End If
 
-        ' When nothing succeeded there is no message and no refresh.
+        ' When nothing succeeded the grid is reloaded and the last error is shown.
         If successedNumber > 0 Then
             errWindow.innerScript(Me, "alert('" + PubWeb.rmFunc(mRm.GetString("S24577"), selectCount, successedNumber) + "');", "JavaScript", "showMsgClientScript")
             setDbGrid()
             Exit Sub
         End If
+        setDbGrid()
+        errWindow.errDebug(Me, em.errNumber - VBObjectError, em.errDescription, True)
     End Sub
 
 End Class
