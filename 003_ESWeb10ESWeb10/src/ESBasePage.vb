@@ -37,7 +37,7 @@ Public MustInherit Class ESBasePage
         Catch ex As Exception
             ' Any failure while detecting the browser language falls back to the configured
             ' DefaultCulture.
-            Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.CreateSpecificCulture(System.Configuration.ConfigurationManager.AppSettings("DefaultCulture"))
+            Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.CreateSpecificCulture(WebPubFunc.GetSettings("DefaultCulture", "zh-cn"))
         End Try
         ' UI culture follows CurrentCulture, so resource lookups and formatting use one language.
         Thread.CurrentThread.CurrentUICulture = Thread.CurrentThread.CurrentCulture
