@@ -11,7 +11,13 @@ Partial Public Class RequestUrl_openLinkBlank
             Dim strNewUrl As String = Request.QueryString("newUrl")
             If Not String.IsNullOrEmpty(strNewUrl) Then
                 strNewUrl = strNewUrl.Replace("|", "&")
-                Response.Redirect(strNewUrl)
+                Dim targetUri As Uri = Nothing
+                '由 openLink 转来的是模板设定的链接地址（可在外站），直接请求只转到本站
+                If Not Context.Handler Is Me Then
+                    Response.Redirect(strNewUrl)
+                ElseIf Uri.TryCreate(Request.Url, strNewUrl, targetUri) AndAlso String.Equals(targetUri.Authority, Request.Url.Authority, StringComparison.OrdinalIgnoreCase) Then
+                    Response.Redirect(targetUri.AbsoluteUri)
+                End If
             End If
         End If
 
