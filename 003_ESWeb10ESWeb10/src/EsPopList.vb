@@ -103,6 +103,7 @@ Public Class EsPopList
             a_oList.conn(thisConn.m_state)
             If Not a_oList.GetOne(2, m_sName) Then
                 m_err.CheckExecIsOk(a_oList, "")
+                a_oList = Nothing
                 Return False
             End If
         End If
@@ -353,7 +354,7 @@ Public Class EsPopList
 
                         Next
 
-                        t_node.SetAttribute("rn", CStr(vs.Length))
+                        t_node.SetAttribute("rn", CStr(Math.Max(CInt(t_node.GetAttribute("rn")), vs.Length)))
                     Else
 
                         node = moRcXml.CreateElement("f")
@@ -392,7 +393,9 @@ Public Class EsPopList
             Dim rds As ESCommon.IRecordset
             Dim dataFilter As String = getDataFilter()
 
-            GetSpecOfList(m_oTabs, m_sExpSpec)
+            If Not GetSpecOfList(m_oTabs, m_sExpSpec) Then
+                Return False
+            End If
             rds = a_oList.Execute(m_sExpSpec, pageSize, pageIndexBaseOne, m_sGrpFilter, dataFilter _
                                     , thisBook.RtId, thisBook.kk, thisConn.localDBKey, "", 0, _
                                     totalNum, GetFilter(filter))
