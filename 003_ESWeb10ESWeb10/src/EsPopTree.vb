@@ -178,7 +178,7 @@ Friend Class EsPopTree
                    If Not m_oF Is Nothing Then Exit For
                Next
            End If
-           If m_oF.stdType = CESEnum_StdType.CES_Dynamic Then              '¶¯Ì¬Ê÷¸Ä±ä±ê×¼ÐÅÏ¢
+           If Not m_oF Is Nothing AndAlso m_oF.stdType = CESEnum_StdType.CES_Dynamic Then              '¶¯Ì¬Ê÷¸Ä±ä±ê×¼ÐÅÏ¢
                EsWebCore.SetFldStdInfoOnDynamic(m_oF, treeName, CESEnum_StdType.CES_Tree)
            End If
            If Not m_oF Is Nothing Then
