@@ -175,10 +175,9 @@ Public Class EsWebCore
 
             Next
             f_delLocalTabBykk(delTabStrs, thisBook.kk, thisConn.localDba)
+            thisConn.localDba.CommitTrans()
         Catch ex As System.Exception
             thisConn.localDba.RollbackTrans()
-        Finally
-            thisConn.localDba.CommitTrans()
         End Try
     End Sub
 
@@ -210,11 +209,15 @@ Public Class EsWebCore
             End If
             esmObj.TerminateSession(thisConn.m_state.sesId)
             PubWeb.ReleaseComObject(esmObj)
-            If Not thisConn.localDba Is Nothing Then
-                thisConn.localDba.CloseConn()
-                thisConn.localDba = Nothing
-            End If
         Catch ex As Exception
+        Finally
+            Try
+                If Not thisConn.localDba Is Nothing Then
+                    thisConn.localDba.CloseConn()
+                    thisConn.localDba = Nothing
+                End If
+            Catch ex2 As Exception
+            End Try
         End Try
         GC.Collect()
     End Sub
