@@ -61,7 +61,10 @@ Public Class getTreeGrp
             rs = GetViewRs()
         End If
         If rs Is Nothing Then Return
-        If rs.TotalCount = 0 Then Return
+        If rs.TotalCount = 0 Then
+            ReleaseComObject(rs)
+            Return
+        End If
         setGrpMenu(moRoot, rs, msUrl)
         ReleaseComObject(rs)
     End Sub
@@ -82,6 +85,7 @@ Public Class getTreeGrp
 
         rs = oTable.GetGrpTree(thisConn.m_state.userId, miWithflow, mlTaskId, sRest)
         If oTable.errNumber Then
+            ReleaseComObject(oTables)
             Err.Raise(oTable.errNumber, , oTable.errDescription)
         End If
         If rs IsNot Nothing AndAlso rs.TotalCount <> 0 Then
@@ -89,6 +93,7 @@ Public Class getTreeGrp
             If rs IsNot Nothing Then Return rs
             Return rs
         End If
+        ReleaseComObject(oTables)
         Return rs
     End Function
 
@@ -107,6 +112,7 @@ Public Class getTreeGrp
         If rs IsNot Nothing AndAlso rs.RowCount <> 0 Then
             If rs IsNot Nothing Then Return rs
         End If
+        ReleaseComObject(rs)
         Return Nothing
     End Function
 
