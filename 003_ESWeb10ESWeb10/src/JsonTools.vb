@@ -107,7 +107,7 @@ Friend Class JsonTools
         ' doubled again.
         s = s.Replace("\", "\\")
         'Replace crln
-        s = s.Replace(vbCrLf, "\n\r")
+        s = s.Replace(vbCrLf, "\r\n")
         '换行
         s = s.Replace(vbLf, "\n")
         '行首
