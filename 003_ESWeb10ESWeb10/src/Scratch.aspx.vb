@@ -118,7 +118,7 @@ Public Class Scratch
                     Exit For
                 End If
             Next
-            If oRtfFld.stdType = ESCore.CESEnum_StdType.ESS_TREEWEB_CTRL_TREE_ Then
+            If Not oRtfFld Is Nothing AndAlso oRtfFld.stdType = ESCore.CESEnum_StdType.ESS_TREEWEB_CTRL_TREE_ Then
                 EsWebCore.SetFldStdInfoOnDynamic(oRtfFld, msTreeName, ESCore.CESEnum_StdType.ESS_TREEWEB_CTRL_POPTREE_)
             End If
             If Not oRtfFld Is Nothing Then
@@ -407,6 +407,7 @@ Public Class Scratch
                 ByRef maxSelNum As Long)
         Dim oXmlElmt As Xml.XmlElement
         If Not oTree.multiSelect Then Exit Sub
+        If moTpRoot Is Nothing Then Exit Sub
         oXmlElmt = moTpRoot.SelectSingleNode("ts/t/f[@i='" & msRtfId & "']")
         If oXmlElmt Is Nothing Then Exit Sub
         fillStyle = oXmlElmt.ParentNode.Attributes.GetNamedItem("s").Value  '这个表可能也是有填充方式
