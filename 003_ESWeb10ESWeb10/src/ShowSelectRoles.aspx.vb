@@ -42,7 +42,6 @@ Public Class ShowSelectRoles
     Private Sub GetCanSel()
         If ViewState("rolesCanSel") = "" Then Exit Sub
 
-        On Error Resume Next
         Dim Arr As String() = Split(ViewState("rolesCanSel"), ",")
         Dim i As Integer
         Dim tmps As String
