@@ -25,6 +25,11 @@ Public Class WebPubFunc
                 If request.Cookies(name)(key).Equals(val) Then Return
             End If
         End If
+        Dim oldValues As New System.Collections.Specialized.NameValueCollection()
+        If request.Cookies(name) IsNot Nothing Then oldValues.Add(request.Cookies(name).Values)
+        For Each k As String In oldValues.AllKeys
+            If k IsNot Nothing AndAlso response.Cookies(name)(k) Is Nothing Then response.Cookies(name)(k) = oldValues(k)
+        Next
         response.Cookies(name)(key) = val
         response.Cookies(name).Expires = DateTime.Now.AddYears(1)
     End Sub
