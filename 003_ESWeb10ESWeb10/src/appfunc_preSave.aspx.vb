@@ -51,6 +51,7 @@ Public Class Appfunc_preSave
             End If
             Me.ViewState("repref") = Request.QueryString.Item("repref")
             Me.ViewState("rcId") = Request.QueryString.Item("rcId")
+            Me.ViewState("wiNo") = Request.QueryString.Item("wiNo")
             If Not (Request.QueryString.Item("wiId")) Is Nothing Then
                 Me.ViewState("wiId") = Request.QueryString.Item("wiId")
             Else
