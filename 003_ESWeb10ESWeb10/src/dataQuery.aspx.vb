@@ -178,8 +178,10 @@ Public Class Appfunc_dataQuery
 
     '实行页面的清空回收
     Protected Sub Page_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
-        dbGrid0.DataSource.clear()
-        dbGrid0.DataSource.dispose()
+        If Not dbGrid0.DataSource Is Nothing Then
+            dbGrid0.DataSource.clear()
+            dbGrid0.DataSource.dispose()
+        End If
         dbGrid0.Dispose()
     End Sub
     Protected Sub Page_Init1(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Init
@@ -268,6 +270,15 @@ SetFillable:
             ' before postback events are raised, so that a clicked link exists to raise its
             ' Command event.
             adjustMenu()
+            If Not dbGrid0.SelectedItem Is Nothing Then
+                Dim oTabs As ESxlTables = New ESxlTables
+                If ESVbPub.getTabs_(Me, oTabs, thisConn, CStr(Session("repref")), 0) Then
+                    For i As Integer = 2 To oTabs.Count()
+                        newDetailTable(oTabs.Item(i), dbGrid0.SelectedItem.Cells(thisColIndex.rcId + miFixCol).Text)
+                    Next
+                End If
+                PubWeb.ReleaseComObject(oTabs)
+            End If
         End If
 
     End Sub
@@ -372,7 +383,7 @@ SetFillable:
 
         ' Detail tables are items 2 onward, item 1 being the main table. Each is filtered by the
         ' rcId of the selected row, which showGrid has just set to a valid index.
-        If m_oTabs.Count() <= 1 Then Exit Sub
+        If m_oTabs.Count() <= 1 Then GoTo GoCodeRst
 
         For i = 2 To m_oTabs.Count()
             Tab = m_oTabs.Item(i)
@@ -810,6 +821,7 @@ GoCodeErr:
             If Not panelMain.Controls.Count = 0 Then
                 panelMain.Controls.Clear()
             End If
+            PubWeb.ReleaseComObject(rs)
             Exit Sub
 
         End If
@@ -817,6 +829,7 @@ GoCodeErr:
         ' Without rows the heading is removed, so no empty table title is shown.
         If rs.EOF OrElse rs.BOF Then
             panelMain.Controls.Remove(lbl)
+            PubWeb.ReleaseComObject(rs)
             Exit Sub
         End If
 
@@ -853,6 +866,7 @@ GoCodeErr:
         dv = New DataView(dt)
         dv.Sort = CStr(Me.ViewState("sortdbGrid" & Tab.Id))
         If dv.Count = 0 Then
+            PubWeb.ReleaseComObject(rs)
             Exit Sub
         End If
         Try
@@ -895,6 +909,7 @@ GoCodeErr:
         If sHiddenCols.Length > 0 Then
             ESVbPub.setGridHiddenCols(thisgrid, sHiddenCols, 0, False)
         End If
+        PubWeb.ReleaseComObject(rs)
 
 
     End Sub
@@ -975,6 +990,7 @@ GoCodeErr:
 
         If Not ObjCase.checkState(sRcId, Nothing, Nothing, Nothing, Hace, rcFullName, sDesc, thisConn.m_state.userId, lState) Then
             errWindow.errDebug(Me, ObjCase.errNumber - vbObjectError, ObjCase.errDescription, True)
+            PubWeb.ReleaseComObject(ObjCase)
             Return False
         End If
 
@@ -1219,6 +1235,7 @@ GoOn:
         If Not openCase.openLock(rcId, e.CommandName = "lock") Then
 
             errWindow.errDebug(Me, openCase.errNumber - vbObjectError, openCase.errDescription, True)
+            PubWeb.ReleaseComObject(openCase)
             Exit Sub
         End If
         PubWeb.ReleaseComObject(openCase)
@@ -1269,6 +1286,7 @@ GoOn:
                         sDbError = pESM.errDescription
                     End If
                     errWindow.errDebug(Me, pESM.errNumber - vbObjectError, sDbError, True)
+                    PubWeb.ReleaseComObject(pESM)
                     Exit Sub
                 End If
                 If e.CommandName = "redo" Then
@@ -1288,6 +1306,7 @@ GoOn:
             Case "delProc"
                 If Not pESM.DeleteProc(wiId, Nothing, Nothing) Then
                     errWindow.errDebug(Me, pESM.errNumber - vbObjectError, pESM.errDescription, True)
+                    PubWeb.ReleaseComObject(pESM)
                     Exit Sub
                 End If
                 setdbgrid(CStr(Session("repref")))
