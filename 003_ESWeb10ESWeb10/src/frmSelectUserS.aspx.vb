@@ -214,9 +214,9 @@ Partial Public Class frmSelectUserS
                     tbRow.Cells(Enum_tableCol.col_login).InnerText = oElems.Item(i_row).login
                     tbRow.Cells(Enum_tableCol.col_login).Width = "400px"
 
-                    ' A user starts checked when their id occurs anywhere in the Ids text. The
-                    ' checkbox is locked unless the caller passed isShowChecked=1.
-                    If InStr(ViewState("userIds"), oElems.Item(i_row).Id) > 0 Then
+                    ' A user starts checked when their id is a whole item of the comma-separated Ids
+                    ' text. The checkbox is locked unless the caller passed isShowChecked=1.
+                    If InStr("," & ViewState("userIds") & ",", "," & oElems.Item(i_row).Id & ",") > 0 Then
                         CType(tbRow.Cells(Enum_tableCol.col_checked).Controls(0), HtmlInputCheckBox).Checked = True
                         CType(tbRow.Cells(Enum_tableCol.col_checked).Controls(0), HtmlInputCheckBox).Disabled = Not ViewState("isShowChecked")
                     End If
@@ -315,7 +315,7 @@ Partial Public Class frmSelectUserS
 
         ' A key added here gets its flag set to False, so a flag stays True only for a key that
         ' was already present. The node is linked to its parent only when at least one of the two
-        ' keys is new.
+        ' keys is new or the node has no parent yet.
         If Not oHash.ContainsKey(sKey) Then
             ' A parent can be met before its own row, so it is first stored as an empty
             ' placeholder and gets its text when its row arrives.
@@ -327,7 +327,7 @@ Partial Public Class frmSelectUserS
             bNewFKey = False
         End If
 
-        If bNewKey And bNewFKey Then
+        If bNewKey And bNewFKey And CType(oHash(sKey), nodeValue).parent IsNot Nothing Then
             Exit Sub
         End If
 
