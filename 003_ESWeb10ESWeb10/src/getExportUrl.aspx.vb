@@ -82,11 +82,12 @@ Partial Public Class getExportUrl
         If String.IsNullOrEmpty(fileName) Then
             fileName = Request.ServerVariables("SERVER_PORT")
         End If
-        ' Port 80 is left out of the URL. The scheme is always HTTP, whatever the request used.
+        ' Port 80 is left out of the URL. The scheme follows the one the request used.
+        Dim httpScheme As String = If(Request.IsSecureConnection, "HTTPS://", "HTTP://")
         If fileName = "80" Then     'port不是80, 有可能是SLB
-            httpRoot = "HTTP://" + Request.ServerVariables("SERVER_NAME") + Request.ServerVariables("URL")
+            httpRoot = httpScheme + Request.ServerVariables("SERVER_NAME") + Request.ServerVariables("URL")
         Else
-            httpRoot = "HTTP://" + Request.ServerVariables("SERVER_NAME") + ":" + fileName + Request.ServerVariables("URL")
+            httpRoot = httpScheme + Request.ServerVariables("SERVER_NAME") + ":" + fileName + Request.ServerVariables("URL")
         End If
 
         t = New ESCore.ESTmp
