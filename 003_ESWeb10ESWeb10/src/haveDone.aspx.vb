@@ -272,6 +272,11 @@ Partial Public Class Appfunc_haveDone
                 errWindow.errDebug(Me, wi.errNumber - vbObjectError, wi.errDescription, True)
                 GoTo Init_error
             End If
+            If rs.EOF AndAlso ViewState("CurrentPageIndex") > 0 Then
+                ViewState("CurrentPageIndex") = ViewState("CurrentPageIndex") - 1
+                setDbGrid()
+                Exit Sub
+            End If
         Else
             '''根据查询条件获取数据列表 
             Dim sCond As String = ""
@@ -299,9 +304,14 @@ Partial Public Class Appfunc_haveDone
                 errWindow.errDebug(Me, t.errNumber - vbObjectError, t.errDescription, True)
                 GoTo Init_error
             End If
-            ' Both empty-result paths end at Init_error: this one explicitly, and the tid 0 path
-            ' through the EOF test below.
+            ' On the first page both empty-result paths end at Init_error: this one explicitly, and
+            ' the tid 0 path through the EOF test below. On a later page the previous page is tried.
             If rs.EOF OrElse rs.BOF Then
+                If ViewState("CurrentPageIndex") > 0 Then
+                    ViewState("CurrentPageIndex") = ViewState("CurrentPageIndex") - 1
+                    setDbGrid()
+                    Exit Sub
+                End If
                 rs = Nothing
                 GoTo Init_error
             End If
@@ -317,6 +327,7 @@ Partial Public Class Appfunc_haveDone
             If iRecordCount = 0 Then
                 iRecordCount = rs.TotalCount
             End If
+            dbGrid1.Visible = True
             showGrid(dbGrid1, rs, sHiddenCols, iRecordCount)
 
             '''初始化按钮文字等
@@ -329,6 +340,9 @@ Partial Public Class Appfunc_haveDone
             End If
             If m_oTabs.Count > 1 Then   ''' 多表单联合
                 If miTid <> 0 And m_oTabs.Count > 1 Then    ''' 不是默认表，并且有多个表单，这时一定有关联表单
+                    If dbGrid1.SelectedItem Is Nothing Then
+                        GoTo Init_error
+                    End If
                     ' Table 1 is the main list. Every other table is shown as a detail grid for
                     ' the selected row, which showGrid has just defaulted to row 0.
                     For iTabCount = 2 To m_oTabs.Count
@@ -1007,7 +1021,8 @@ Init_error:
             End If
         Else
             iColCount = e.Item.Cells.Count
-            For j = miFixCol To iColCount - 1
+            Dim iFix As Integer = If(TryCast(sender, DataGrid).ID.ToLower = "dbgrid1", miFixCol, 0)
+            For j = iFix To iColCount - 1
                 Dim iVal As Integer
                 Dim lngVal As Long
                 If e.Item.Cells(j).Visible Then
@@ -1016,7 +1031,7 @@ Init_error:
                     If rowString <> "" Then
                         ' Only values from DateTime columns are shortened. A value at exactly
                         ' midnight loses its time part.
-                        If IsDate(rowString) And e.Item.DataItem(CInt(j - miFixCol)).GetType.ToString.ToLower = "system.datetime" Then
+                        If IsDate(rowString) And e.Item.DataItem(CInt(j - iFix)).GetType.ToString.ToLower = "system.datetime" Then
                             If Hour(CDate(rowString)) = 0 And
                                 Minute(CDate(rowString)) = 0 And
                                 Second(CDate(rowString)) = 0 Then
