@@ -4,7 +4,9 @@ Imports System.Web
 Namespace inc
     Public Module mainfunc
         Public Function getXHID(coll As System.Collections.Specialized.NameValueCollection) As String
-            Return coll.GetValues("xh-id")(0).ToString()
+            Dim vals = coll.GetValues("xh-id")
+            If vals Is Nothing OrElse vals.Length = 0 Then Return ""
+            Return vals(0).ToString()
         End Function
 
         Public Function joinClnArrvToSession(params As String, ByRef page As System.Web.UI.Page, bookKey As String, Optional paramsIsEncoded As Boolean = False) As ArrayList
