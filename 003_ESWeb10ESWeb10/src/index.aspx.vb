@@ -251,12 +251,14 @@ Partial Class index
                 doError(res.S00023 & res.S00636)
                 chkOtpAuth.Checked = True
                 txtOtpAuth.Style("display") = ""
+                ReleaseComObject(cre)
                 Exit Sub
             End If
             nRet = OtpAuth(sUid, sOtpPwd, cfgPath)
             If nRet <> 0 Then
 
                 doError(res.S00023 & rmFunc(res.S00637, nRet))
+                ReleaseComObject(cre)
                 Exit Sub
             End If
         End If
@@ -358,11 +360,11 @@ Partial Class index
         objl = New ESNoticeList
         sb = New StringBuilder
         objl.conn(thisConn.m_state)
-        If Not objl.GetAll(1, -1, "") Then Exit Sub
+        If Not objl.GetAll(1, -1, "") Then ReleaseComObject(objl) : Exit Sub
         iAll = objl.Count
-        If iAll = 0 Then Exit Sub
+        If iAll = 0 Then ReleaseComObject(objl) : Exit Sub
 
-        sb.Append("<table>")
+        sb.Append("<table><tr><td>")
         sb.Append("<table style='width:100%;'>")
         For i = 1 To iAll
             objn = objl.Item(i)
@@ -371,11 +373,12 @@ Partial Class index
             cTuxing = objn.DB
             date1 = objn.Title
             If date1.Length > 50 Then date1 = date1.Substring(0, 49) + "..."
+            date1 = System.Web.HttpUtility.HtmlEncode(date1)
             content = objn.CreTime.Date()
             cItem = content
 
             If date1.Length = 0 Then date1 = "&nbsp;&nbsp;&nbsp;&nbsp;"
-            sb.Append(String.Format("<tr><td  height='10' class='topiccontent'><h4>({4})&nbsp;·<a href='Appfunc/notice1.aspx?id={0}&rcid={1}&DB={2}' target=_blank>{3}</a></h4></td>", id, rcId, cTuxing, date1, cItem))
+            sb.Append(String.Format("<tr><td  height='10' class='topiccontent'><h4>({4})&nbsp;·<a href='Appfunc/notice1.aspx?id={0}&rcid={1}&DB={2}' target=_blank>{3}</a></h4></td></tr>", id, rcId, cTuxing, date1, cItem))
             If i >= 6 Then Exit For
         Next
         ReleaseComObject(objl)
@@ -383,7 +386,7 @@ Partial Class index
         If iAll <= 6 Then
             pnlNoticeList.Visible = False
         End If
-        sb.Append("</table>")
+        sb.Append("</table></td></tr></table>")
         lblNotice.Text = sb.ToString
         pList.Visible = True
     End Sub
@@ -419,8 +422,10 @@ Partial Class index
                 pwdLost.CloseConnBeforeLogin(connState)
                 Exit Sub
             End If
+            pwdLost.CloseConnBeforeLogin(connState)
             Response.Write("<script type='text/javascript' language='javascript'>alert('" + mRm.GetString("S24586") + "');</script>")
         Catch ex As Exception
+            errWindow.errDebug(Me, -1, ex.Message, True)
             pwdLost.CloseConnBeforeLogin(connState)
         End Try
     End Sub
