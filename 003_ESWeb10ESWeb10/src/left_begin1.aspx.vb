@@ -129,6 +129,12 @@ Partial Public Class left_begin1
         Next
     End Function
 
+    Private Function XPathLiteral(ByVal s As String) As String
+        If s.IndexOf("'") < 0 Then Return "'" & s & "'"
+        If s.IndexOf("""") < 0 Then Return """" & s & """"
+        Return "concat('" & s.Replace("'", "',""'"",'") & "')"
+    End Function
+
 
     ''' <summary>
     ''' sPara holds "name|value" pairs joined by "||", and each pair must contain a "|". A value
@@ -184,7 +190,7 @@ Partial Public Class left_begin1
 
         ' Directory nodes carry their cumulative path in the "path" attribute. Leaf nodes get an
         ' empty path, so only directories are found by this lookup.
-        xmlNode = CType(oMenuRoot.SelectSingleNode("descendant::menu[@path='" & sFullDirectory & "']"), XmlElement)
+        xmlNode = CType(oMenuRoot.SelectSingleNode("descendant::menu[@path=" & XPathLiteral(sFullDirectory) & "]"), XmlElement)
         If xmlNode Is Nothing Then '找不到
 
             If sFullDirectory.IndexOf(",") < 0 Then '1级
@@ -215,7 +221,7 @@ Partial Public Class left_begin1
                     sFullDirectory = Join(sTmp, ",")
                     ' Searches direct children only, so equal names at different depths stay
                     ' separate.
-                    e1 = CType(xmlNode.SelectSingleNode("menu[@path='" & sFullDirectory & "']"), XmlElement)
+                    e1 = CType(xmlNode.SelectSingleNode("menu[@path=" & XPathLiteral(sFullDirectory) & "]"), XmlElement)
                     If e1 Is Nothing Then
                         e1 = NewNode(xmlNode, aDir, "", imgType.none, sFullDirectory)
                     End If
@@ -291,7 +297,7 @@ Partial Public Class left_begin1
                 If path.IndexOf(",") >= 0 AndAlso (path.Split(",")(0) = "EsOuterLink" And path.Split(",").Length >= 3) Then
                     If path.Split(",")(1) = "1" Then
                         node.Target = "_blank"
-                        path = path.Split(",")(2)
+                        path = path.Split(New Char() {","c}, 3)(2)
                     End If
 
                 End If
@@ -392,10 +398,12 @@ Partial Public Class left_begin1
             ' A failed call falls through to the end and returns the default False.
             If Not .GetWiTree(thisConn.m_state.userId, whichState, Nothing, thisConn.m_login.agentId, 0, sFilter, "") Then
                 errWindow.errDebug(Me, .errNumber, .errDescription, True)
+                ReleaseComObject(moMenu)
             Else
                 ' A nonzero errNumber counts as failure even when the call returned True.
                 If .errNumber <> 0 Then '只要返回值不为零，就弹出报错窗口
                     errWindow.errDebug(Me, .errNumber, .errDescription, True)
+                    ReleaseComObject(moMenu)
                     Return False
                 End If
 
@@ -572,6 +580,7 @@ Partial Public Class left_begin1
                 ReleaseComObject(oUserRoles)
                 Return False
             End If
+            roleStr = ""
             For rolesCount = 1 To oUserRoles.Count
                 ' Builds ",r1,r2,...,", with commas on both sides of every id, so the Contains
                 ' test below matches whole ids only. For example, with ",3,13," a search for ",3,"
@@ -597,7 +606,7 @@ Partial Public Class left_begin1
 
                         If bRight Then
                             tmp = ClearSpaceChar(.url)
-                            If InStr(tmp.ToLower, loginPath) = 0 Then
+                            If InStr(tmp.ToLower, loginPath) = 0 AndAlso InStr(tmp.ToLower, "https://") = 0 Then
                                 tmp = loginPath + tmp
                             End If
                             link = tmp + GetParas(tmp, .Paras)
@@ -616,7 +625,6 @@ Partial Public Class left_begin1
         Catch ex As Exception
             Throw (New Exception(ex.ToString))
         Finally
-            ShowTree_OuterLink = True
             ReleaseComObject(oOutLinks)
         End Try
     End Function
