@@ -84,7 +84,7 @@ Public Class main_left_begin
             End If
 
             ' The default-form lookup runs only when the page was reached from frameset.aspx.
-            If Request.UrlReferrer.ToString.IndexOf("frameset.aspx") > 0 Then
+            If Request.UrlReferrer IsNot Nothing AndAlso Request.UrlReferrer.ToString.IndexOf("frameset.aspx") > 0 Then
                 bIsNewForm = isNewForm()
             End If
             ' bIsNewForm and sNewRtId must be set before this call, because showTree_tmp sets
@@ -163,6 +163,14 @@ Public Class main_left_begin
         Next
         Return j
     End Function
+    ''' <summary>
+    ''' Builds an XPath string literal for any text, using concat() when it holds both quote kinds.
+    ''' </summary>
+    Private Function XPathLiteral(ByVal s As String) As String
+        If s.IndexOf("'") < 0 Then Return "'" & s & "'"
+        If s.IndexOf("""") < 0 Then Return """" & s & """"
+        Return "concat('" & s.Replace("'", "',""'"",'") & "')"
+    End Function
     '拼接URL参数
     Private Function GetParas(ByVal sPath As String, ByVal sPara As String) As String
         Dim asTemp() As String
@@ -219,7 +227,7 @@ Public Class main_left_begin
 
         ' sFullDirectory is a comma-separated folder path matched against each menu's path
         ' attribute. For "A,B", nodes are found or created with paths "A" and then "A,B".
-        pNode = oMenuRoot.SelectSingleNode("descendant::menu[@path='" & sFullDirectory & "']")
+        pNode = oMenuRoot.SelectSingleNode("descendant::menu[@path=" & XPathLiteral(sFullDirectory) & "]")
         If pNode Is Nothing Then
             If sFullDirectory.IndexOf(",") < 0 Then
                 node = NewNode(oMenuRoot, sFullDirectory, , , sFullDirectory)
@@ -240,7 +248,7 @@ Public Class main_left_begin
                     ReDim sDirs(fdCounter)
                     Array.Copy(oFdName, 0, sDirs, 0, fdCounter + 1)
                     sFullDirectory = Join(sDirs, ",")
-                    node = pNode.SelectSingleNode("menu[@path='" & sFullDirectory & "']")
+                    node = pNode.SelectSingleNode("menu[@path=" & XPathLiteral(sFullDirectory) & "]")
                     If node Is Nothing Then
                         node = NewNode(pNode, s, , , sFullDirectory)
                     End If
@@ -386,10 +394,12 @@ Public Class main_left_begin
         ' Page_Load stops before the tree is rendered.
         If Not Menu.GetWiTree(thisConn.m_state.userId, ESCore.CESEnum_wiState.wfall, Nothing, thisConn.m_login.agentId, 0, sUserFilter, "") Then
             errWindow.errDebug(Me, Menu.errNumber, Menu.errDescription, True)
+            PubWeb.ReleaseComObject(Menu)
         Else
             ' A nonzero errNumber counts as a failure even when GetWiTree returned True.
             If Menu.errNumber Then
                 errWindow.errDebug(Me, Menu.errNumber, Menu.errDescription, True)
+                PubWeb.ReleaseComObject(Menu)
                 Return False
             End If
 
@@ -480,6 +490,7 @@ Public Class main_left_begin
         cReps.conn(thisConn.m_state)
         If Not cReps.GetAll(thisConn.m_state.userId, thisConn.replacerId, False, Nothing) Then
             errWindow.errDebug(Me, cReps.errNumber, cReps.errDescription, True)
+            PubWeb.ReleaseComObject(cReps)
             Return False
         Else
             Dim iRow As Integer
@@ -510,7 +521,7 @@ Public Class main_left_begin
                 End If
                 Select Case itmType
                     Case "V"
-                        nodeType = imgType.rptQueryonly
+                        nodeType = imgType.view
                         url = "../Appfunc/view.aspx?repref=" & repId & "&name=" & Server.UrlEncode(sNodeName)
                     Case "Q"
                         nodeType = imgType.rptQueryonly
@@ -581,7 +592,7 @@ Public Class main_left_begin
                         End If
                     Next
                     If bOK Then
-                        sUrl = ClearSpaceChar(lnk.url)
+                        sUrl = ClearSpaceChar(lnk.url) & ""
                         If InStr(sUrl.ToLower(), sHttp) = 0 AndAlso InStr(sUrl.ToLower(), "https://") = 0 Then
                             sUrl = sHttp & sUrl
                         End If
@@ -595,11 +606,11 @@ Public Class main_left_begin
                 End If
                 lnk = Nothing
             Next
+            ShowTree_OuterLink = True
         Catch ex As Exception
             ' The original exception, including its stack, is kept only as message text.
             Throw New Exception(ex.ToString)
         Finally
-            ShowTree_OuterLink = True
             PubWeb.ReleaseComObject(ls)
         End Try
     End Function
