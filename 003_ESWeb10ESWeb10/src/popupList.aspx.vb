@@ -154,7 +154,8 @@ Partial Public Class popupList
             Try
                 moArrv = inc.mainfunc.joinClnArrvToSession(Request.QueryString("data"), Me.Page, ViewState("thisBookKey"), True)
             Catch exp As Exception
-
+                errWindow.errDebug(Me, -3001, exp.Message, True)
+                Return
             End Try
         End If
 
@@ -242,7 +243,9 @@ Partial Public Class popupList
 
         ViewState("isMultiSel") = f.multiSelList
 
-        If (t.style = 2) Or (t.style = 4 And f.HeadMark = 1) Then '按行
+        If rect Is Nothing Then
+            ViewState("TabNum") = 0
+        ElseIf (t.style = 2) Or (t.style = 4 And f.HeadMark = 1) Then '按行
             '就一个sheet,找到有这个字段的第一行
             ViewState("TabNum") = CDbl(rect.GetAttribute("r2")) - r + 1
         ElseIf (t.style = 3) Or (t.style = 4 And f.HeadMark = 2) Then '按列
@@ -435,6 +438,7 @@ Partial Public Class popupList
     Private Function getDataFilter() As String
         Dim sFilter As String, xmlF As Xml.XmlDocument, filter As Xml.XmlElement, filter1 As Xml.XmlElement, cp As Xml.XmlNode
         Dim tmpR As ESCore.ESxlTable, tmpField As ESCore.ESxlField, sFilterOp As String, sFilterV As String
+        msStdFilter = Convert.ToString(ViewState("msStdFilter"))
         If msStdFilter = "" Then
             sFilter = ViewState("filter")
         Else
@@ -648,7 +652,7 @@ Partial Public Class popupList
             itm.Add("fmColInGrid", hsFldNumIndex(sVName.ToString()))
             itm.Add("v", "")
             itm.Add("txt", "")
-            itm.Add("bt", rtf.GetAttribute("bt"))
+            itm.Add("bt", If(rtf Is Nothing, "", rtf.GetAttribute("bt")))
             itm.Add("src", "")
             itm.Add("picNo", "")
             itm.Add("fld", sKey)
@@ -827,6 +831,7 @@ Partial Public Class popupList
             txtPageSize.Text = 2000 '默认显示的页面个数
         End If
         If txtPageSize.Text < 16 Then txtPageSize.Text = 16
+        ViewState("CurrentPageIndex") = 0
         setdbgrid()
     End Sub
     Private Sub BuildTree()
@@ -959,7 +964,7 @@ Partial Public Class popupList
         myKey = True : myFKey = True
         If Not oHash.ContainsKey(sKey) Then oHash.Add(sKey, New nodeValue) : myKey = False
         If Not oHash.ContainsKey(sFKey) Then oHash.Add(sFKey, New nodeValue) : myFKey = False
-        If myKey And myFKey Then Return
+        If myKey And myFKey AndAlso CType(oHash.Item(sKey), nodeValue).parent <> "" Then Return
 
         nodeVal = CType(oHash.Item(sKey), nodeValue)
         nodeVal.parent = sFKey
@@ -1063,6 +1068,7 @@ Partial Public Class popupList
                 End With
                 If filter.HasChildNodes Then msStdFilter = filter.OuterXml
             End If
+            ViewState("msStdFilter") = msStdFilter
         End If
         setdbgrid()
         Return
