@@ -161,9 +161,9 @@ Public Class popupTree
 
         '<向 hNodes 中，添加所有的节点，以方便处理
         For i = 0 To lLastIndex
-            strKey = avarOutRows(0, i)
-            strValue = avarOutRows(1, i)
-            strFatherKey = avarOutRows(2, i)
+            strKey = Convert.ToString(avarOutRows(0, i))
+            strValue = Convert.ToString(avarOutRows(1, i))
+            strFatherKey = Convert.ToString(avarOutRows(2, i))
 
             If strKey Is Nothing OrElse IsDBNull(strKey) Then strKey = ""
             If strValue Is Nothing OrElse IsDBNull(strValue) Then strValue = ""
