@@ -28,7 +28,10 @@ Public Class RequestUrl_preSaveByXl
         Dim hsAllBook As Hashtable
         Dim oJsonStr As String
 
-        If Session("conn") Is Nothing Then
+        '请求参数：k=BookKey kkey参数的值为Book.BookPron.key的值，和BookData.thisBook.key相同
+        thisBookKey = Request.QueryString("k")
+        hsAllBook = Session("bookDatas")
+        If Session("conn") Is Nothing OrElse hsAllBook Is Nothing OrElse hsAllBook(thisBookKey) Is Nothing Then
             hsbeReturn.Add("isOk", False)
             hsbeReturn.Add("errNum", 60)
             hsbeReturn.Add("errMsg", mRm.GetString("S00272"))
@@ -38,10 +41,8 @@ Public Class RequestUrl_preSaveByXl
             Me.Response.Flush()
             Me.Response.End()
             Me.Response.Close()
+            Exit Sub
         End If
-        '请求参数：k=BookKey kkey参数的值为Book.BookPron.key的值，和BookData.thisBook.key相同
-        thisBookKey = Request.QueryString("k")
-        hsAllBook = Session("bookDatas")
         thisBookData = hsAllBook(thisBookKey)
 
         oCalculator = New Calculator
