@@ -93,6 +93,7 @@ Public Class selUser1
             oDepts.conn(thisConn.m_state)
 
             oDepts.GetAllInDepts(ViewState("Depts"), Nothing)
+            tvTreeView.Nodes.Clear()
             If oDepts.Count = 0 Then Exit Sub
 
             For i = 1 To oDepts.Count
@@ -146,8 +147,9 @@ Public Class selUser1
             oHash.Add(sFKey, New nodeValue)
             bHasFather = False
         End If
-        ' When both keys are already present, the call returns without recording the link.
-        If bHas And bHasFather Then
+        ' When both keys are already present and the department already has its parent, the call
+        ' returns without recording the link again.
+        If bHas And bHasFather AndAlso CType(oHash(sKey), nodeValue).parent IsNot Nothing Then
             Exit Sub
         End If
 
@@ -218,10 +220,10 @@ Public Class selUser1
 
             oRoles.GetAllInRoles(ViewState("Roles"), Nothing, True)
 
+            tvTreeView.Nodes.Clear()
             If oRoles.Count = 0 Then Exit Sub
 
             Dim oRole As ESSa10.ESRole
-            tvTreeView.Nodes.Clear()
 
 
             For i = 1 To oRoles.Count
