@@ -119,7 +119,10 @@ Public Class sysDept
                 .conn(thisConn.m_state)
                 If ViewState("dept") <> "" Then
 
-                    .GetOne(2, ViewState("dept"))
+                    If Not .GetOne(2, ViewState("dept")) Then
+                        errWindow.errDebug(Me, .errNumber, .errDescription, True)
+                        Exit Sub
+                    End If
                 End If
                 .Name = txtName.Value
                 .no = txtNo.Value
