@@ -124,7 +124,7 @@ Partial Class sysDeptsSet
         If Not (oHash.ContainsKey(sKey)) Then Call oHash.Add(sKey, oData) : bKey = False
         If Not (oHash.ContainsKey(sFKey)) Then Call oHash.Add(sFKey, oData) : bRoot = False
 
-        If bKey And bRoot Then Exit Sub
+        If bKey AndAlso bRoot AndAlso Not (CType(oHash(sKey), nodeValue).parent Is Nothing) Then Exit Sub
 
         oData = oHash(sKey)
         oData.parent = sFKey
