@@ -159,7 +159,8 @@ Public Class sysSelectDepts
             oHash.Add(TFKey.Key, TFKey.Value)
             bIsFKeyInHash = False
         End If
-        If (bIsKeyInHash And bIsFKeyInHash) Then Exit Sub
+        oNodeVal = oHash.Item(sKey)
+        If (bIsKeyInHash And bIsFKeyInHash) AndAlso Not (oNodeVal.parent Is Nothing) Then Exit Sub
 
         '获得Node
         Dim nodeValueF As nodeValue
