@@ -145,6 +145,11 @@ Public Class sysSelectUsers
             End If
 
             oAllUsers.conn(thisConn.m_state)
+            If thisConn.m_login.isDeptAdmin And Not thisConn.m_login.isAdmin Then
+                If Me.hidrootDeptId.Value <> CStr(Me.ViewState("rootDeptId")) AndAlso Not TreeHasNode(Me.tvTreeView.Nodes, "T" & Me.hidrootDeptId.Value) Then
+                    Me.hidrootDeptId.Value = CStr(Me.ViewState("rootDeptId"))
+                End If
+            End If
             If Me.hidrootDeptId.Value <> "" Then
                 oFilter.withSubDept = -1
                 oFilter.deptId = CInt(Me.hidrootDeptId.Value)
@@ -286,7 +291,7 @@ Public Class sysSelectUsers
             breturnFKey = False
         End If
 
-        If breturnKey And breturnFKey Then Exit Sub
+        If (breturnKey And breturnFKey) AndAlso CType(oHash.Item(sKey), nodeValue).parent IsNot Nothing Then Exit Sub
 
         oValue = oHash.Item(sKey)
         oValue.parent = sFKey
@@ -329,6 +334,13 @@ Public Class sysSelectUsers
         Next
     End Sub
 
+
+    Private Function TreeHasNode(ByVal nodes As System.Web.UI.WebControls.TreeNodeCollection, ByVal sValue As String) As Boolean
+        For Each oNode As System.Web.UI.WebControls.TreeNode In nodes
+            If oNode.Value = sValue OrElse TreeHasNode(oNode.ChildNodes, sValue) Then Return True
+        Next
+        Return False
+    End Function
 
     Private Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.PreRender
         Dim i As Integer
