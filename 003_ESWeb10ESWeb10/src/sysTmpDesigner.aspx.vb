@@ -154,9 +154,6 @@ Public Class sysTmpDesigner
     End Sub
 
     Private Sub btnOk_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOk.Click
-        ' On Error Resume Next means a failing statement does not stop the handler. Execution
-        ' continues with the next line.
-        On Error Resume Next
         Dim i As Integer, j As Integer
         Dim oTmp As ESCore.ESTmp = New ESCore.ESTmpClass_2
         oTmp.conn(thisConn.m_state, "")
