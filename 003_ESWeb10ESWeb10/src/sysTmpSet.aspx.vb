@@ -98,8 +98,8 @@ Public Class sysTmpSet
 
 
     ''' <summary>
-    ''' Placeholder entries are added for both keys. When both keys were already present, the call
-    ''' returns without recording the link.
+    ''' Placeholder entries are added for both keys. When both keys were already present and the key
+    ''' already has its parent recorded, the call returns without recording the link.
     ''' </summary>
     Private Sub BuildData(ByRef oHash As Hashtable, ByVal sKey As String, ByVal sFKey As String, ByVal sText As String)
         Dim bHasKey As Boolean = True
@@ -114,7 +114,7 @@ Public Class sysTmpSet
             oHash.Add(sFKey, nv)
             bHasFKey = False
         End If
-        If bHasKey And bHasFKey Then Exit Sub
+        If bHasKey And bHasFKey AndAlso Not CType(oHash(sKey), nodeValue).parent Is Nothing Then Exit Sub
         '先把本对象保存起来
         nv = CType(oHash(sKey), nodeValue)
         nv.parent = sFKey
