@@ -118,7 +118,7 @@ Public Class sysUsersSet
             oHash.Add(sFKey, oFRoot)
             bHasFKey = False
         End If
-        If bHasKey And bHasFKey Then
+        If bHasKey And bHasFKey AndAlso Not CType(oHash.Item(sKey), nodeValue).parent Is Nothing Then
             Exit Sub
         End If
 
