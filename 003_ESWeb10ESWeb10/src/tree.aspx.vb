@@ -101,7 +101,7 @@ Public Class ShowRtClass
         Dim i As Integer, j As Integer, si As String
         ' The search covers every level of the tree. A class whose name already appears
         ' anywhere is skipped, so each name appears only once.
-        oCurMenu = oMenuRoot.SelectSingleNode("descendant::menu[@text='" & sMenu & "']")
+        oCurMenu = oMenuRoot.SelectSingleNode("descendant::menu[@text=" & XPathLiteral(sMenu) & "]")
         If oCurMenu Is Nothing Then
             ' A path with no comma becomes a direct child of the root.
             If sFullDirectory.IndexOf(",") < 0 Then
@@ -119,7 +119,7 @@ Public Class ShowRtClass
                     If i = 0 Then
                         ' The first segment is looked up only among the root's children; later
                         ' segments are looked up under the node just reached.
-                        oSonMenu = oMenuRoot.SelectSingleNode("menu[@text='" & si & "']")
+                        oSonMenu = oMenuRoot.SelectSingleNode("menu[@text=" & XPathLiteral(si) & "]")
                         If oSonMenu Is Nothing Then
                             oSonMenu = oXml.CreateElement("menu")
                             oMenuRoot.AppendChild(oSonMenu)
@@ -129,7 +129,7 @@ Public Class ShowRtClass
                         End If
                         oCurMenu = oSonMenu
                     Else
-                        oSonMenu = oCurMenu.SelectSingleNode("menu[@text='" & si & "']")
+                        oSonMenu = oCurMenu.SelectSingleNode("menu[@text=" & XPathLiteral(si) & "]")
                         If oSonMenu Is Nothing Then
                             oSonMenu = oXml.CreateElement("menu")
                             oCurMenu.AppendChild(oSonMenu)
@@ -143,6 +143,11 @@ Public Class ShowRtClass
             End If
         End If
     End Sub
+    Private Function XPathLiteral(ByVal s As String) As String
+        If s.IndexOf("'") < 0 Then Return "'" & s & "'"
+        If s.IndexOf("""") < 0 Then Return """" & s & """"
+        Return "concat('" & s.Replace("'", "',""'"",'") & "')"
+    End Function
     Sub ShowTree(ByVal nodes As TreeNodeCollection, ByVal oMenuRoot As XmlElement, ByVal sTid As String)
         If oMenuRoot.ChildNodes.Count = 0 Then Return
         Dim oMenu As TreeNode, curMenu As XmlElement
