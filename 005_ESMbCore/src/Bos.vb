@@ -130,9 +130,11 @@ Public MustInherit Class Bos(Of T)
             ' FindByKey throws when key lookup is off; that is caught below and the function
             ' returns False.
             Dim o As T = Me.FindByKey(key, iFind)
+            If Not m_hKey.Contains(key) Then Return False
             ' idxMove counts positions in the list after the removal. Example: in [A,B,C,D], key B
             ' with moveStep 2 leaves index 1 and is inserted at 3, giving [A,C,D,B].
             Dim idxMove As Integer = iFind + moveStep
+            If idxMove < 0 OrElse idxMove > list.Count - 1 Then Return False
             list.RemoveAt(iFind)
             list.Insert(idxMove, o)
             idxStart = Math.Min(iFind, idxMove)
