@@ -161,11 +161,8 @@ Public Class CesError
     Public Sub SetError(ByVal errNum As Integer, ByVal errDesc As [String], Optional ByVal source As [String] = "")
         m_lErrNumber = errNum
         m_sErrDesc = errDesc
-        ' An empty source keeps the previous one. A source from an earlier error can therefore
-        ' stay attached to a new number unless Reset runs first.
-        If Not String.IsNullOrEmpty(source) Then
-            m_sSource = source
-        End If
+        ' The source always belongs to this error; an empty source leaves it empty.
+        m_sSource = If(source, "")
     End Sub
 #End Region
 
