@@ -203,7 +203,7 @@ Public Class EsMbFunc
 #Region " Methods "
     ''' <summary>
     ''' Add or Update only stages the change; nothing is kept until CommitTrans succeeds. Which
-    ''' branch runs depends on m_bExistsDb as last set by Init, not on the current funcId.
+    ''' branch runs depends on m_bExistsDb as last set by Init or a successful Save, not on the current funcId.
     ''' </summary>
     Public Function Save() As Boolean
         Try
@@ -221,7 +221,7 @@ Public Class EsMbFunc
                 m_err.CheckExecIsOk(m_oDba, Me.ToString)
                 Return False
             Else
-
+                Me.m_bExistsDb = True
                 Return True
             End If
 
@@ -317,6 +317,7 @@ Public Class EsMbFunc
             ' 删除funcId之ES_MbFunc记录
             params.SetInt(0, "FuncId", id)
             m_oDba.DeleteTable("ES_MbFunc", params)
+            If Not m_err.CheckExecIsOk(m_oDba, "") Then Return False
 
             ' 删除函数f关联的所有ES_MbTmp记录
             Dim strSql As String = ""
@@ -370,13 +371,21 @@ Public Class EsMbFunc
 
             Dim rs As IESRecordset = Nothing
             Dim strSQL As String
-            ' max() compares FuncNo as text, not by its numeric part.
-            strSQL = "select max(FuncNo) from ES_MbFunc"
+            ' FuncNo is text, so the largest is taken by length first and then by text.
+            strSQL = "select FuncNo from ES_MbFunc"
             rs = m_oDba.ExecQuery(strSQL, params)
 
             If rs.eof Then Return RecommandNo
 
-            Dim maxValue As String = rs.fieldsText(0)
+            Dim maxValue As String = ""
+            Do Until rs.eof
+                Dim curValue As String = rs.fieldsText(0) & ""
+                If curValue.Length > maxValue.Length OrElse _
+                   (curValue.Length = maxValue.Length AndAlso String.CompareOrdinal(curValue, maxValue) > 0) Then
+                    maxValue = curValue
+                End If
+                rs.MoveNext()
+            Loop
             If String.IsNullOrEmpty(maxValue) Then
 
                 Return RecommandNo
