@@ -236,6 +236,8 @@ Public Class EsMbTmp
                 .SetText(lNum, CESConst_mb_fldDefine.FLD_MB_INDEXDESC, m_sIndexDesc)
             End With
             m_oDba.InsertTable(CESConst_mb_fldDefine.ES_MBTMP, params)
+            '如果存在错误，则报错并返回
+            If Not m_err.CheckExecIsOk(m_oDba, Me.ToString) Then Return False
 
             '提交事务
             If Not (m_oDba.CommitTrans) Then
