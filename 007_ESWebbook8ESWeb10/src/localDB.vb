@@ -76,7 +76,7 @@ Public Class localDB
             If t Is Nothing Then Continue For
 
             If t.style = CESEnum_TabStyle.ESTS_1 Then
-                If sn.FirstChild.ChildNodes.Count = 0 Then Exit Sub
+                If sn.FirstChild.ChildNodes.Count = 0 Then Continue For
                 RcXml2LocalDB_1(conn, t, CType(sn.FirstChild, Xml.XmlElement), kk)
             ElseIf t.style = CESEnum_TabStyle.ESTS_X Then
                 ' A cross table is written three times, into the table's local name with _1, _2 and _0, one per
