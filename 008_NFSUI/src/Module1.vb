@@ -3,7 +3,7 @@ Imports System.Runtime.InteropServices
 
 Module Module1
 
-    <StructLayout(LayoutKind.Sequential)> Public Structure SHFILEINFO
+    <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Auto)> Public Structure SHFILEINFO
         Dim hIcon As IntPtr '  : icon 
         Dim iIcon As Integer ' : icoIndex 
         Dim dwAttributes As Integer ' : SFGAO_ flags 
@@ -11,8 +11,8 @@ Module Module1
         ''' Fixed lengths match the native buffers: MAX_PATH characters for the display name and 80
         ''' for the type name.
         ''' </summary>
-        <VBFixedString(260)> Dim szDisplayName As String
-        <VBFixedString(80)> Dim szTypeName As String
+        <MarshalAs(UnmanagedType.ByValTStr, SizeConst:=260)> Dim szDisplayName As String
+        <MarshalAs(UnmanagedType.ByValTStr, SizeConst:=80)> Dim szTypeName As String
     End Structure
 
     Private Declare Function ShellExecute Lib "shell32.dll" Alias "ShellExecuteA" (ByVal hwnd As IntPtr, ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Integer) As Integer
