@@ -51,7 +51,9 @@ Public Class NFS_CUI
         frm.ServerListXML = m_XmlDoc.OuterXml
         ' Blocks until the dialog closes, so the returned record covers the whole session.
         frm.ShowDialog()
-        Return frm.OperationRecordXML
+        Dim record As String = frm.OperationRecordXML
+        frm.Dispose()
+        Return record
 
     End Function
 End Class
