@@ -42,6 +42,22 @@ Public Class EsMbFuncTests
     End Sub
 
     <Fact>
+    Public Sub SavingANewFunctionAgainUpdatesIt()
+        Dim f As EsMbFunc = SaveFunc("FN001", "Orders")
+        f.funcName = "Purchase orders"
+        Assert.True(f.Save(), f.errDescription)
+        Assert.Equal(1L, Scalar("select count(*) from ES_MbFunc"))
+        Assert.Equal("Purchase orders", Scalar("select FuncName from ES_MbFunc where FuncId=1"))
+    End Sub
+
+    <Fact>
+    Public Sub RecommandNoFollowsTheLargestNumberPastThreeDigits()
+        SaveFunc("FN999", "Orders")
+        SaveFunc("FN1000", "Invoices")
+        Assert.Equal("FN1001", New EsMbFunc(cs).RecommandNo())
+    End Sub
+
+    <Fact>
     Public Sub CheckUniqueNamesTheFirstClash()
         SaveFunc("FN001", "Orders", "RT1")
         Dim f As New EsMbFunc(cs)
