@@ -427,4 +427,17 @@ Public Class QueryExportTests
         Assert.Equal("Europe", CStr(m_app.Store("SELECT v FROM es_casev WHERE rcId = @p0 AND fldId = 3", rc)))
         Assert.Equal("50", CStr(m_app.Store("SELECT v FROM es_casev WHERE rcId = @p0 AND fldId = 7", rc)))
     End Sub
+
+    <Fact>
+    Public Sub PreSaveByXl_AClaimRowWithoutCells_StillTakesTheItems()
+        Dim rc = NewCase("EXP")
+        m_app.Store("INSERT INTO es_casev (rcId, tabId, rn, fldId, v) VALUES (@p0, 1, 1, 1, 'Fair'), (@p0, 2, 1, 5, 'Stand'), (@p0, 2, 1, 7, '40')", rc)
+        Dim k = Browser.BookKey(m_b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0&rcId=" & rc))
+        Dim rcXml = "<d><t i=""1""><r n=""1""/></t><t i=""2""><r n=""1""><f i=""5"" bt=""2"" v=""Stand""/><f i=""7"" bt=""1"" v=""50""/></r></t></d>"
+        Assert.Contains("""isOk"":true", m_b.Post("RequestUrl/preSaveByXl.aspx?k=" & k, New Dictionary(Of String, String) From {
+            {"data", New ESCal10.Calculator().EncryptMessage(rcXml, "YOUR_TPXML_KEY")}}))
+        Assert.Contains("保存成功。", m_b.Get("Appfunc/preSave.aspx?k=" & k & "&repref=EXP&rcId=" & rc & "&wiId=&aepUrl=saveByXl.aspx"))
+        Assert.Equal("Fair", CStr(m_app.Store("SELECT v FROM es_casev WHERE rcId = @p0 AND fldId = 1", rc)))
+        Assert.Equal("50", CStr(m_app.Store("SELECT v FROM es_casev WHERE rcId = @p0 AND fldId = 7", rc)))
+    End Sub
 End Class
