@@ -543,7 +543,7 @@ Friend Class EsPopTree
                                    .SetAttribute("v", CStr(tmpStr(CInt(p))))
                                End With
                            Next
-                           tEleTb.SetAttribute("rn", tmpStr.Length)
+                           tEleTb.SetAttribute("rn", Math.Max(CInt(tEleTb.GetAttribute("rn")), tmpStr.Length))
                        Else
                            fEle = moRcXml.CreateElement("f")
                            rEle.AppendChild(fEle)

@@ -505,7 +505,7 @@ Public Class Scratch
                             End With
 
                         Next
-                        oXmlElmtT.SetAttribute("rn", pValues.Length)
+                        oXmlElmtT.SetAttribute("rn", Math.Max(CInt(oXmlElmtT.GetAttribute("rn")), pValues.Length))
                     Else
                         oXmlElmtTP = moRcXml.CreateElement("f")
                         oXmlElmtR.appendChild(oXmlElmtTP)

@@ -374,7 +374,7 @@ Partial Public Class popupList
                                 .SetAttribute("v", flds(lRow))
                             End With
                         Next
-                        itm.SetAttribute("rn", UBound(flds) + 1)
+                        itm.SetAttribute("rn", Math.Max(CInt(itm.GetAttribute("rn")), UBound(flds) + 1))
                     Else
                         fld = moRcXml.CreateElement("f")
                         r.AppendChild(fld)
