@@ -51,13 +51,17 @@ Public Class ESVbPub
             End If
             m_esm.TerminateSession(thisConn.m_state.sesId)
             PubWeb.ReleaseComObject(m_esm)
-            ' The local database handle is closed and cleared only after the remote session has
-            ' been ended.
-            If Not thisConn.localDba Is Nothing Then
-                thisConn.localDba.CloseConn()
-                thisConn.localDba = Nothing
-            End If
         Catch ue As System.Exception
+        Finally
+            ' The local database handle is closed and cleared after the remote session has been
+            ' ended, and also when ending it failed.
+            Try
+                If Not thisConn.localDba Is Nothing Then
+                    thisConn.localDba.CloseConn()
+                    thisConn.localDba = Nothing
+                End If
+            Catch ex2 As Exception
+            End Try
         End Try
         GC.Collect()
     End Sub
