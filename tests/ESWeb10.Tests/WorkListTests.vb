@@ -183,6 +183,28 @@ Public Class WorkListTests
     End Sub
 
     <Fact>
+    Public Sub Doing_CountsAllHeldItems_AndPagesThem()
+        For i = 1 To 21 ' one more than the page size (20)
+            Wi("p" & i & " " & m_rt, m_aId, 1, held:=1)
+        Next
+        Dim page = m_a.Get("Appfunc/Doing.aspx")
+        Assert.Contains("共 <span id=""lblRecordNum"">21</span>", page)
+        Assert.Matches("<span id=""lblPageNum"">2</span>", page)
+    End Sub
+
+    <Fact>
+    Public Sub Doing_RollBackOfRowsThatAllFail_ShowsTheEnginesMessage()
+        Dim held = Wi("fail-h " & m_rt, m_aId, 1, held:=1)
+        Dim html = m_a.Get("Appfunc/Doing.aspx")
+        Dim f = Browser.HiddenFields(html)
+        f("__EVENTTARGET") = "btnRollBack"
+        f("__EVENTARGUMENT") = ""
+        f(Regex.Match(html, "name=""([^""]+\$chk)""").Groups(1).Value) = "on"
+        m_app.Store("UPDATE es_wi SET held = 0 WHERE id = @p0", held)
+        Assert.Contains("The case is not checked out", m_a.Post("Appfunc/Doing.aspx", f))
+    End Sub
+
+    <Fact>
     Public Sub Commands_OnAnItemThatIsGone_ShowTheEnginesMessage()
         Dim held = Wi("gone-h " & m_rt, m_aId, 1, held:=1)
         Dim done = Wi("gone-d " & m_rt, m_aId, 2)
