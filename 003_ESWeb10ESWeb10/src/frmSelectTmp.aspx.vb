@@ -231,14 +231,14 @@ Public Class frmSelectTmp
                 sMenuItem = oMenus(i)
 
                 If i = 0 Then
-                    oElement = m_oMenuRoot.SelectSingleNode("Templete[@text='" & sMenuItem & "']")
+                    oElement = m_oMenuRoot.SelectSingleNode("Templete[@text=" & XPathLiteral(sMenuItem) & "]")
                     If oElement Is Nothing Then
                         oElement = NewNode(m_oMenuRoot, sMenuItem)
                     End If
                     oParentElement = oElement
                 Else
 
-                    oElement = oParentElement.SelectSingleNode("Templete[@text='" & sMenuItem & "']")
+                    oElement = oParentElement.SelectSingleNode("Templete[@text=" & XPathLiteral(sMenuItem) & "]")
                     If oElement Is Nothing Then
                         oElement = NewNode(oParentElement, sMenuItem)
                     End If
@@ -255,6 +255,11 @@ Public Class frmSelectTmp
         PNode.AppendChild(oElement)
         oElement.SetAttribute("text", text)
         Return oElement
+    End Function
+    Private Function XPathLiteral(ByVal s As String) As String
+        If s.IndexOf("'") < 0 Then Return "'" & s & "'"
+        If s.IndexOf("""") < 0 Then Return """" & s & """"
+        Return "concat('" & s.Replace("'", "',""'"",'") & "')"
     End Function
     Public Sub showTree(ByVal nodes As TreeNodeCollection, ByVal oMenuRoot As System.Xml.XmlElement)
         If oMenuRoot.ChildNodes.Count = 0 Then Exit Sub
