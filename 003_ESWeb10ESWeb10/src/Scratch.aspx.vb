@@ -69,6 +69,7 @@ Public Class Scratch
                     moArrv = inc.mainfunc.joinClnArrvToSession(Request.QueryString("data"), _
                         Me.Page, ViewState("thisBookKey"), True)
                 Catch ex As Exception
+                    Throw
                 End Try
             End If
             msTreeName = Request.QueryString("treeName")

@@ -69,10 +69,10 @@ Public Class popupTree
                 End If
                 If isAddReport Then
                     Try
-                        ' An exception here leaves moArrv as Nothing and loading continues.
+                        ' An exception here is reported by the handler below, which cancels the popup.
                         moArrv = inc.mainfunc.joinClnArrvToSession(Request.QueryString("data"), Page, ViewState("thisBookKey"), True)
                     Catch ex As Exception
-
+                        Throw
                     End Try
 
                 End If
