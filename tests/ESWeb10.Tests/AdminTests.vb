@@ -81,6 +81,18 @@ Public Class AdminTests
     End Sub
 
     <Fact>
+    Public Sub Departments_DeletedWhileOpenForEditing_AreNotMadeAgainOnOk()
+        Dim b = m_app.Admin()
+        Dim gone = Dept("Gone", "0")
+        Dim url = "sys/sysDept.aspx?dept=Gone" & m_tag
+        Dim page = b.Get(url)
+        m_app.Store("DELETE FROM es_dept WHERE id = @p0", gone)
+        Assert.DoesNotContain("ReturnDeptsSet(true)", PostOn(b, url, page, New Dictionary(Of String, String) From {
+            {"txtNo", "Gone" & m_tag}, {"txtName", "Gone" & m_tag}, {"btnOk", "确定"}}))
+        Assert.Equal(0L, m_app.Store("SELECT count(*) FROM es_dept WHERE name = @p0", "Gone" & m_tag))
+    End Sub
+
+    <Fact>
     Public Sub Departments_UpperPickerOfSysDept_OffersTheCompany_SoASecondTopOneCanBeMade()
         Dim b = m_app.Admin()
         Dim page = b.Get("sys/sysDept.aspx?superDeptId=" & Dept("Up", "0") & "&superDeptName=Up")

@@ -33,6 +33,20 @@ Public Class PagesTests
     End Sub
 
     <Fact>
+    Public Sub TreePages_ListAClassWithAnApostrophe_AndTheClassUnderIt()
+        m_app.Store("INSERT OR REPLACE INTO es_rtclass (id, name, fullName) VALUES (903, 'Director''s', 'Director''s'), (904, 'Visits', 'Director''s,Visits')")
+        Try
+            Dim b = m_app.Admin()
+            Dim tree = b.Get("tree.aspx")
+            Assert.Matches(">Director(&#39;|')s</a>", tree)
+            Assert.Contains(">Visits</a>", tree)
+            Assert.Contains(">Visits<", b.Get("sys/frmSelectTmp.aspx"))
+        Finally
+            m_app.Store("DELETE FROM es_rtclass WHERE id IN (903, 904)")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Framemain_DeepLinkOpensTheWorkItem()
         Dim page = m_app.Admin().Get("main/Framemain.aspx?op=dowi&repref=3&rcId=4&wiId=5")
         Assert.Contains("../Appfunc/main.aspx?repref=3&rcId=4&wiId=5&aepUrl=preMain.aspx&isReadOnly=0", page)

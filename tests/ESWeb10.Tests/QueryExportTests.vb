@@ -440,4 +440,14 @@ Public Class QueryExportTests
         Assert.Equal("Fair", CStr(m_app.Store("SELECT v FROM es_casev WHERE rcId = @p0 AND fldId = 1", rc)))
         Assert.Equal("50", CStr(m_app.Store("SELECT v FROM es_casev WHERE rcId = @p0 AND fldId = 7", rc)))
     End Sub
+
+    <Fact>
+    Public Sub PreSaveByXl_OfABookNotOpen_AnswersNotOk_BeforeAndAfterABookOpens()
+        Dim b = m_app.Admin()
+        Dim data As New Dictionary(Of String, String) From {{"data", New ESCal10.Calculator().EncryptMessage("<d/>", "YOUR_TPXML_KEY")}}
+        Assert.Contains("""isOk"":false", b.Post("RequestUrl/preSaveByXl.aspx?k=closed", data, xhId:="6"))
+        Assert.Equal("6", b.LastHeaders.GetValues("xh-id").First())
+        b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0")
+        Assert.Contains("""isOk"":false", b.Post("RequestUrl/preSaveByXl.aspx?k=closed", data))
+    End Sub
 End Class
