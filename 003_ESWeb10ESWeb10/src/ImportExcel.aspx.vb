@@ -94,9 +94,9 @@ Public Class ImportExcel
         End If
         Dim sPath As String, sUrl As String
         If Request.ServerVariables("SERVER_PORT") = "80" Then
-            sUrl = "HTTP://" + Request.ServerVariables("SERVER_NAME") + Request.ServerVariables("URL")
+            sUrl = If(Request.IsSecureConnection, "HTTPS://", "HTTP://") + Request.ServerVariables("SERVER_NAME") + Request.ServerVariables("URL")
         Else
-            sUrl = "HTTP://" + Request.ServerVariables("SERVER_NAME") + ":" + Request.ServerVariables("SERVER_PORT") + Request.ServerVariables("URL")
+            sUrl = If(Request.IsSecureConnection, "HTTPS://", "HTTP://") + Request.ServerVariables("SERVER_NAME") + ":" + Request.ServerVariables("SERVER_PORT") + Request.ServerVariables("URL")
         End If
         sPath = sUrl.ToLower.Replace("requesturl/importexcel.aspx", "chart/")
 

@@ -46,9 +46,9 @@ Partial Public Class getExportViewUrl
         Dim strDir As String = Server.MapPath("../chart") & "\"
         Dim httpRoot, filename As String
         If Request.ServerVariables("SERVER_PORT") = "80" Then     'port不是80, 有可能是SLB
-            httpRoot = "HTTP://" + Request.ServerVariables("SERVER_NAME") + Request.ServerVariables("URL")
+            httpRoot = If(Request.IsSecureConnection, "HTTPS://", "HTTP://") + Request.ServerVariables("SERVER_NAME") + Request.ServerVariables("URL")
         Else
-            httpRoot = "HTTP://" + Request.ServerVariables("SERVER_NAME") + ":" + Request.ServerVariables("SERVER_PORT") + Request.ServerVariables("URL")
+            httpRoot = If(Request.IsSecureConnection, "HTTPS://", "HTTP://") + Request.ServerVariables("SERVER_NAME") + ":" + Request.ServerVariables("SERVER_PORT") + Request.ServerVariables("URL")
         End If
         Dim exportAll As Boolean
         ' The string is converted to Boolean implicitly. "True", "False" or a number like "1"
