@@ -605,7 +605,7 @@ Partial Public Class left_begin1
                         Next
 
                         If bRight Then
-                            tmp = ClearSpaceChar(.url)
+                            tmp = ClearSpaceChar(.url) & ""
                             If InStr(tmp.ToLower, loginPath) = 0 AndAlso InStr(tmp.ToLower, "https://") = 0 Then
                                 tmp = loginPath + tmp
                             End If
