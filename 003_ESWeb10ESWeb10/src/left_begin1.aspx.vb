@@ -515,7 +515,7 @@ Partial Public Class left_begin1
                 If hasgrp Then Groups = id ' 是否含用户组
                 Select Case flag
                     Case "V"
-                        imgMark = imgType.rptQueryonly
+                        imgMark = imgType.view
                         link = "../Appfunc/view.aspx?repref=" & id & "&name=" & Server.UrlEncode(Name)
                     Case "Q"
                         imgMark = imgType.rptQueryonly
