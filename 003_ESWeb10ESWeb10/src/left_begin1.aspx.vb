@@ -490,7 +490,7 @@ Partial Public Class left_begin1
         oMenu.conn(thisConn.m_state)
 
         If Not oMenu.GetAll(thisConn.m_state.userId, thisConn.replacerId, False, Nothing) Then
-            errWindow.errDebug(Me, oMenu.errNumber, oMenu.errDescription, True) : Return False
+            errWindow.errDebug(Me, oMenu.errNumber, oMenu.errDescription, True) : ReleaseComObject(oMenu) : Return False
         End If
         Dim iAllCount As Integer
         Dim bDoNewForm As Boolean = False
