@@ -299,12 +299,12 @@ Public Class main_left_begin
 
             If sUrl <> "" Then
                 ' Links are encoded as "EsOuterLink,1,url" by ShowTree_OuterLink. Flag 1 opens the
-                ' link in a new window, and only the third comma part is used as the URL.
+                ' link in a new window, and all that follows the second comma is the URL.
                 If sUrl.IndexOf(",") >= 0 Then
                     If (sUrl.Split(",")(0) = "EsOuterLink") And (sUrl.Split(",").Length >= 3) Then
                         If sUrl.Split(",")(1) = "1" Then
                             oNode.Target = "_blank"
-                            sUrl = sUrl.Split(",")(2)
+                            sUrl = sUrl.Split(New Char() {","c}, 3)(2)
                         End If
                     End If
                 End If
