@@ -37,9 +37,9 @@ Partial Class Appfunc_noticeList
         Dim thisConn As connInfo = Nothing
         ESVbPub.GetThisConn(thisConn, sSvr, WebPubFunc.GetSettings("Port", "7777"), "")
         noticeList.conn(thisConn.m_state)
-        If Not noticeList.GetAll(1, -1, "") Then Exit Sub
+        If Not noticeList.GetAll(1, -1, "") Then ReleaseComObject(noticeList) : Exit Sub
         iCount = noticeList.Count
-        If iCount = 0 Then Exit Sub
+        If iCount = 0 Then ReleaseComObject(noticeList) : Exit Sub
 
         sb.Append("<table>")
         ' The list is 1-based: items 1 to Count.
@@ -56,6 +56,7 @@ Partial Class Appfunc_noticeList
             ' Query values are URL-encoded, then HTML-encoded for the attribute.
             sb.Append(String.Format("<tr><td  height='10' class='topiccontent'><h4>({4})&nbsp;·<a href='../Appfunc/notice1.aspx?id={0}&rcid={1}&DB={2}' target=_blank>{3}</a></h4></td>", Server.HtmlEncode(Server.UrlEncode(Id)), Server.HtmlEncode(Server.UrlEncode(rcId)), Server.HtmlEncode(Server.UrlEncode(db)), strTitle, Server.HtmlEncode(cretime)))
         Next
+        ReleaseComObject(noticeList)
         pnlNoticeList.Visible = False
         sb.Append("</table>")
         lblNotice.Text = sb.ToString
