@@ -145,6 +145,17 @@ Public Class AdminTests
     End Sub
 
     <Fact>
+    Public Sub UserPicker_TicksOnlyTheUsersPickedBefore()
+        Dim b = m_app.Admin()
+        Dim d = Dept("Pick", "0")
+        Dim uid = User(New Browser(m_app), d)
+        Dim url = "sys/frmSelectUserS.aspx?rootDeptId=" & d & "&Ids="
+        Assert.Contains("checked=""checked""", b.Get(url & uid))
+        ' An id picked before that holds this user's id (as 12 holds 2) leaves the user unticked.
+        Assert.DoesNotContain("checked=""checked""", b.Get(url & uid & "0"))
+    End Sub
+
+    <Fact>
     Public Sub RoleUsers_SavedWithOk()
         Dim b = m_app.Admin()
         Dim r = Role("Clerks")
@@ -240,6 +251,17 @@ Public Class AdminTests
         m_app.Admin().PostBack("sys/sysTmpAuth.aspx?rtId=" & rt & "&rtName=" & rt, New Dictionary(Of String, String) From {{"__EVENTTARGET", "linkSave"}, {"hidData", row}})
         u.Get("main/frameset.aspx")
         Assert.Contains("rcFrame.aspx?repref=" & rt & "&amp;flag=TR""", u.Get("main/left_begin.aspx", m_app.BaseUrl & "main/frameset.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub Template_InAFolderWithAnApostrophe_IsInTheMenus()
+        Dim rt = "A" & m_tag
+        m_app.Store("INSERT INTO es_rt (id, name, menuPath) VALUES (@p0, @p0, 'Ann''s forms')", rt)
+        Dim u As New Browser(m_app)
+        m_app.Store("INSERT INTO es_tmpacl (rtId, authType, userId, r) VALUES (@p0, 1, @p1, 1)", rt, User(u, "0"))
+        u.Get("main/frameset.aspx")
+        Assert.Contains("rcFrame.aspx?repref=" & rt & "&amp;flag=TR", u.Get("main/left_begin.aspx", m_app.BaseUrl & "main/frameset.aspx"))
+        Assert.Contains("rcFrame.aspx?repref=" & rt & "&amp;flag=TR", u.Get("main/left_begin1.aspx", m_app.BaseUrl & "main/frameset.aspx"))
     End Sub
 
     <Fact>

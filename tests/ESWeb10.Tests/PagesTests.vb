@@ -25,6 +25,11 @@ Public Class PagesTests
     End Sub
 
     <Fact>
+    Public Sub Menu_OpenedWithoutAReferrer_ShowsTheTree()
+        Assert.Contains("待办事宜", m_app.Admin().Get("main/left_begin.aspx"))
+    End Sub
+
+    <Fact>
     Public Sub TreePage_ListsTheTemplateClasses()
         m_app.Store("INSERT OR REPLACE INTO es_rtclass (id, name, fullName) VALUES (901, 'Finance', 'Finance'), (902, 'Travel', 'Finance\Travel')")
         Dim tree = m_app.Admin().Get("tree.aspx?sRtClass=Finance")

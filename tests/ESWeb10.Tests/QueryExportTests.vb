@@ -315,6 +315,12 @@ Public Class QueryExportTests
     End Sub
 
     <Fact>
+    Public Sub GetDloadRtUrl_WithoutAnXhId_AnswersTheUrl()
+        Dim answer = m_b.Post("RequestUrl/getDloadRtUrl.aspx", New Dictionary(Of String, String) From {{"sTid", m_rt}})
+        Assert.Matches("sRturl""?:\s*""\.\./", answer)
+    End Sub
+
+    <Fact>
     Public Sub GetDloadRtUrl_OfAnUnknownTemplate_AnswersNoUrl()
         Dim answer = m_b.Post("RequestUrl/getDloadRtUrl.aspx", New Dictionary(Of String, String) From {{"sTid", "no-" & m_rt}}, xhId:="9")
         ' The page answers no URL (its error goes through errWindow, which a request without a page does not show).
