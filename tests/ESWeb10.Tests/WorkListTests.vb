@@ -137,6 +137,24 @@ Public Class WorkListTests
     End Sub
 
     <Fact>
+    Public Sub HaveDone_WithdrawingTheOnlyItemOfTheLastPage_ShowsThePageBefore()
+        For i = 1 To 21
+            Wi("next" & i.ToString("00") & "-" & m_rt, m_bId, 1, prev:=Wi("sent" & i.ToString("00") & "-" & m_rt, m_aId, 2))
+        Next
+        Dim html = m_a.Get("Appfunc/havedone.aspx")
+        Dim f = Browser.HiddenFields(html)
+        f("__EVENTTARGET") = "btnNext"
+        f("__EVENTARGUMENT") = ""
+        html = m_a.Post("Appfunc/havedone.aspx", f)
+        Dim last = Regex.Match(html, "sent\d\d-" & m_rt).Value
+        f = Browser.HiddenFields(html)
+        f("__EVENTTARGET") = Target(html, last, "撤回")
+        f("__EVENTARGUMENT") = ""
+        html = m_a.Post("Appfunc/havedone.aspx", f)
+        Assert.Equal(20, Regex.Matches(html, "sent\d\d-" & m_rt & "<").Count)
+    End Sub
+
+    <Fact>
     Public Sub HaveDone_DeletesADoneFirstStepWithItsProcess()
         Dim first = Wi("start " & m_rt, m_aId, 2, isFirst:=2)
         Wi("then " & m_rt, m_bId, 1, prev:=first)
