@@ -25,6 +25,13 @@ Public Class SignInTests
     End Sub
 
     <Fact>
+    Public Sub SignInPage_ShowsANoticesTitleAsText()
+        Dim tag = Guid.NewGuid().ToString("N").Substring(0, 6)
+        m_app.Store("INSERT INTO es_notice (rcId, title, creTime, state) VALUES ('n1', @p0, datetime('now'), 1)", "Costs < 5% & rising " & tag)
+        Assert.Contains("Costs &lt; 5% &amp; rising " & tag, New Browser(m_app).Get("index.aspx"))
+    End Sub
+
+    <Fact>
     Public Sub PaidEdition_SignIn_OpensTheFramesetWithTheUser()
         Dim b As New Browser(m_app)
         Assert.Contains("window.top.location.href='main/frameset.aspx'", b.SignIn("admin", "admin"))
