@@ -126,6 +126,19 @@ Public Class QueryExportTests
     End Sub
 
     <Fact>
+    Public Sub Query_SortsTheDetailGrid_ByItsColumnHeader()
+        Dim rc = NewCase("EXP")
+        m_app.Store("INSERT INTO es_casev (rcId, tabId, rn, fldId, v) VALUES (@p0, 1, 1, 1, 'Tour ' || @p0), (@p0, 2, 1, 5, 'Train ' || @p0), (@p0, 2, 2, 5, 'Taxi ' || @p0)", rc)
+        m_b.Get("Appfunc/rcFrame.aspx?repref=EXP&flag=TR&fldId=F1&fldV=Tour%20" & rc)
+        Dim page = m_b.Get("Appfunc/dataQuery.aspx")
+        Dim detail = Click(page, PostBackOf & "[^>]*>明细<", RowOf(page, "Tour " & rc))
+        Assert.True(detail.IndexOf("Train " & rc) < detail.IndexOf("Taxi " & rc))
+        Dim sorted = Click(detail, PostBackOf & "[^>]*>Item<", Regex.Match(detail, "id=""dbGrid2"".*?</table>", RegexOptions.Singleline).Value)
+        Assert.Contains("Train " & rc, sorted)
+        Assert.True(sorted.IndexOf("Taxi " & rc) < sorted.IndexOf("Train " & rc))
+    End Sub
+
+    <Fact>
     Public Sub Query_LocksAndUnlocksACase()
         Dim rc = m_app.Store("SELECT min(rcId) FROM es_case WHERE rtId = @p0", m_rt)
         Dim page = Query(m_rt)
