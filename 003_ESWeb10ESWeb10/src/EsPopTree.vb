@@ -565,6 +565,7 @@ Friend Class EsPopTree
            If Not CType(oTree, _ESStdTree).multiSelect Then
                Return
            End If
+           If moTpRoot Is Nothing Then Return
            Dim eleFld As XmlElement
            eleFld = moTpRoot.SelectSingleNode("ts/t/f[@i='" & CStr(msRtfId) & "']")
            If eleFld Is Nothing Then
