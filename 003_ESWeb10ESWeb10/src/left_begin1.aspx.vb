@@ -759,8 +759,10 @@ Partial Public Class left_begin1
         Dim tmp As String = ""
         oGrpTree = oTab.GetGrpTree(thisConn.m_state.userId, withFlow, taskId, tmp, Nothing)
         ' Raised errors propagate out of the populate handler.
-        If oTab.errNumber <> 0 Then Err.Raise(oTab.errNumber, Nothing, oTab.errDescription)
+        If oTab.errNumber <> 0 Then ReleaseComObject(oTabs) : Err.Raise(oTab.errNumber, Nothing, oTab.errDescription)
         If oGrpTree Is Nothing OrElse oGrpTree.TotalCount = 0 Then
+            ReleaseComObject(oGrpTree)
+            ReleaseComObject(oTabs)
             Return Nothing
         End If
         ReleaseComObject(oTabs)
@@ -784,6 +786,7 @@ Partial Public Class left_begin1
         If Not oGrpTree Is Nothing AndAlso oGrpTree.RowCount <> 0 Then
             If Not oGrpTree Is Nothing Then Return oGrpTree
         End If
+        ReleaseComObject(oGrpTree)
     End Function
     Public Sub setGrpMenu(ByRef root As XmlElement, ByVal rs As ESCommon.IRecordset, ByVal isView As Boolean, ByVal url As String)
         '因为没有存储值，所以此文件夹不存在
