@@ -24,6 +24,13 @@ Partial Public Class PubWeb
         Return s
     End Function
 
+    ''' <summary>An XPath string literal for any text, using concat() when it holds both quote kinds.</summary>
+    Public Shared Function XPathLiteral(ByVal s As String) As String
+        If s.IndexOf("'") < 0 Then Return "'" & s & "'"
+        If s.IndexOf("""") < 0 Then Return """" & s & """"
+        Return "concat('" & s.Replace("'", "',""'"",'") & "')"
+    End Function
+
     ''' <summary>True when item is one of the sep-separated entries of list.</summary>
     Public Shared Function f_itemExists(ByVal item As String, ByVal list As String, ByVal sep As String) As Boolean
         If list Is Nothing OrElse item Is Nothing Then Return False

@@ -256,11 +256,6 @@ Public Class frmSelectTmp
         oElement.SetAttribute("text", text)
         Return oElement
     End Function
-    Private Function XPathLiteral(ByVal s As String) As String
-        If s.IndexOf("'") < 0 Then Return "'" & s & "'"
-        If s.IndexOf("""") < 0 Then Return """" & s & """"
-        Return "concat('" & s.Replace("'", "',""'"",'") & "')"
-    End Function
     Public Sub showTree(ByVal nodes As TreeNodeCollection, ByVal oMenuRoot As System.Xml.XmlElement)
         If oMenuRoot.ChildNodes.Count = 0 Then Exit Sub
 

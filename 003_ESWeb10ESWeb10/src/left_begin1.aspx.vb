@@ -129,12 +129,6 @@ Partial Public Class left_begin1
         Next
     End Function
 
-    Private Function XPathLiteral(ByVal s As String) As String
-        If s.IndexOf("'") < 0 Then Return "'" & s & "'"
-        If s.IndexOf("""") < 0 Then Return """" & s & """"
-        Return "concat('" & s.Replace("'", "',""'"",'") & "')"
-    End Function
-
 
     ''' <summary>
     ''' sPara holds "name|value" pairs joined by "||", and each pair must contain a "|". A value

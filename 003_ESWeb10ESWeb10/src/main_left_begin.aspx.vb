@@ -163,14 +163,6 @@ Public Class main_left_begin
         Next
         Return j
     End Function
-    ''' <summary>
-    ''' Builds an XPath string literal for any text, using concat() when it holds both quote kinds.
-    ''' </summary>
-    Private Function XPathLiteral(ByVal s As String) As String
-        If s.IndexOf("'") < 0 Then Return "'" & s & "'"
-        If s.IndexOf("""") < 0 Then Return """" & s & """"
-        Return "concat('" & s.Replace("'", "',""'"",'") & "')"
-    End Function
     '拼接URL参数
     Private Function GetParas(ByVal sPath As String, ByVal sPara As String) As String
         Dim asTemp() As String

@@ -143,11 +143,6 @@ Public Class ShowRtClass
             End If
         End If
     End Sub
-    Private Function XPathLiteral(ByVal s As String) As String
-        If s.IndexOf("'") < 0 Then Return "'" & s & "'"
-        If s.IndexOf("""") < 0 Then Return """" & s & """"
-        Return "concat('" & s.Replace("'", "',""'"",'") & "')"
-    End Function
     Sub ShowTree(ByVal nodes As TreeNodeCollection, ByVal oMenuRoot As XmlElement, ByVal sTid As String)
         If oMenuRoot.ChildNodes.Count = 0 Then Return
         Dim oMenu As TreeNode, curMenu As XmlElement
