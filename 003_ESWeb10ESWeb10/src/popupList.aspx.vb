@@ -1004,6 +1004,7 @@ Partial Public Class popupList
     Protected Sub btnSearch_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnSearch.Click
         '累加搜索条件
         ViewState("filter") = Session("filter")
+        ViewState("CurrentPageIndex") = 0
         setdbgrid()
         Return
     End Sub
@@ -1070,6 +1071,7 @@ Partial Public Class popupList
             End If
             ViewState("msStdFilter") = msStdFilter
         End If
+        ViewState("CurrentPageIndex") = 0
         setdbgrid()
         Return
     End Sub
