@@ -12,7 +12,7 @@ namespace ESSystem;
 /// this GUID.
 /// </summary>
 [Guid("923164DF-F5DC-4822-82B7-08ADF7BC2BE1")]
-[TypeLibType(2)]
+[TypeLibType(TypeLibTypeFlags.FCanCreate)]
 [ClassInterface(ClassInterfaceType.None)]
 [ComImport]
 public class NFSServerInfoHelperClass : _NFSServerInfoHelper, NFSServerInfoHelper

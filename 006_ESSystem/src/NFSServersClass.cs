@@ -11,7 +11,7 @@ namespace ESSystem;
 /// COM enumerator.
 /// </summary>
 [Guid("9A463A86-7800-4063-B721-5FEE1EA73E48")]
-[TypeLibType(2)]
+[TypeLibType(TypeLibTypeFlags.FCanCreate)]
 [ClassInterface(ClassInterfaceType.None)]
 [ComImport]
 public class NFSServersClass : _NFSServers, NFSServers, IEnumerable

@@ -8,7 +8,7 @@ namespace ESSystem;
 /// Wrapper for registration; both methods take file paths and return a success flag.
 /// </summary>
 [Guid("F5EABDBE-8CB6-4A6C-8C02-A7AB4A948A9D")]
-[TypeLibType(2)]
+[TypeLibType(TypeLibTypeFlags.FCanCreate)]
 [ClassInterface(ClassInterfaceType.None)]
 [ComImport]
 public class RegClass : _Reg, Reg

@@ -10,7 +10,7 @@ namespace ESSystem;
 /// Interface for a single scheduled plan; TypeLibType 4304 marks it dual, dispatchable and hidden.
 /// </summary>
 [Guid("897F1950-954D-46E6-AB6F-39AE26FB6E86")]
-[TypeLibType(4304)]
+[TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
 [ComImport]
 public interface _ESAFPlan
 {

@@ -9,7 +9,7 @@ namespace ESSystem;
 /// Collection of plans; call conn first so the queries that follow have a connection state.
 /// </summary>
 [Guid("4F972C8F-0D47-4469-ABDA-C318CB45D7FB")]
-[TypeLibType(4304)]
+[TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
 [ComImport]
 public interface _ESAFPlans
 {

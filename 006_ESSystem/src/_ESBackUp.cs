@@ -10,8 +10,8 @@ namespace ESSystem
     /// </summary>
     [ComImport()]
     [Guid("56E4E11F-8B46-41ED-B08C-F86AE3EAA971")]
-    [InterfaceType(2)]
-    [TypeLibType(4240)]
+    [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
     public interface __ESBackUp
     {
         /// <summary>

@@ -9,7 +9,7 @@ namespace ESSystem {
     /// _ESBackupApplication
     /// </summary>
     [ComImport()]
-    [TypeLibType(((short)(4304)))]
+    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
     [Guid("4D606FA3-44B0-4FBA-A285-117D2BC4B96B")]
     public interface _ESBackupApplication {
         

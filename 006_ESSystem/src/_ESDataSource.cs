@@ -8,7 +8,7 @@ namespace ESSystem {
     /// _ESDataSource
     /// </summary>
     [ComImport()]
-    [TypeLibType(((short)(4304)))]
+    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
     [Guid("B034307D-9CFA-47C3-9789-B4D0A41B4225")]
     public interface _ESDataSource {
         

@@ -7,7 +7,7 @@ namespace ESSystem {
     /// _ESDataSources
     /// </summary>
     [ComImport()]
-    [TypeLibType(((short)(4304)))]
+    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
     [Guid("727D24D7-11CE-4B71-A342-E5FBF09DB58A")]
     public interface _ESDataSources {
         

@@ -7,7 +7,7 @@ namespace ESSystem {
     /// _ESImQ
     /// </summary>
     [ComImport()]
-    [TypeLibType(((short)(4304)))]
+    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
     [Guid("5E375F16-AA38-458D-89B2-AB23483363CB")]
     public interface _ESImQ {
         

@@ -7,7 +7,7 @@ namespace ESSystem {
     /// _ESLogs
     /// </summary>
     [ComImport()]
-    [TypeLibType(((short)(4304)))]
+    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
     [Guid("D359445B-245C-4721-8E96-AE6470B95B85")]
     public interface _ESLogs {
         

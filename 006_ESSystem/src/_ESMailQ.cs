@@ -8,7 +8,7 @@ namespace ESSystem {
     /// _ESMailQ
     /// </summary>
     [ComImport()]
-    [TypeLibType(((short)(4304)))]
+    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
     [Guid("701BB199-2A09-4E3B-B27B-0820AF60B1B7")]
     public interface _ESMailQ {
         
@@ -67,7 +67,7 @@ namespace ESSystem {
         /// AppId defaults to 0 and is passed by reference; State defaults to 1.
         /// </summary>
         [DispId(1610809358)]
-        bool ClearSent([In()] [Out()] [Optional()] [DefaultParameterValue(0)] ref int AppId, [In()] short State = ((short)(1)));
+        bool ClearSent([In()] [Out()] [Optional()] [DefaultParameterValue(0)] ref int AppId, [In()] short State = 1);
         
         [DispId(1610809359)]
         bool GetMailAtts([In()] [Out()] [Optional()] [DefaultParameterValue("")] [MarshalAs(UnmanagedType.BStr)] ref string sEmId);

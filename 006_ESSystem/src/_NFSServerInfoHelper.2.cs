@@ -13,7 +13,7 @@ namespace ESSystem
     /// type library or calls land on the wrong slots.
     /// </summary>
     [Guid("D21841C6-D549-4DD1-8B4F-F0A7F4D737BC")]
-    [TypeLibType(4304)]
+    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
     [ComImport()]
     public interface _NFSServerInfoHelper
     {

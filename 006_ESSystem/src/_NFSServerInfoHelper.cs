@@ -13,7 +13,7 @@ namespace ESSystem;
 /// </summary>
 [CompilerGenerated]
 [Guid("A7EE9238-A5CD-4b59-A96F-9C7F10A35071")]
-[TypeLibType(16)]
+[TypeLibType(TypeLibTypeFlags.FHidden)]
 [ComImport]
 public interface _NFSServerInfoHelper
 {

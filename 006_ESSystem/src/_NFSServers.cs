@@ -14,7 +14,7 @@ namespace ESSystem
     /// </summary>
     [ComImport()]
     [Guid("30E671BB-A8F0-4EDE-86A3-759ADC640803")]
-    [TypeLibType(4304)]
+    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
     public interface _NFSServers : IEnumerable
     {
         [DispId(1610809347)]

@@ -7,7 +7,7 @@ namespace ESSystem
     
     [ComImport()]
     [Guid("48FB5335-D8B8-4929-BC5E-B5951404D5FB")]
-    [TypeLibType(4304)]
+    [TypeLibType(TypeLibTypeFlags.FHidden | TypeLibTypeFlags.FDual | TypeLibTypeFlags.FNonExtensible | TypeLibTypeFlags.FDispatchable)]
     public interface _Reg
     {
         /// <summary>
