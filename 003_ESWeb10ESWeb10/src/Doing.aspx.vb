@@ -244,7 +244,7 @@ Partial Public Class Appfunc_Doing
             While Not (rs.EOF Or rs.BOF)
                 row = dt.NewRow
                 For j = 0 To rs.FieldCount - 1
-                    colValue = rs.Fields(CType(j, Object))
+                    colValue = rs.Fields(j)
                     row(j) = colValue
                 Next
 

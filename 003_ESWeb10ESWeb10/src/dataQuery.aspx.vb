@@ -307,7 +307,7 @@ SetFillable:
         ElseIf m_oTabs.Count() = 1 Then
             dbGrid0.Columns(2).Visible = False
         End If
-        Dim pTabMain As ESxlTable = m_oTabs.Item(CType(1, Object))
+        Dim pTabMain As ESxlTable = m_oTabs.Item(1)
         Dim Tab As ESxlTable
         Dim i As Integer
         With lbl0

@@ -814,7 +814,7 @@ cleanGrid:
                     ' cell i shows field i - miFixCol. Only columns typed DateTime in showGrid or
                     ' newDetailTable get the date handling; text that merely looks like a date is
                     ' cut like any other string.
-                    If CType(e.Item.DataItem, Object)(CInt(i - miFixCol)).GetType().ToString.ToLower = "system.datetime" Then
+                    If e.Item.DataItem(CInt(i - miFixCol)).GetType().ToString.ToLower = "system.datetime" Then
                         ' An OLE Automation date of zero or less is treated as no date and
                         ' blanked. A value at exactly midnight is shown as the short date without
                         ' a time.

@@ -59,7 +59,7 @@ namespace ESSystem
 				}
 				__ESBackUp_SinkHelper _ESBackUp_SinkHelper = new __ESBackUp_SinkHelper();
 				int pdwCookie = 0;
-				((global::System.Runtime.InteropServices.ComTypes.IConnectionPoint)m_ConnectionPoint).Advise((object)_ESBackUp_SinkHelper, out pdwCookie);
+				m_ConnectionPoint.Advise(_ESBackUp_SinkHelper, out pdwCookie);
 				// Unadvise needs this cookie later, so each sink keeps its own.
 				_ESBackUp_SinkHelper.m_dwCookie = pdwCookie;
 				_ESBackUp_SinkHelper.m_sendDBnameDelegate = handler;
@@ -87,7 +87,7 @@ namespace ESSystem
 						if (_ESBackUp_SinkHelper.m_sendDBnameDelegate != null && _ESBackUp_SinkHelper.m_sendDBnameDelegate.Equals(handler))
 						{
 							m_aEventSinkHelpers.RemoveAt(i);
-							((global::System.Runtime.InteropServices.ComTypes.IConnectionPoint)m_ConnectionPoint).Unadvise(_ESBackUp_SinkHelper.m_dwCookie);
+							m_ConnectionPoint.Unadvise(_ESBackUp_SinkHelper.m_dwCookie);
 							// The count was read before RemoveAt, so a value of 1 means the list
 							// is now empty. The connection point is released and both fields are
 							// nulled, so the next add runs Init again.

@@ -87,7 +87,7 @@ namespace EsXlFunc
                 if (argCopyBack[0])
                     idName = Conversions.ToString(argArgs[0]);
                 if (argCopyBack[1])
-                    whenSave = Conversions.ToBoolean((object)argArgs[1]);
+                    whenSave = Conversions.ToBoolean(argArgs[1]);
                 return Conversions.ToString(argInfo);
             }
             else
@@ -107,7 +107,7 @@ namespace EsXlFunc
                 bool[] argCopyBack = new bool[] { true };
                 argInfo = NewLateBinding.LateGet(ThisAddinObj(), null, "ESF_MnyToCap", argArgs, null, null, argCopyBack);
                 if (argCopyBack[0])
-                    x = Conversions.ToDouble((object)argArgs[0]);
+                    x = Conversions.ToDouble(argArgs[0]);
                 return Conversions.ToString(argInfo);
             }
             else
@@ -125,7 +125,7 @@ namespace EsXlFunc
                 bool[] argCopyBack = new bool[] { true };
                 argInfo = NewLateBinding.LateGet(ThisAddinObj(), null, "ESF_MnyToUSCap", argArgs, null, null, argCopyBack);
                 if (argCopyBack[0])
-                    x = Conversions.ToDouble((object)argArgs[0]);
+                    x = Conversions.ToDouble(argArgs[0]);
                 return Conversions.ToString(argInfo);
             }
             else
