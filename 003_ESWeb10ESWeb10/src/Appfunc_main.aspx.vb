@@ -158,7 +158,7 @@ Public Class Appfunc_main
             book.kk, HttpUtility.UrlEncode(book.RtId), HttpUtility.UrlEncode(book.RcId), HttpUtility.UrlEncode(book.WiId), HttpUtility.UrlEncode(ViewState("aepUrl")))
     End Function
 
-#Region "Links, attachments, printing and charts (issue 7): what the form's script links.js works with"
+#Region "Links, attachments, printing and charts: what the form's script links.js works with"
     ''' <summary>Beside a link field's box, a link that follows it (openLink.aspx, in a new window, the form's cells POSTed).</summary>
     Private Function LinkHtml(ByVal f As ESxlField) As String
         Return If(f.linkType = 0, "", String.Format("<a class=""lnk"" href=""#"" onclick=""return esLink(this, {0})"">链接</a>", f.Id))

@@ -1,5 +1,5 @@
-' Code-behind of sys/sysRolesSet.aspx ("角色设置" of main/left_sys.aspx), which the first commit links to and does not
-' hold: the roles, each opening its users (sysRoleUser.aspx) in the frame frmRoleUser; sysRoleUser hands back to the
+' Code-behind of sys/sysRolesSet.aspx ("角色设置" of main/left_sys.aspx), which the menu links
+' to: the roles, each opening its users (sysRoleUser.aspx) in the frame frmRoleUser; sysRoleUser hands back to the
 ' markup's AfterRoleUser.
 Public Class sysRolesSet
     Inherits ESBasePage

@@ -1,5 +1,5 @@
 ' Code-behind of sys/sysShowTmpList.aspx?n=T<folder id> (T-1: all templates), the frame beside sysTmpSet's folder tree,
-' which the first commit links to and does not hold: the templates of the folder; the markup opens a template's
+' which sysTmpSet links to: the templates of the folder; the markup opens a template's
 ' rights (sysTmpAuth.aspx) or designers (sysTmpDesigner.aspx) in its frame frmAcl, and they hand back to its closeAcl.
 Public Class sysShowTmpList
     Inherits ESBasePage

@@ -141,7 +141,7 @@ ALTER TABLE es_wi ADD COLUMN isFirst INTEGER NOT NULL DEFAULT 0;
 ALTER TABLE es_wi ADD COLUMN held INTEGER NOT NULL DEFAULT 0;
 CREATE TABLE es_proc (id INTEGER PRIMARY KEY, rtId TEXT NOT NULL, rcId TEXT NOT NULL DEFAULT '', name TEXT NOT NULL DEFAULT '', creBy INTEGER NOT NULL DEFAULT 0, creDate TEXT NOT NULL);
 CREATE TABLE es_msg (id INTEGER PRIMARY KEY, userId INTEGER NOT NULL, fromName TEXT NOT NULL DEFAULT '', body TEXT NOT NULL, sendTime TEXT NOT NULL);
--- Template content (issue 6), put in by a template's SQL file (see the README): its sheets; its tables (style 1: one
+-- Template content, put in by a template's SQL file (see the README): its sheets; its tables (style 1: one
 -- row, 2: repeating rows); their fields (baseType as CESEnum_BaseType; r, c: the cell on the tables's sheet, for a
 -- repeating table its first row; stdName: the standard list or tree that fills it; required: it must be filled); properties (webfillable ...);
 -- pre-save rules (cond: an SQL expression over the fields F<id> of table tabId that each of its rows must meet, msg:
@@ -171,7 +171,7 @@ CREATE TABLE es_wft (rtId TEXT NOT NULL, id INTEGER NOT NULL, name TEXT NOT NULL
 -- A case locked by a user (dataQuery's lock/unlock): locked 1, lockBy the user.
 ALTER TABLE es_case ADD COLUMN locked INTEGER NOT NULL DEFAULT 0;
 ALTER TABLE es_case ADD COLUMN lockBy INTEGER NOT NULL DEFAULT 0;
--- Links between cases, attachments and pictures, printing (issue 7): a field's link (linkType 1: a case of linkRtId, 2: the
+-- Links between cases, attachments and pictures, printing: a field's link (linkType 1: a case of linkRtId, 2: the
 -- address linkUrl, 3: a case of the template named in the cell; linkPara "linkedFldId=thisFldId[:match:pass],…";
 -- linkEditMode 0 read-only, 1 editable, 2 a new case when none matches); a case's print time and count; its attachments
 -- (es_caselink) and pictures (es_casepic), files under the application's chart folder.
@@ -184,7 +184,7 @@ ALTER TABLE es_case ADD COLUMN printTime TEXT;
 ALTER TABLE es_case ADD COLUMN printCount INTEGER NOT NULL DEFAULT 0;
 CREATE TABLE es_caselink (rcId TEXT NOT NULL, no TEXT, state INTEGER, name TEXT, type TEXT, path TEXT, rtfId TEXT, sh TEXT, r TEXT, c TEXT, display TEXT, fileName TEXT);
 CREATE TABLE es_casepic (rcId TEXT NOT NULL, no TEXT, state INTEGER, name TEXT, type TEXT, path TEXT, rtfId TEXT, sh TEXT, r TEXT, c TEXT);
--- A template's charts (issue 7): the data of sheet `sheet` in the cells r1..r2, c1..c2 (the first row: the series' names,
+-- A template's charts: the data of sheet `sheet` in the cells r1..r2, c1..c2 (the first row: the series' names,
 -- the first column: the categories, each further column a series), drawn as chartType (Excel's chart type numbers).
 CREATE TABLE es_rtchart (rtId TEXT NOT NULL, id INTEGER NOT NULL, sheet INTEGER NOT NULL, name TEXT NOT NULL DEFAULT '',
   chartType INTEGER NOT NULL DEFAULT 51, r1 INTEGER NOT NULL, c1 INTEGER NOT NULL, r2 INTEGER NOT NULL, c2 INTEGER NOT NULL, PRIMARY KEY (rtId, id));

@@ -11,7 +11,7 @@ Namespace inc
         Public BookProp As BookProp
         Public moArrV As ArrayList
         Public moTpRoot As XmlElement
-        ''' <summary>The formatter of cell values by their field's style (ESFormat); the issue that opens workbooks sets it.</summary>
+        ''' <summary>The formatter of cell values by their field's style (ESFormat); New(thisConn, data, format, ...) in BaseBook.Fp.vb sets it.</summary>
         Public moFormat As Object
         ''' <summary>What the last failed call reports.</summary>
         Public ErrDescription As String = ""

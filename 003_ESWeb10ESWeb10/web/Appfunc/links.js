@@ -1,4 +1,4 @@
-// The form's script: what main.aspx's boxes, esTools, link fields, add-rows links and Save call (issues 7 and 18).
+// The form's script: what main.aspx's boxes, esTools, link fields, add-rows links and Save call.
 var es7 = {
   tools: function () { return document.getElementById('esTools'); },
   k: function () { return es7.tools().getAttribute('data-k'); },
