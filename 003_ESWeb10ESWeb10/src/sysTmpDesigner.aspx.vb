@@ -7,7 +7,7 @@ Imports ESSa10
 Imports ESCore
 Imports ESCommon
 
-Imports System.T2Style
+Imports System.Drawing
 Imports System.Web.UI.WebControls
 
 
