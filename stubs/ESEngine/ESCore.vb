@@ -371,8 +371,8 @@ Namespace ESCore
             conn(state)
         End Sub
 
-        Public Function checkState(ByVal rcId As String, ByVal p2 As Object, ByVal p3 As Object, ByVal p4 As Object, ByRef selected As Boolean, ByRef cur As String, ByRef desc As String, ByVal userId As String, ByRef readOnly_ As Boolean) As Boolean
-            Return CaseState(rcId, selected, cur, desc, userId, readOnly_)
+        Public Function checkState(ByVal rcId As String, ByVal p2 As Object, ByVal p3 As Object, ByVal p4 As Object, ByRef checkedOut As Boolean, ByRef cur As String, ByRef desc As String, ByVal userId As String, ByRef writable As Boolean) As Boolean
+            Return CaseState(rcId, checkedOut, cur, desc, userId, writable)
         End Function
     End Class
 
