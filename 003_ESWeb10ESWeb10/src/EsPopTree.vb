@@ -105,15 +105,15 @@ Friend Class EsPopTree
            m_oTabs = tabs
            m_oT = CType(m_oTabs, ESCore._ESxlTables).Item("T" & CStr(tId))
            m_oF = CType(m_oT.Fields, _ESxlFields).Item("F" & CStr(fId))
-           Dim x1F As xlField
-           Dim x1T As xlTable
-           x1T = xlTabs.item(xlTable.MakeLocalName(tId))
-           x1F = x1T.item(xlField.MakeLocalName(fId))
-           m_iR = x1F.rng.r1
-           m_iC = x1F.rng.c1
-           If x1T.Style = CESEnum_TabStyle.TABSTYLE_CB Then
+           Dim xlF As xlField
+           Dim xlT As xlTable
+           xlT = xlTabs.item(xlTable.MakeLocalName(tId))
+           xlF = xlT.item(xlField.MakeLocalName(fId))
+           m_iR = xlF.rng.r1
+           m_iC = xlF.rng.c1
+           If xlT.Style = CESEnum_TabStyle.TABSTYLE_CB Then
                m_iR = m_iR + pos
-           ElseIf x1T.Style = CESEnum_TabStyle.TABSTYLE_BC Then
+           ElseIf xlT.Style = CESEnum_TabStyle.TABSTYLE_BC Then
                m_iC = m_iC + pos
            End If
        End Sub

@@ -350,18 +350,18 @@ Public Class EsWebCore
         Dim esc As New ESCore.ESRepCase
         Dim bSelectedCase As Boolean
         esc.connect(thisConn.m_state)
-        Dim bReadOnly As Boolean
+        Dim bWritable As Boolean
         Dim sCur As String = ""
         ' checkState also fills bSelectedCase, sCur and sDesc; sDesc reaches the caller even when
         ' deletion is refused.
-        If Not esc.checkState(rcId, Nothing, Nothing, Nothing, bSelectedCase, sCur, sDesc, thisConn.m_state.userId, bReadOnly) Then
+        If Not esc.checkState(rcId, Nothing, Nothing, Nothing, bSelectedCase, sCur, sDesc, thisConn.m_state.userId, bWritable) Then
             ' Subtracting vbObjectError turns the COM error into a small code, e.g. vbObjectError
             ' + 5 gives 5.
             errNum = esc.errNumber - vbObjectError
             errDesc = esc.errDescription
             Return False
         End If
-        If Not bReadOnly Then
+        If Not bWritable Then
             errNum = 817 '报表只读，用户不能改动报表，不能删除项目
             errDesc = mRm.GetString("S00309")
             Return False

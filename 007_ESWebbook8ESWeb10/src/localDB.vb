@@ -100,7 +100,7 @@ Public Class localDB
         Dim di As New DBPubClass
         Dim rowNo As Integer
         Dim colNo As Integer
-        Dim l2l As String
+        Dim sRng As String
         ReDim fn(1)
         di.SetDbCol(fn(1), kk, "kk", CESEnum_DataType.ESDT_String, False, "=", False, False)
         ' Old link rows for this case are deleted before the null check. A missing or empty links
@@ -121,8 +121,8 @@ Public Class localDB
             di.SetDbCol(dbs(6), e.GetAttribute("path"), "path", CESEnum_DataType.ESDT_String, False, "=", False, False)
             di.SetDbCol(dbs(7), e.GetAttribute("fId"), "rtfId", CESEnum_DataType.ESDT_String, False, "=", False, False)
             di.SetDbCol(dbs(8), e.GetAttribute("sh"), "sh", CESEnum_DataType.ESDT_String, False, "=", False, False)
-            l2l = e.GetAttribute("rng")
-            PubWeb.CellInterpreter(l2l, colNo, rowNo)
+            sRng = e.GetAttribute("rng")
+            PubWeb.CellInterpreter(sRng, colNo, rowNo)
             di.SetDbCol(dbs(9), colNo, "r", CESEnum_DataType.ESDT_String, False, "=", False, False)
             di.SetDbCol(dbs(10), rowNo, "c", CESEnum_DataType.ESDT_String, False, "=", False, False)
             di.SetDbCol(dbs(11), e.GetAttribute("display"), "display", CESEnum_DataType.ESDT_String, False, "=", False, False)
@@ -136,7 +136,7 @@ Public Class localDB
         Dim di As New DBPubClass
         Dim rowNo As Integer
         Dim colNo As Integer
-        Dim l2l As String
+        Dim sRng As String
         ReDim fn(1)
         di.SetDbCol(fn(1), kk, "kk", CESEnum_DataType.ESDT_String, False, "=", False, False)
         ' Old picture rows for this case are deleted even when no pictures node is present.
@@ -154,8 +154,8 @@ Public Class localDB
             di.SetDbCol(dbs(6), e.GetAttribute("path"), "path", CESEnum_DataType.ESDT_String, False, "=", False, False)
             di.SetDbCol(dbs(7), e.GetAttribute("fId"), "rtfId", CESEnum_DataType.ESDT_String, False, "=", False, False)
             di.SetDbCol(dbs(8), e.GetAttribute("sh"), "sh", CESEnum_DataType.ESDT_String, False, "=", False, False)
-            l2l = e.GetAttribute("rng")
-            PubWeb.CellInterpreter(l2l, colNo, rowNo)
+            sRng = e.GetAttribute("rng")
+            PubWeb.CellInterpreter(sRng, colNo, rowNo)
             di.SetDbCol(dbs(9), colNo, "r", CESEnum_DataType.ESDT_String, False, "=", False, False)
             di.SetDbCol(dbs(10), rowNo, "c", CESEnum_DataType.ESDT_String, False, "=", False, False)
             conn.InsertTable("case_pic", dbs, "", "", 1)
