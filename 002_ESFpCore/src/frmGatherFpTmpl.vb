@@ -551,7 +551,7 @@ Friend Class frmGatherFpTmpl
             Dim f As System.Drawing.Image = System.Drawing.Image.FromFile(picturePath)
             Dim bm As New Bitmap(f)
             f.Dispose()
-            Me.PictureBox1.Image = bm
+            If Me.DialogResult <> Windows.Forms.DialogResult.Cancel Then Me.Invoke(New rePictureBox(Sub() Me.PictureBox1.Image = bm))
             refreshPictureBox()
 
             ' The bmp only carries the image from SaveFpImageToFile to the picture box. Each press

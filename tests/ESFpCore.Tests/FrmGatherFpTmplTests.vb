@@ -87,6 +87,19 @@ Public Class FrmGatherFpTmplTests
     End Sub
 
     <Fact>
+    Public Sub APressesPictureIsShown_ThroughTheFormsOwnThread()
+        Control.CheckForIllegalCrossThreadCalls = True
+        Try
+            Open()
+            Click(frm.cmdMain)
+            AssertLabels("R45513", "R45513")
+            Assert.NotNull(frm.PictureBox1.Image)
+        Finally
+            Control.CheckForIllegalCrossThreadCalls = False
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub BackupFingerIsGatheredBesideTheMainOne()
         Open()
         Click(frm.cmdMain)
