@@ -77,7 +77,7 @@ Public Class FileUpload
         Dim sCellType As String = "<script type='text/javascript' language=""javascript"">"
         Dim sDisplay As String = ""
         sFileName = msUrl
-        sCellType += "feedback("""", """ & sRandomFileName & """, """ & msOpType & """, """ & sFileName & """);"
+        sCellType += "feedback("""", """ & HttpUtility.JavaScriptStringEncode(sRandomFileName) & """, """ & msOpType & """, """ & HttpUtility.JavaScriptStringEncode(sFileName) & """);"
         sCellType += "<" + "/script>"
         ClientScript.RegisterStartupScript(Me.GetType(), "upload_notifier", sCellType)
 
@@ -147,9 +147,9 @@ Public Class FileUpload
                 If bError Then
                 ElseIf File.Exists(sFilePath) Then
                     If ConfigurationManager.AppSettings.Item("LinkURLEncode") Is Nothing OrElse ConfigurationManager.AppSettings.Item("LinkURLEncode") = "1" Then
-                        sCellType += "feedback("""", """ & Uri.EscapeDataString(sNewFileName) & """, """ & msOpType & """,""" & sFileName & """);"
+                        sCellType += "feedback("""", """ & Uri.EscapeDataString(sNewFileName) & """, """ & msOpType & """,""" & HttpUtility.JavaScriptStringEncode(sFileName) & """);"
                     Else
-                        sCellType += "feedback("""", """ & sNewFileName & """, """ & msOpType & """,""" & sFileName & """);"
+                        sCellType += "feedback("""", """ & HttpUtility.JavaScriptStringEncode(sNewFileName) & """, """ & msOpType & """,""" & HttpUtility.JavaScriptStringEncode(sFileName) & """);"
                     End If
                 Else
                     sCellType += "feedback(""" & mRm.GetString("S00270") & """);"
@@ -157,7 +157,7 @@ Public Class FileUpload
                 End If
 
             Catch Ex As Exception
-                sCellType += "feedback(""" & mRm.GetString("S00270") & ": " & Ex.Message & """);"
+                sCellType += "feedback(""" & mRm.GetString("S00270") & ": " & HttpUtility.JavaScriptStringEncode(Ex.Message) & """);"
                 bError = True
             End Try
         Else
