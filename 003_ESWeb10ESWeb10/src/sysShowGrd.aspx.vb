@@ -667,7 +667,7 @@ Public Class sysShowGrd
 				End If
 			End If
 
-			Dim script = "setDel('" & mIds & "','" & mNos & "','" & id2 & "')"
+			Dim script = "setDel('" & HttpUtility.JavaScriptStringEncode(mIds) & "','" & HttpUtility.JavaScriptStringEncode(mNos) & "','" & HttpUtility.JavaScriptStringEncode(id2) & "')"
 			errWindow.innerScript(Me, script, "javascript", "del", True, 1)
 			Exit Sub
 		End If
@@ -696,7 +696,7 @@ Public Class sysShowGrd
 					End If
 					DeptIds = PubWeb.f_setMinus(id, fail_ids, ",")
 					If DeptIds <> "" Then
-						Dim _target As String = "alert('" & PubWeb.rmFunc(mRm.GetString("S01003"), DeptIds) & "');"
+						Dim _target As String = "alert('" & HttpUtility.JavaScriptStringEncode(PubWeb.rmFunc(mRm.GetString("S01003"), DeptIds)) & "');"
 						errWindow.innerScript(Me, _target, "JavaScript", "showMsgClientScript", True, 0)
 					End If
 
