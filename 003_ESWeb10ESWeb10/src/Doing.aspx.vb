@@ -185,6 +185,7 @@ Partial Public Class Appfunc_Doing
                 iRecordcount = rs.TotalCount
             End If
             miRecordCount = iRecordcount
+            dbGrid1.Visible = True
             showGrid(dbGrid1, rs)
             Exit Sub
         End If

@@ -360,6 +360,7 @@ SetFillable:
         If oRs.EOF Then GoTo GoCodeErr
         If oRs.BOF Then GoTo GoCodeErr
         If lRecordNum = 0 Then lRecordNum = oRs.TotalCount()
+        dbGrid0.Visible = True
         showGrid(dbGrid0, oRs, sHiddenCols, lRecordNum)
         adjustMenu()
 

@@ -327,6 +327,7 @@ Public Class Main_todoViews
         ' When the query leaves nHasNext at 0, the recordset's TotalCount is used instead as the
         ' record total that showGrid pages by.
         If nHasNext = 0 Then nHasNext = rs.TotalCount
+        dbGrid1.Visible = True
         showGrid(dbGrid1, rs, sCurRepref, nHasNext)
         adjustMenu()
 

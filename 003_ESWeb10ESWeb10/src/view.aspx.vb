@@ -229,6 +229,7 @@ Partial Class Appfunc_view
                 If Not rs.EOF Then
                     ' Falls back to the recordset's own total when GetData returned no count.
                     If lRecordNum = 0 Then lRecordNum = rs.TotalCount
+                    dbGrid1.Visible = True
                     showGrid(dbGrid1, rs, sViewFrom, lRecordNum)
                     ' The export settings are semicolon-separated key|value pairs. Whatever reads
                     ' them must use exactly these key names.
