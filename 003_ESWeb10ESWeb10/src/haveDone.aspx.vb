@@ -169,6 +169,18 @@ Partial Public Class Appfunc_haveDone
         If Page.IsPostBack AndAlso ViewState("thisColIndex") IsNot Nothing Then
             thisColIndex = ViewState("thisColIndex")
             adjustMenu()
+            ' So are the detail grids of the chosen row, so that a click on one's column header raises its SortCommand.
+            miTid = Session("tid")
+            If miTid <> 0 AndAlso dbGrid1.SelectedItem IsNot Nothing Then
+                Dim oTabs As ESxlTables = New ESxlTables
+                If ESVbPub.getTabs_(Me, oTabs, thisConn, CStr(Session("repref")), miTid) Then
+                    For i As Integer = 2 To oTabs.Count
+                        newDetailTable(oTabs.Item(i), dbGrid1.SelectedItem.Cells(thisColIndex.rcId + miFixCol).Text, dbGrid1.SelectedItem.Cells(thisColIndex.wiId + miFixCol).Text, _
+                                CESEnum_wiState.wiState_done, CInt(dbGrid1.SelectedItem.Cells(thisColIndex.state1 + miFixCol).Text))
+                    Next
+                End If
+                PubWeb.ReleaseComObject(oTabs)
+            End If
         End If
 
         If (Not Page.IsPostBack) Then
