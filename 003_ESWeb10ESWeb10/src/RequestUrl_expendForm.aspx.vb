@@ -32,6 +32,7 @@ Public Class RequestUrl_expendForm
             Me.mbHasError = True
             Me.miErrNum = 64
             Me.msErrMsg = mRm.GetString("S00272")
+            Call Me.makeResult()
             Return
         End If
 
