@@ -474,7 +474,7 @@ Public Class DefinedUrl
             arrRole = Split(arrRoleId(i), "|")
             arrDept = Split(arrDeptId(i), "|")
 
-            aclItem.roleId = arrRole(0)
+            aclItem.roleId = If(CStr(arrRole(0)).Trim = "", 0, arrRole(0))
             aclItem.roleName = arrRole(1)
 
             aclItem.deptIds = arrDept(0)
