@@ -147,9 +147,9 @@ Public Class frmSelectTmp
                     Row.Cells(3).Width = "400px"
 
 
-                    ' A row starts ticked when its template name occurs anywhere in the Names
-                    ' string passed in.
-                    If InStr(sTmpNames, oTmps.Item(i).rtName) > 0 Then
+                    ' A row starts ticked when its template id is one of the comma-separated Ids
+                    ' passed in.
+                    If InStr("," & sTmpIds & ",", "," & oTmps.Item(i).rtId & ",") > 0 Then
                         CType(Row.Cells(0).Controls(0), HtmlControls.HtmlInputCheckBox).Checked = True
                     End If
                     Table.Rows.Add(Row)
