@@ -82,10 +82,10 @@ Public Class EsPopList
         Dim xlt As xlTable = xlTabs.item(xlTable.MakeLocalName(tId))
         Dim xlf As xlField = xlt.fields(xlField.MakeLocalName(fId))
         ' The start cell is the field range's top-left corner. pos offsets the row for
-        ' tsSImpRowCol tables.
+        ' tables that grow downward (TABSTYLE_CB) and the column for tsSImpRowCol tables.
         m_iR = xlf.rng.r1
         m_iC = xlf.rng.c1
-        If xlt.Style = CESEnum_TabStyle.tsSImpRowCol Then
+        If xlt.Style = CESEnum_TabStyle.TABSTYLE_CB Then
             m_iR = m_iR + pos
         ElseIf xlt.Style = CESEnum_TabStyle.tsSImpRowCol Then
             m_iC = m_iC + pos
