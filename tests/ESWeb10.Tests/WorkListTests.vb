@@ -122,6 +122,15 @@ Public Class WorkListTests
     End Sub
 
     <Fact>
+    Public Sub TodoList_ShowsItsRows_AfterAnEmptyList()
+        Dim f = Browser.HiddenFields(m_a.Get("Main/todoViews.aspx"))
+        Wi("late " & m_rt, m_aId, 1)
+        f("__EVENTTARGET") = "btnGo"
+        f("__EVENTARGUMENT") = ""
+        Assert.Contains("late " & m_rt, m_a.Post("Main/todoViews.aspx", f))
+    End Sub
+
+    <Fact>
     Public Sub HaveDone_WithdrawsAnItemWhoseNextStepIsOpen_NotOneWhoseNextStepIsDone()
         Dim done = Wi("sent " & m_rt, m_aId, 2)
         Dim nextOpen = Wi("next " & m_rt, m_bId, 1, prev:=done)
@@ -365,6 +374,31 @@ Public Class WorkListTests
         page = m_a.PostBack("Appfunc/DoWiCond.aspx", New Dictionary(Of String, String) From {
             {"cond", "rboCond"}, {"txtStartDate", past}, {"txtEndDate", yesterday}, {"btnQry", "查询"}})
         Assert.DoesNotContain("done " & m_rt, page)
+    End Sub
+
+    ''' <summary>A claim with two items (Train, Taxi) and a work item of user a in state on url's task list: a click on its
+    ''' detail grid's Item header puts Taxi before Train (Train, Taxi order before).</summary>
+    Private Sub AssertDetailSortsByItsHeader(url As String, state As Integer)
+        Dim wi = ExpCase("tour " & m_rt, "Sales", m_aId, state, item:="Train " & m_rt)
+        m_app.Store("INSERT INTO es_casev (rcId, tabId, rn, fldId, v) SELECT rcId, 2, 2, 5, @p1 FROM es_wi WHERE id = @p0", wi, "Taxi " & m_rt)
+        Dim detail = Click(m_a, url, "tour " & m_rt, "明细")
+        Assert.True(detail.IndexOf("Train " & m_rt) < detail.IndexOf("Taxi " & m_rt))
+        Dim f = Browser.HiddenFields(detail)
+        f("__EVENTTARGET") = Target(Regex.Match(detail, "id=""dbGrid2"".*?</table>", RegexOptions.Singleline).Value, ">Item<", "Item")
+        f("__EVENTARGUMENT") = ""
+        Dim sorted = m_a.Post(url, f)
+        Assert.Contains("Train " & m_rt, sorted)
+        Assert.True(sorted.IndexOf("Taxi " & m_rt) < sorted.IndexOf("Train " & m_rt))
+    End Sub
+
+    <Fact>
+    Public Sub DoneTaskList_SortsTheDetailGrid_ByItsColumnHeader()
+        AssertDetailSortsByItsHeader("Appfunc/havedone.aspx?tid=1&repref=EXP", 2)
+    End Sub
+
+    <Fact>
+    Public Sub TaskList_SortsTheDetailGrid_ByItsColumnHeader()
+        AssertDetailSortsByItsHeader("Main/todoViews.aspx?tid1=1&repref=EXP", 1)
     End Sub
 
     <Fact>
