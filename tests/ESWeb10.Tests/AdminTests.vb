@@ -145,6 +145,18 @@ Public Class AdminTests
     End Sub
 
     <Fact>
+    Public Sub Users_DeletingOneWhoseNameHoldsAnApostrophe_AsksWithTheNameWhole()
+        Dim b = m_app.Admin()
+        Dim d = Dept("Apo", "0")
+        Dim uid = User(New Browser(m_app), d)
+        m_app.Store("UPDATE es_user SET name = 'O''Neil' WHERE id = @p0", uid)
+        ' 删除's first postback: the ticked "id|name", as selIds() gathers it; the answer asks for the confirmation.
+        Dim answer = b.PostBack("sys/sysShowGrd.aspx?t=user&rootDeptId=" & d, New Dictionary(Of String, String) From {
+            {"hidSelIds", uid & "|O'Neil"}, {"hidIsDel", ""}, {"btnDelete", "删除"}})
+        Assert.Contains("setDel('" & uid & "','O\u0027Neil','')", answer)
+    End Sub
+
+    <Fact>
     Public Sub UserPicker_TicksOnlyTheUsersPickedBefore()
         Dim b = m_app.Admin()
         Dim d = Dept("Pick", "0")
@@ -208,6 +220,16 @@ Public Class AdminTests
         page = PostOn(b, "sys/frmSelectTmp.aspx", page, New Dictionary(Of String, String) From {{"__EVENTTARGET", "tvTreeView"}, {"__EVENTARGUMENT", arg}})
         Assert.Contains("A" & m_tag, page)
         Assert.DoesNotContain("B" & m_tag, page)
+    End Sub
+
+    <Fact>
+    Public Sub SelectTmp_TicksOnlyTheTemplatePickedBefore_NotOneWhoseNameIsPartOfItsName()
+        Dim shortId = "S" & m_tag, longId = "L" & m_tag
+        m_app.Store("INSERT INTO es_rt (id, name, menuPath) VALUES (@p0, @p2, ''), (@p1, @p2 || ' claim', '')", shortId, longId, "Trip" & m_tag)
+        ' As AgentSet's pickTmps opens it for a row whose templates are the longer one.
+        Dim page = m_app.Admin().Get("sys/frmSelectTmp.aspx?row=1&Ids=" & longId & "&Names=" & Uri.EscapeDataString("Trip" & m_tag & " claim"))
+        Assert.Contains("type=""checkbox"" checked=""checked"" /></td><td style=""display:none;"">" & longId & "<", page)
+        Assert.Contains("type=""checkbox"" /></td><td style=""display:none;"">" & shortId & "<", page)
     End Sub
 
     <Fact>
@@ -295,6 +317,19 @@ Public Class AdminTests
         Next
         Assert.Contains("example.com/" & m_tag, inRole.Get("main/left_begin.aspx", m_app.BaseUrl & "main/frameset.aspx"))
         Assert.DoesNotContain("example.com/" & m_tag, other.Get("main/left_begin.aspx", m_app.BaseUrl & "main/frameset.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub OuterLink_DeletedWhileOpenForEditing_SaveShowsTheEnginesError()
+        Dim b = m_app.Admin()
+        Dim id = Add("INSERT INTO es_outerlink (name, url) VALUES (@p0, 'example.com')", "Gone" & m_tag)
+        Dim url = "sys/DefinedUrl.aspx?sType=EditRs&sUrlID=" & id & "&sSendDgridCurPage=0&sSendDgridSortExp="
+        Dim page = b.Get(url)
+        m_app.Store("DELETE FROM es_outerlink WHERE id = @p0", id)
+        ' A rights entry whose role id is empty, as SetSave takes it (role 0).
+        Assert.Contains("No such link: " & id, PostOn(b, url, page, New Dictionary(Of String, String) From {
+            {"txtUrlName", "Gone" & m_tag}, {"txtUrlPath", "example.com"}, {"cboIsView", "是"}, {"cboIsOpen", "否"},
+            {"hidRoleIds", "0"}, {"hidRoles", "|Everyone"}, {"hidDepts", "|"}, {"btnSave", "保存"}}))
     End Sub
 
     <Fact>

@@ -312,6 +312,14 @@ Public Class FormsTests
     End Sub
 
     <Fact>
+    Public Sub ExpandForm_WithoutASession_AnswersItsError()
+        Dim answer = New Browser(m_app).Post("RequestUrl/expendForm.aspx?k=x", New Dictionary(Of String, String) From {
+            {"cs", "1"}, {"cr", "2"}, {"cc", "1"}, {"num", "1"}, {"fillnum", "1"}, {"flds", ""}, {"data", ""}}, xhId:="9")
+        Assert.Contains("isOk\"":false", answer)
+        Assert.Contains("errNum\"":64", answer)
+    End Sub
+
+    <Fact>
     Public Sub RequestCal_TotalsTheAmounts_IntoTheFormulaCell()
         Dim b = m_app.Admin()
         Dim k = Browser.BookKey(b.Get("Appfunc/main.aspx?repref=EXP&isReadOnly=0"))

@@ -184,6 +184,16 @@ Public Class LinksFilesTests
     End Sub
 
     <Fact>
+    Public Sub Attachment_WhoseNameHoldsAQuoteAndATag_IsHandedToTheFormAsAString()
+        Dim k = ""
+        Dim b = OpenForm(k)
+        ' A browser sends a quote in a file's name as %22.
+        Dim answer = b.PostFile("RequestUrl/FileUploadStatus.aspx?k=" & k, "File1", "a%22<b>x.txt", "hello",
+                                New Dictionary(Of String, String) From {{"OpType", "InsertFile"}, {"ExtraParas", "q" & Guid.NewGuid().ToString("N").Substring(0, 6) & "|0-5-2"}, {"hidFldId", "104"}})
+        Assert.Contains("""InsertFile"",""a%22\u003cb\u003ex.txt"");", answer)
+    End Sub
+
+    <Fact>
     Public Sub DelFile_RemovesAChartFile_OnlyInTheChartFolder()
         Dim k = ""
         Dim b = OpenForm(k)
