@@ -237,18 +237,20 @@ Public Class Main_todoViews
             ViewState("sortdbGrid1") = ""
             ViewState("CurrentPageIndex") = 0
             setDbGrid()
-        ElseIf dbGrid1.SelectedItem IsNot Nothing Then
+        Else
             ' The detail grids of the chosen row are made again before the postback events, so that a click on one's
             ' column header raises its SortCommand.
             miTid = Session("tid1")
-            Dim oTabs As ESxlTables = New ESxlTables
-            If miTid <> 0 AndAlso getTabs_(Me, oTabs, thisConn, Session("repref"), miTid) Then
-                For i As Integer = 2 To oTabs.Count
-                    newDetailTable(oTabs.Item(i), dbGrid1.SelectedItem.Cells(thisColIndex.rcId + miFixCol).Text, dbGrid1.SelectedItem.Cells(thisColIndex.wiId + miFixCol).Text,
-                                   CESEnum_wiState.WFISSUPEND Or CESEnum_wiState.WFISRUNNING, CESEnum_wiState1.WFISNOTACTION)
-                Next
+            If miTid <> 0 AndAlso dbGrid1.SelectedItem IsNot Nothing Then
+                Dim oTabs As ESxlTables = New ESxlTables
+                If getTabs_(Me, oTabs, thisConn, Session("repref"), miTid) Then
+                    For i As Integer = 2 To oTabs.Count
+                        newDetailTable(oTabs.Item(i), dbGrid1.SelectedItem.Cells(thisColIndex.rcId + miFixCol).Text, dbGrid1.SelectedItem.Cells(thisColIndex.wiId + miFixCol).Text,
+                                       CESEnum_wiState.WFISSUPEND Or CESEnum_wiState.WFISRUNNING, CESEnum_wiState1.WFISNOTACTION)
+                    Next
+                End If
+                PubWeb.ReleaseComObject(oTabs)
             End If
-            PubWeb.ReleaseComObject(oTabs)
         End If
     End Sub
 
